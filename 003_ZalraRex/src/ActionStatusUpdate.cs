@@ -1,0 +1,22 @@
+namespace ZalraRex
+{
+    public interface IActionStatusUpdater : IStatusUpdater
+    {
+
+        event EnhancedEventHandler ActionEvent;
+    }
+
+
+    public class ActionStatusUpdate : StatusUpdate, IActionStatusUpdater
+    {
+        public event EnhancedEventHandler ActionEvent;
+
+        /// <summary>
+        /// Sends a fresh EventParams with nothing set.
+        /// </summary>
+        public void StatusUpdateAction()
+        {
+            if (ActionEvent != null) { ActionEvent(new EventParams()); }
+        }
+    }
+}

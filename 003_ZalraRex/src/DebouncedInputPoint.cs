@@ -1,0 +1,160 @@
+using System;
+using System.Timers;
+
+namespace ZalraRex
+{
+    /// <summary>
+    /// Wraps an InputPoint and reports a new state only after the raw input has read the same value
+    /// for a set number of consecutive timer samples.
+    /// </summary>
+    public class DebouncedInputPoint
+    {
+        private InputPoint _input;
+        private ItemList<bool> _sampleList;
+        private bool _state;
+        private int _samplesToSwitchToOn;        
+        private int _samplesToSwitchToOff;
+        private System.Timers.Timer _sampleTimer;
+
+        public event UpdateIOPoint NewState;
+        
+        public DebouncedInputPoint(InputPoint input, int SamplesToSwitchStateToOn, int SamplesToSwitchStateToOff, int SampleFrequencyMS)
+        {
+            _input = input;
+            _state = input.State;
+            _sampleList = new ItemList<bool>();            
+            _samplesToSwitchToOn = SamplesToSwitchStateToOn;
+            _samplesToSwitchToOff = SamplesToSwitchStateToOff;
+            // A count of 1 means a change in that direction needs no sampling, so the raw input's
+            // own change event drives the switch directly.
+            if((_samplesToSwitchToOff == 1) || (_samplesToSwitchToOn == 1))
+            {
+                _input.NewState += new UpdateIOPoint(_input_NewState);                
+            }
+            
+            _sampleTimer = new System.Timers.Timer(SampleFrequencyMS);
+            _sampleTimer.Elapsed += new System.Timers.ElapsedEventHandler(_sampleTimer_Elapsed);
+            _sampleTimer.Enabled = true;            
+        }
+
+        private void _input_NewState(int address, bool state)
+        {
+            // The sample count that applies depends on the direction: leaving ON uses the off
+            // count, leaving OFF uses the on count.
+            int c = 0;
+            if (_state == true)
+                c = _samplesToSwitchToOff;
+            else
+            {
+                c = _samplesToSwitchToOn;
+            }
+            if (c == 1)
+            {
+                if (state != _state)
+                {
+                    // Old samples are dropped so a later sampled switch starts counting from zero.
+                    _sampleList.Clear();
+                    new TraceEntry("Changing State for debounced input " + Name + " to : " + (state == true ? "ON" : "OFF"), System.Diagnostics.TraceLevel.Info, "IO");
+                    if (NewState != null)
+                        NewState(_input.Address, state);
+                    // NewState is raised before _state is updated, so handlers reading State still
+                    // see the old value.
+                    _state = state;
+                }                
+            }
+        }
+
+        /// <summary>
+        /// Uses one sample count for both directions; the raw change event is never subscribed
+        /// here, so even a count of 1 goes through the timer, where counts of 1 or less never
+        /// switch.
+        /// </summary>
+        public DebouncedInputPoint(InputPoint input, int SamplesToSwitchState, int SampleFrequencyMS)
+        {
+            _input = input;
+            _state = input.State;
+            _sampleList = new ItemList<bool>();
+            _samplesToSwitchToOn = SamplesToSwitchState;
+            _samplesToSwitchToOff = SamplesToSwitchState;
+            _sampleTimer = new System.Timers.Timer(SampleFrequencyMS);
+            _sampleTimer.Elapsed += new System.Timers.ElapsedEventHandler(_sampleTimer_Elapsed);
+            _sampleTimer.Enabled = true;
+
+        }
+
+        private void _sampleTimer_Elapsed(object sender, System.Timers.ElapsedEventArgs e)
+        {
+            // The timer is paused while sampling so a slow pass cannot overlap the next tick.
+            _sampleTimer.Enabled = false;
+            bool allStatesMatch = false;
+            bool inputState = _input.State;
+            int _numberOfSamplesToTest = 0;
+            if(_state == true)
+                _numberOfSamplesToTest = _samplesToSwitchToOff;
+            else
+            {
+                _numberOfSamplesToTest = _samplesToSwitchToOn;
+            }
+            
+
+
+            // Counts of 1 or less are skipped here; only the direct change handler can switch
+            // those.
+            if (_numberOfSamplesToTest > 1)
+            {
+                foreach (bool state in _sampleList)
+                {
+                    if (inputState != state)
+                    {
+                        // Despite its name, this flag is set when a stored sample differs from the
+                        // current reading, which restarts the run with this reading alone.
+                        allStatesMatch = true;
+                        break;
+                    }
+                }
+                if (allStatesMatch)
+                {
+                    _sampleList.Clear();
+                    _sampleList.Add(inputState);
+                }
+                else
+                {
+                    // The list is capped at the needed count, so a steady input keeps it full
+                    // without growing. For example, with a count of 3 and a stable new value, the
+                    // switch fires on the third matching tick.
+                    if (_sampleList.Count < _numberOfSamplesToTest)
+                    {
+                        _sampleList.Add(_input.State);
+                    }
+
+                    if (_state != inputState)
+                    {
+                        if (_sampleList.Count == _numberOfSamplesToTest)
+                        {
+                            new TraceEntry("Changing State for debounced input " + Name + " to : " + (inputState == true ? "ON" : "OFF"), System.Diagnostics.TraceLevel.Info, "IO");
+                            if (NewState != null)
+                                NewState(_input.Address, inputState);
+                            _state = inputState;
+                        }                        
+                    }
+                }
+            }
+            _sampleTimer.Enabled = true;
+        }
+
+        public bool State
+        {
+            get { return _state; }
+        }
+
+        public string Name
+        {
+            get { return _input.Name; }
+        }
+
+        public InputPoint Input
+        {
+            get { return _input; }
+        }
+    }
+}

@@ -1,0 +1,34 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace ZalraRex
+{
+    /// <summary>
+    /// Values passed to the Win32 MoveFileEx call; flags can be combined with OR.
+    /// </summary>
+    [Flags]
+    internal enum MoveFileFlags
+    {
+        /// <summary>
+        /// The value 1 is the same as ReplaceExisting in Win32, so None is not a zero flag.
+        /// </summary>
+        None = 0x00000001,
+        ReplaceExisting = 0x00000002,
+        CopyAllowed = 0x00000004,
+        DelayUntilReboot = 0x00000008,
+        WriteThrough = 0x00000010,
+        CreateHardLink = 0x00000020,
+        FailIfNotTrackable = 0x00000040,
+    }
+
+    internal static class NativeMethods
+    {
+        /// <summary>
+        /// Returns false on failure; read Marshal.GetLastWin32Error for the cause, which
+        /// SetLastError makes available.
+        /// </summary>
+        [DllImport("kernel32.dll", SetLastError = true, CharSet = CharSet.Unicode)]
+        public static extern bool MoveFileEx(string lpExistingFileName,
+            string lpNewFileName, MoveFileFlags dwFlags);
+    }
+}

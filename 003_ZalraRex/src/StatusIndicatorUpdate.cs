@@ -1,0 +1,7 @@
+namespace ZalraRex
+{
+    /// <summary>
+    /// Carries a status indicator refresh.
+    /// </summary>
+    public delegate void StatusIndicatorUpdate(StatusIndicatorUpdateArgs e);
+}
