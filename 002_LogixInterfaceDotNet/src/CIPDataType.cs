@@ -20,6 +20,10 @@ namespace LogixInterfaceDotNet
         RealType = 202,
         LRealType = 203,
         /// <summary>
+        /// The controller's own STRING structure (handle 0x0FCE), the second string type code.
+        /// </summary>
+        LogixStringType = 0x0FCE,
+        /// <summary>
         /// Lies outside the range of every type code above and acts as a marker rather than a type.
         /// </summary>
         ErrorType = ushort.MaxValue

@@ -426,7 +426,7 @@ namespace LogixInterfaceDotNet
 
             // Any code other than None is treated as failure, and the device address is carried in
             // the message.
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to open PLC device at {IPAddress}");
             }
@@ -474,31 +474,31 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_GetTagType_x86(m_plcHandle, tagName, ref valueOut);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to get tag type for tag \"{tagName}\"");
             }
 
-            // The raw native code is reinterpreted as a CIPType. Values with no matching member
+            // The raw native code is reinterpreted as a CIPDataType. Values with no matching member
             // still cast and then reach the default branch.
-            CIPType cipType = (CIPType)valueOut;
+            CIPDataType cipType = (CIPDataType)valueOut;
 
             switch (cipType)
             {
-                case CIPType.BOOL: return typeof(bool);
-                case CIPType.UDINT: return typeof(uint);
-                case CIPType.UINT: return typeof(ushort);
-                case CIPType.UINT64: return typeof(ulong);
-                case CIPType.USINT: return typeof(byte);
-                case CIPType.DINT: return typeof(int);
-                case CIPType.INT: return typeof(short);
-                case CIPType.INT64: return typeof(long);
-                case CIPType.SINT: return typeof(sbyte);
-                case CIPType.REAL: return typeof(float);
-                case CIPType.LREAL: return typeof(double);
-                case CIPType.STRING: return typeof(string);
+                case CIPDataType.BoolType: return typeof(bool);
+                case CIPDataType.UDIntType: return typeof(uint);
+                case CIPDataType.UIntType: return typeof(ushort);
+                case CIPDataType.LWordType: return typeof(ulong);
+                case CIPDataType.USIntType: return typeof(byte);
+                case CIPDataType.DIntType: return typeof(int);
+                case CIPDataType.IntType: return typeof(short);
+                case CIPDataType.LIntType: return typeof(long);
+                case CIPDataType.SIntType: return typeof(sbyte);
+                case CIPDataType.RealType: return typeof(float);
+                case CIPDataType.LRealType: return typeof(double);
+                case CIPDataType.StringType: return typeof(string);
                 // Both string type codes map to the same .NET string type.
-                case CIPType.STRING_1: return typeof(string);
+                case CIPDataType.LogixStringType: return typeof(string);
                     
                 default:
                     // An unmapped type code throws a plain Exception, not a CIPErrorException, and
@@ -633,7 +633,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLInt_x86(m_plcHandle, tagName, ref resultInt64);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -661,7 +661,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLWord_x86(m_plcHandle, tagName, ref the64BitVal);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -689,7 +689,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadDInt_x86(m_plcHandle, tagName, ref the32BitVal);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -717,7 +717,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUDInt_x86(m_plcHandle, tagName, ref theU32Val);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -745,7 +745,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadInt_x86(m_plcHandle, tagName, ref theS16Val);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -773,7 +773,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUInt_x86(m_plcHandle, tagName, ref theU16Val);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -801,7 +801,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadSInt_x86(m_plcHandle, tagName, ref theS8Val);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -829,7 +829,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUSInt_x86(m_plcHandle, tagName, ref theU8Val);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -857,7 +857,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadBool_x86(m_plcHandle, tagName, ref theBoolVal);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -885,7 +885,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadReal_x86(m_plcHandle, tagName, ref theFltVal);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -913,7 +913,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLReal_x86(m_plcHandle, tagName, ref theDblVal);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -943,7 +943,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadString_x86(m_plcHandle, tagName, resultBldr, MAX_STRING_LENGTH);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -977,7 +977,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1006,7 +1006,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLWordArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1035,7 +1035,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadDIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1064,7 +1064,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUDIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1093,7 +1093,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1122,7 +1122,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1151,7 +1151,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadSIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1180,7 +1180,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadUSIntArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1209,7 +1209,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadBoolArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1238,7 +1238,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadRealArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1267,7 +1267,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_ReadLRealArray_x86(m_plcHandle, tagName, arraySize, cipArrayResult);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to read tag \"{tagName}\" with PLC device at {IPAddress}");
             }
@@ -1316,7 +1316,7 @@ namespace LogixInterfaceDotNet
 
             // On failure every per-string buffer and then the pointer table are released before
             // throwing, so a failed read leaks no unmanaged memory.
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 for (int i = 0; i < stringInIntPtrArr.Length; i++)
                 {
@@ -1598,7 +1598,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 // The attempted value is included in the message to aid diagnosis.
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
@@ -1624,7 +1624,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLWord_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1649,7 +1649,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteDInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1674,7 +1674,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUDInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1699,7 +1699,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1724,7 +1724,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1749,7 +1749,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteSInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1774,7 +1774,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUSInt_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1799,7 +1799,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteBool_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1824,7 +1824,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteReal_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1848,7 +1848,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLReal_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1873,7 +1873,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteString_x86(m_plcHandle, tagName, valueIn);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data={valueIn}) with PLC device at {IPAddress}");
             }
@@ -1899,7 +1899,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 // The failure message lists every element joined by commas, so very large arrays
                 // produce long messages.
@@ -1926,7 +1926,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLWordArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -1951,7 +1951,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteDIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -1976,7 +1976,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUDIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2001,7 +2001,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2026,7 +2026,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2051,7 +2051,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteSIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2076,7 +2076,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteUSIntArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2101,7 +2101,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteBoolArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2126,7 +2126,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteRealArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2151,7 +2151,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteLRealArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
@@ -2178,7 +2178,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_WriteStringArray_x86(m_plcHandle, tagName, (uint)data.Length, data);
             }
 
-            if (rc != CIPErrorCode.None)
+            if (rc != CIPErrorCode.Success)
             {
                 throw new CIPErrorException(rc, $"Failed to write tag \"{tagName}\" (data=" + string.Join(",", data) + $") with PLC device at {IPAddress}");
             }
