@@ -1,8 +1,7 @@
 using ZalraRex;
 using RenroVo.Zalrero.TagStructure;
 using RenleTro.Zalrero.Core;
-using RenleTro.Zalrero.Core.Shipping;
-using AlbeRia.Projections;
+using static RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -208,7 +207,7 @@ namespace AlbeRia
 
                     if(boatTag != null && shipDtl != null)
                     {
-                        if(boatTag.TagType != TagType.ControlledMaterial)
+                        if(boatTag.TagType != TagType.Unknown)
                         {
                             new TraceEntry("Received core callback to internally update the ship status of asset: " + shipDtl.HIN_VIN + " to " + "\"" + newLoadStatus + "\"", System.Diagnostics.TraceLevel.Info, "System");
                         }
@@ -224,7 +223,7 @@ namespace AlbeRia
                         {
                             shipDtl.AssetShipStatus = AppConfigManager.Configuration.LoadStatusPickedUp;
                             inUpdateShipDetailStatus(shipDtl);
-                            if(boatTag.TagType != TagType.ControlledMaterial)
+                            if(boatTag.TagType != TagType.Unknown)
                             {
                                 setMarkerColor(boatTag, yellowMarker);
                             }
@@ -247,7 +246,7 @@ namespace AlbeRia
                         {
                             shipDtl.AssetShipStatus = AppConfigManager.Configuration.LoadStatusReady;
                             inUpdateShipDetailStatus(shipDtl);
-                            if (boatTag.TagType != TagType.ControlledMaterial)
+                            if (boatTag.TagType != TagType.Unknown)
                             {
                                 setMarkerColor(boatTag, blueMarker);
                             }
@@ -268,7 +267,7 @@ namespace AlbeRia
                         {
                             shipDtl.AssetShipStatus = AppConfigManager.Configuration.LoadStatusLoaded;
                             inUpdateShipDetailStatus(shipDtl);
-                            if (boatTag.TagType != TagType.ControlledMaterial)
+                            if (boatTag.TagType != TagType.Unknown)
                             {
                                 setMarkerColor(boatTag, greenMarker);
                             }
@@ -321,7 +320,7 @@ namespace AlbeRia
             catch (Exception ex)
             {
                 DialogResult result;
-                if (asset.TagType != TagType.ControlledMaterial)
+                if (asset.TagType != TagType.Unknown)
                 {
                     result = MetroFramework.MetroMessageBox.Show(_parentForm, "Failed to update asset ship status for ship detail with HIN/IN: " + asset.AssetId + " : " + ex.Message, "Update Asset Ship Status", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
@@ -348,7 +347,7 @@ namespace AlbeRia
 
                 if (OperatorInterfaceForm.selectedShipList != null)
                 {
-                    if(asset.TagType != TagType.ControlledMaterial)
+                    if(asset.TagType != TagType.Unknown)
                     {
                         foreach (ShippingDtl shipDtls in OperatorInterfaceForm.selectedShipList)
                         {
@@ -371,7 +370,7 @@ namespace AlbeRia
                     return shipDtl;
                 }
 
-                if (asset.TagType != TagType.ControlledMaterial)
+                if (asset.TagType != TagType.Unknown)
                 {
                     new TraceEntry("Failed to find row in Ship Detail Table for the currently selected load with HIN/VIN : " + asset.AssetId, System.Diagnostics.TraceLevel.Info, "System");
                 }
@@ -428,7 +427,7 @@ namespace AlbeRia
 
                 if (shipDtl == null)
                 {
-                    if(asset.TagType != TagType.ControlledMaterial)
+                    if(asset.TagType != TagType.Unknown)
                     {
                         rowIndex = _boatGrid.Rows.Add
                                                     (
@@ -499,7 +498,7 @@ namespace AlbeRia
                     setMarkerColor(asset, blueMarker);
                 }
 
-                if (asset.TagType != TagType.ControlledMaterial)
+                if (asset.TagType != TagType.Unknown)
                 {
                     rowIndex = _boatGrid.Rows.Add
                                                 (
@@ -549,7 +548,7 @@ namespace AlbeRia
                     {
                         setRowState(rowIndex, "In Process|UNSELECT|LOAD");
                         assetSelected = true;
-                        if (asset.TagType != TagType.ControlledMaterial)
+                        if (asset.TagType != TagType.Unknown)
                         {
                             selectedAsset = asset.AssetId;
                         }
@@ -866,7 +865,7 @@ namespace AlbeRia
 
                 if (clickedColumn == _hinNumberColumnIndex)
                 {
-                    if(asset.TagType != TagType.ControlledMaterial)
+                    if(asset.TagType != TagType.Unknown)
                     {
                         // The map centres on the boat and keeps both the "you are here" marker and
                         // this asset in view.
@@ -879,7 +878,7 @@ namespace AlbeRia
                 }
                 else if (clickedColumn == _markerVisibleColumnIndex)
                 {
-                    if(asset.TagType != TagType.ControlledMaterial)
+                    if(asset.TagType != TagType.Unknown)
                     {
                         bool value = (bool)cell.Value;
                         cell.Value = !value;
@@ -891,7 +890,7 @@ namespace AlbeRia
 
                     if (confirmation)
                     {
-                        if (asset.TagType != TagType.ControlledMaterial)
+                        if (asset.TagType != TagType.Unknown)
                         {
                             _parentForm.RemoveBoatMarker(asset);
                         }
@@ -973,7 +972,7 @@ namespace AlbeRia
                         else if (shipDtl.AssetShipStatus == AppConfigManager.Configuration.LoadStatusReady)
                         {
                             assetSelected = true;
-                            if(asset.TagType != TagType.ControlledMaterial)
+                            if(asset.TagType != TagType.Unknown)
                             {
                                 selectedAsset = asset.AssetId;
                             }

@@ -1,6 +1,5 @@
 using RenleTro.Zalrero.Core;
-using RenleTro.Zalrero.Core.Shipping;
-using RenleTro.Utilities;
+using static RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
@@ -166,7 +165,7 @@ namespace AlbeRia
                 {
                     // Rows without a lookup get a placeholder Asset that carries the row's
                     // description, row pointer and ship status.
-                    Asset boatStatus = new Asset(0, "", "", 0, RenroVo.Zalrero.TagStructure.Zalrero128.TagType.SM128i_SerialNumberLicenseKeyValidation, shipDtl.Description, System.DateTime.Now, "", DateTime.Now, 0, 0, "", "", "", "","",shipDtl.RowPointer, "", "", "", "", "", DateTime.Now, "", shipDtl.AssetShipStatus, DateTime.Now, "", "", "", "");
+                    Asset boatStatus = new Asset(0, "", "", 0, RenroVo.Zalrero.TagStructure.Zalrero128.TagType.Unknown, shipDtl.Description, System.DateTime.Now, "", DateTime.Now, 0, 0, "", "", "", "","",shipDtl.RowPointer, "", "", "", "", "", DateTime.Now, "", shipDtl.AssetShipStatus, DateTime.Now, "", "", "", "");
                     assStatus.Add(boatStatus);
                 }
             }

@@ -1,10 +1,9 @@
 using ZalraRex;
 using RenroVo.Zalrero.TagStructure;
 using RenroVo.Zalrero.TagStructure.NApex;
-using GeoCoordinateHelper;
 using RenleTro.RFID.EPCglobal.TDS;
 using RenleTro.Zalrero.Core;
-using RenleTro.Zalrero.Core.Shipping;
+using static RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

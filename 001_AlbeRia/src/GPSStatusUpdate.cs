@@ -27,13 +27,13 @@ namespace AlbeRia
 
         public void RaiseStatus(TAIPLocationMessage message)
         {
-            if (message.DataAge == TAIPLocationMessage.GPSDataAge.LIVE)
+            if (message.DataAge == TAIPLocationMessage.GPSDataAge.Fresh)
             {
                 this.Status = String.Format("{0}", new LatLng(message.Latitude, message.Longitude));
                 this.StatusColor = StatusIndicator.Colors.GREEN;
                 _gpsLostCounter = 0;
             }
-            else if (message.DataAge == TAIPLocationMessage.GPSDataAge.NOT_AVAILABLE)
+            else if (message.DataAge == TAIPLocationMessage.GPSDataAge.NotAvailable)
             {
                 // Post-increment: the sixth consecutive NOT_AVAILABLE message (counter 0..5) is
                 // the first to show red.

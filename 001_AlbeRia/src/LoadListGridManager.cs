@@ -1,5 +1,5 @@
 using ZalraRex;
-using RenroVo.Zalrero.TagStructure.Zalrero128;
+using static RenroVo.Zalrero.TagStructure.Zalrero128;
 using MetroFramework;
 using MetroFramework.Controls;
 using System;
@@ -8,7 +8,7 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
-using RenleTro.Zalrero.Core.Shipping;
+using static RenleTro.Zalrero.Core.Shipping;
 
 namespace AlbeRia
 {
@@ -72,7 +72,7 @@ namespace AlbeRia
             catch (System.Exception exception)
             {
                 DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to clear load list grid: {exception.Message}", "Clear Load List", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                _ = new TraceEntry($"Clear error dialog result: {dialogResult}", TraceLevel.Error);
+                _ = new TraceEntry($"Clear error dialog result: {dialogResult}", TraceLevel.Error, "System");
             }
         }
 
@@ -84,12 +84,12 @@ namespace AlbeRia
         {
             try
             {
-                _ = new TraceEntry($"Attempting to Load Load List for: {dateTime}", TraceLevel.Info);
+                _ = new TraceEntry($"Attempting to Load Load List for: {dateTime}", TraceLevel.Info, "System");
                 _coreDatabaseControl.GetLoadListAsync(dateTime);
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry($"Failed to load load list for {dateTime}: {ex}", TraceLevel.Error);
+                _ = new TraceEntry($"Failed to load load list for {dateTime}: {ex}", TraceLevel.Error, "System");
             }
         }
 
@@ -101,12 +101,12 @@ namespace AlbeRia
         {
             try
             {
-                _ = new TraceEntry("Attempting to Load Assets for Ship Group: " + shipGroup, TraceLevel.Info);
+                _ = new TraceEntry("Attempting to Load Assets for Ship Group: " + shipGroup, TraceLevel.Info, "System");
                 _coreDatabaseControl.GetAssetListAsync(shipGroup);
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry($"Failed to load asset list for Ship Group {shipGroup}: {ex}", TraceLevel.Error);
+                _ = new TraceEntry($"Failed to load asset list for Ship Group {shipGroup}: {ex}", TraceLevel.Error, "System");
             }
         }
 
@@ -122,7 +122,7 @@ namespace AlbeRia
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry($"Failed to detach Handlers: {ex}", TraceLevel.Error);
+                _ = new TraceEntry($"Failed to detach Handlers: {ex}", TraceLevel.Error, "System");
             }
         }
 
@@ -138,7 +138,7 @@ namespace AlbeRia
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry($"Unexpected exception in SetHyperlinkColor({linkColor}, {visitedLinkColor}): {ex.Message}", TraceLevel.Error);
+                _ = new TraceEntry($"Unexpected exception in SetHyperlinkColor({linkColor}, {visitedLinkColor}): {ex.Message}", TraceLevel.Error, "System");
             }
         }
 
@@ -155,7 +155,7 @@ namespace AlbeRia
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry("Unexpected exception in _btnLoadLoadList_Click: " + ex.Message, TraceLevel.Error);
+                _ = new TraceEntry("Unexpected exception in _btnLoadLoadList_Click: " + ex.Message, TraceLevel.Error, "System");
             }
         }
 
@@ -186,12 +186,12 @@ namespace AlbeRia
                     else
                     {
                         DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to download load list! {args.errorString}", "Load List Download", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        _ = new TraceEntry($"LoadLoadList error dialog result: {dialogResult}", TraceLevel.Error);
+                        _ = new TraceEntry($"LoadLoadList error dialog result: {dialogResult}", TraceLevel.Error, "System");
                     }
                 }
                 else
                 {
-                    _ = new TraceEntry("Successfully loaded the load list", TraceLevel.Info);
+                    _ = new TraceEntry("Successfully loaded the load list", TraceLevel.Info, "System");
                     try
                     {
                         _lblErrorLoads.Visible = false;
@@ -276,13 +276,13 @@ namespace AlbeRia
                         else
                         {
                             MetroMessageBox.Show(_parentForm, "There was an error retrieving the load list", "Load List Display", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                            _ = new TraceEntry("_coreDatabaseControl_LoadListLoadCompleteEvent error dialog result: args.Loadlist returned null", TraceLevel.Error);
+                            _ = new TraceEntry("_coreDatabaseControl_LoadListLoadCompleteEvent error dialog result: args.Loadlist returned null", TraceLevel.Error, "System");
                         }
                     }
                     catch (Exception ex)
                     {
                         DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to display load list! {ex.Message}", "Load List Display", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        _ = new TraceEntry($"_coreDatabaseControl_LoadListLoadCompleteEvent error dialog result: {dialogResult}", TraceLevel.Error);
+                        _ = new TraceEntry($"_coreDatabaseControl_LoadListLoadCompleteEvent error dialog result: {dialogResult}", TraceLevel.Error, "System");
                     }
                 }
             }
@@ -303,7 +303,7 @@ namespace AlbeRia
                 {
                     _parentForm.lblSelectedLoad.Text = "Load : None";
                     DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to retrieve assets for load! (Is there an asset in the ShippingDtl table, but not the AssetMaster?) Error: {args.errorString}", "Asset Retrieval Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                    _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Failed to retrieve assets for load. Dialog Result: {dialogResult}", TraceLevel.Error);
+                    _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Failed to retrieve assets for load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                 }
                 else
                 {
@@ -313,7 +313,7 @@ namespace AlbeRia
                     {
                         _parentForm.lblSelectedLoad.Text = "Load : None";
                         DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"No Assets On load! Please correct this database error, then try again. {args.errorString}", "Asset Retrieval Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , No Assets On Load. Dialog Result: {dialogResult}", TraceLevel.Error);
+                        _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , No Assets On Load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                     }
                     else
                     {
@@ -326,13 +326,13 @@ namespace AlbeRia
                             {
                                 _parentForm.lblSelectedLoad.Text = "Load : None";
                                 DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Duplicate Hin/Vin detected on load! Please correct this database error, then try again. {args.errorString}", "Asset Retrieval", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                                _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Duplicate HIN/VIN Found On Load. Dialog Result: {dialogResult}", TraceLevel.Error);
+                                _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Duplicate HIN/VIN Found On Load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                             }
                             else
                             {
                                 if (!string.IsNullOrEmpty(args.ShipDtl.ShipGroup))
                                 {
-                                    _ = new TraceEntry("Assets retrieved for Ship Group: " + args.ShipDtl.ShipGroup, TraceLevel.Info);
+                                    _ = new TraceEntry("Assets retrieved for Ship Group: " + args.ShipDtl.ShipGroup, TraceLevel.Info, "System");
                                 }
 
                                 _parentForm.DisplayAssetsForLoad(args.AssetList);
@@ -342,7 +342,7 @@ namespace AlbeRia
                         {
                             _parentForm.lblSelectedLoad.Text = "Load : None";
                             DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to display assets for load! {ex.Message}", "Asset Retrieval", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                            _ = new TraceEntry($"_coreDatabaseControl_GetAssetListCompleteEvent error dialog result: {dialogResult}", TraceLevel.Info);
+                            _ = new TraceEntry($"_coreDatabaseControl_GetAssetListCompleteEvent error dialog result: {dialogResult}", TraceLevel.Info, "System");
                         }
                     }
                 }
@@ -358,7 +358,7 @@ namespace AlbeRia
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry("Unexpected exception in _loadListGrid_SelectionChanged: " + ex.Message, TraceLevel.Error);
+                _ = new TraceEntry("Unexpected exception in _loadListGrid_SelectionChanged: " + ex.Message, TraceLevel.Error, "System");
             }
         }
 
@@ -468,7 +468,7 @@ namespace AlbeRia
             }
             catch (Exception ex)
             {
-                _ = new TraceEntry("Unexpected exception in _loadListGrid_CellClick: " + ex.Message, TraceLevel.Error);
+                _ = new TraceEntry("Unexpected exception in _loadListGrid_CellClick: " + ex.Message, TraceLevel.Error, "System");
             }
         }
         #endregion

@@ -234,14 +234,14 @@ namespace AlbeRia
                 {
                     switch (ReaderState)
                     {
-                        case LLRPControl.CtrlState.Activated:
-                        case LLRPControl.CtrlState.Connecting:
-                        case LLRPControl.CtrlState.Connlost:
-                        case LLRPControl.CtrlState.Disconnected:
-                        case LLRPControl.CtrlState.Finalized:
-                        case LLRPControl.CtrlState.Finalizing:
+                        case LLRPControl.CtrlState.Initializing:
+                        case LLRPControl.CtrlState.Running:
+                        case LLRPControl.CtrlState.Faulted:
+                        case LLRPControl.CtrlState.Stopped:
+                        case LLRPControl.CtrlState.Reading:
+                        case LLRPControl.CtrlState.ReadingForDiagnostics:
                             break;
-                        case LLRPControl.CtrlState.Connected:
+                        case LLRPControl.CtrlState.Idle:
                             // Unsubscribe before starting the core so only the first Connected
                             // state runs startup. A later reconnect after a lost connection then
                             // does not call StartupCore or StartMoveBoat again.

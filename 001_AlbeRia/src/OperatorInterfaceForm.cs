@@ -1,5 +1,5 @@
 using ZalraRex;
-using RenleTro.ZalreRo.RFID.LLRPControl;
+using static RenleTro.ZalreRo.RFID.LLRPControl;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -8,11 +8,11 @@ using System.Windows.Forms;
 using System.Runtime.InteropServices;
 
 using LocationControllerDriver;
-using InternetConnectivityMonitor;
+using static AlbeRia.InternetConnectivityMonitor;
 using RenleTro.Zalrero.Core;
 using RenroVo.Zalrero.TagStructure;
 using RenroVo.Zalrero.TagStructure.NApex;
-using RenleTro.Zalrero.Core.Shipping;
+using static RenleTro.Zalrero.Core.Shipping;
 using System.Linq;
 using AlbeRia.Forms;
 
@@ -1326,7 +1326,7 @@ namespace AlbeRia
                 foreach (Asset asset in Assets)
                 {
                     // Assets of tag type Other get a grid row but no map marker.
-                    if(asset.TagType != Zalrero128.TagType.Other)
+                    if(asset.TagType != Zalrero128.TagType.Unknown)
                     {
                         PlaceBoatMarker(asset, "");
                     }

@@ -6,8 +6,7 @@ using System.Threading;
 using System.ComponentModel;
 
 using RenroVo.Zalrero.TagStructure;
-using RenroVo.Zalrero.TagStructure.BP;
-using RenroVo.Zalrero.TagStructure.MelleLio;
+using MelleLioTag = RenroVo.Zalrero.TagStructure.NApex.NApexTag;
 
 using RenleTro.ZalreRo.RFID;
 using RenleTro.RFID.EPCglobal.TDS;
@@ -104,7 +103,7 @@ namespace AlbeRia
             _rfidReader.SetAntennaConfiguration(antenna, enabled, power, antennaSensitivity);
             if(wasReading)
             {
-                _rfidReader.EnableRead(LLRPControl.CtrlEventId.TAG_INVENTORY);
+                _rfidReader.EnableRead(LLRPControl.CtrlEventId.EnableRead);
             }
         }
 
@@ -215,26 +214,25 @@ namespace AlbeRia
                     }
                     switch (rsp.ErrCode)
                     {
-                        case RFIDResponse.ErrorCode.READER_ERR:
-                        case RFIDResponse.ErrorCode.CMD_NOTVALID_ERR:
-                        case RFIDResponse.ErrorCode.TAG_WRITE_ERR:
-                        case RFIDResponse.ErrorCode.TAG_COL_ERR:
-                        case RFIDResponse.ErrorCode.TAG_LOCKED_ERR:
-                        case RFIDResponse.ErrorCode.TAG_KILL_ERR:
-                        case RFIDResponse.ErrorCode.ENCODER_ERR:
-                        case RFIDResponse.ErrorCode.TAG_MEM_USG_ERR:
-                        case RFIDResponse.ErrorCode.TAG_KILLPW_ERR:
-                        case RFIDResponse.ErrorCode.TAG_ENCODINGVERSION_ERR:
-                        case RFIDResponse.ErrorCode.RESPONSE_FORMAT_ERR:
-                        case RFIDResponse.ErrorCode.TAGID_NULLVAL:
-                        case RFIDResponse.ErrorCode.TAG_CRC_ERR:
+                        case RFIDResponse.ErrorCode.ReaderFailure:
+                        case RFIDResponse.ErrorCode.InvalidRequest:
+                        case RFIDResponse.ErrorCode.WriteFailure:
+                        case RFIDResponse.ErrorCode.MultipleTags:
+                        case RFIDResponse.ErrorCode.ReaderControlIsBusy:
+                        case RFIDResponse.ErrorCode.ReadVerificationFail:
+                        case RFIDResponse.ErrorCode.WrongTagRead:
+                        case RFIDResponse.ErrorCode.NoRecentTags:
+                        case RFIDResponse.ErrorCode.Timeout:
+                        case RFIDResponse.ErrorCode.InvalidTagTypeRead:
+                        case RFIDResponse.ErrorCode.TagReadNotRaw:
+                        case RFIDResponse.ErrorCode.NoTag:
+                        case RFIDResponse.ErrorCode.WeakTag:
                             sStatus = rsp.ErrMsg;
                             break;
-                        case RFIDResponse.ErrorCode.TAG_KILLED:
-                        case RFIDResponse.ErrorCode.TAG_NEW:
-                        case RFIDResponse.ErrorCode.TAG_PRESENT:
-                        case RFIDResponse.ErrorCode.TAG_GONE:
-                        case RFIDResponse.ErrorCode.TAG_DUP:
+                        case RFIDResponse.ErrorCode.Success:
+                        case RFIDResponse.ErrorCode.TagRead_New:
+                        case RFIDResponse.ErrorCode.TagRead_ReRead:
+                        case RFIDResponse.ErrorCode.TagReadLost:
                             // do nothing
                             break;
                         default:
@@ -269,7 +267,7 @@ namespace AlbeRia
                     // if the tag is no longer detected in the tirgge
                     //   we should get it from the response list, so we don't have to configure an antenna in tag identification
                     //   and monitoring modes (i.e. separate antennae).
-                    if (rsp.ErrCode == RFIDResponse.ErrorCode.TAG_GONE)
+                    if (rsp.ErrCode == RFIDResponse.ErrorCode.TagReadLost)
                     {
                         // The leaving tag is matched by HIN or VIN against the tag acquired
                         // before, not against the tag passed to LoseTagAsync; if no tag is held
@@ -338,7 +336,7 @@ namespace AlbeRia
             // Subscribing just before enabling reads means no response arrives before the state
             // above is cleared.
             _rfidReader.RFIDCommandResponse += eventHandler;
-            _rfidReader.EnableRead(LLRPControl.CtrlEventId.TAG_INVENTORY);
+            _rfidReader.EnableRead(LLRPControl.CtrlEventId.EnableRead);
         }
 
         // background worker is this function - threaded operation
@@ -386,7 +384,7 @@ namespace AlbeRia
                 }
 
                 // first, if we already have a good tag (debounceCounter > 0) then check to see if the tag is in the list
-                bool goodTagPresent = RFIDRspList.Exists(x => x.ErrCode == RFIDResponse.ErrorCode.TAG_DUP);
+                bool goodTagPresent = RFIDRspList.Exists(x => x.ErrCode == RFIDResponse.ErrorCode.TagRead_ReRead);
                 if (goodTagPresent)
                 {
                     if(_goodTag != null)
@@ -418,25 +416,25 @@ namespace AlbeRia
 
                     switch (rsp.ErrCode)
                     {
-                        case RFIDResponse.ErrorCode.READER_ERR:
-                        case RFIDResponse.ErrorCode.CMD_NOTVALID_ERR:
-                        case RFIDResponse.ErrorCode.TAG_WRITE_ERR:
-                        case RFIDResponse.ErrorCode.TAG_COL_ERR:
-                        case RFIDResponse.ErrorCode.TAG_LOCKED_ERR:
-                        case RFIDResponse.ErrorCode.TAG_KILL_ERR:
-                        case RFIDResponse.ErrorCode.ENCODER_ERR:
-                        case RFIDResponse.ErrorCode.TAG_MEM_USG_ERR:
-                        case RFIDResponse.ErrorCode.TAG_KILLPW_ERR:
-                        case RFIDResponse.ErrorCode.TAG_ENCODINGVERSION_ERR:
-                        case RFIDResponse.ErrorCode.RESPONSE_FORMAT_ERR:
-                        case RFIDResponse.ErrorCode.TAGID_NULLVAL:
-                        case RFIDResponse.ErrorCode.TAG_CRC_ERR:
+                        case RFIDResponse.ErrorCode.ReaderFailure:
+                        case RFIDResponse.ErrorCode.InvalidRequest:
+                        case RFIDResponse.ErrorCode.WriteFailure:
+                        case RFIDResponse.ErrorCode.MultipleTags:
+                        case RFIDResponse.ErrorCode.ReaderControlIsBusy:
+                        case RFIDResponse.ErrorCode.ReadVerificationFail:
+                        case RFIDResponse.ErrorCode.WrongTagRead:
+                        case RFIDResponse.ErrorCode.NoRecentTags:
+                        case RFIDResponse.ErrorCode.Timeout:
+                        case RFIDResponse.ErrorCode.InvalidTagTypeRead:
+                        case RFIDResponse.ErrorCode.TagReadNotRaw:
+                        case RFIDResponse.ErrorCode.NoTag:
+                        case RFIDResponse.ErrorCode.WeakTag:
                             sStatus = rsp.ErrMsg;
                             break;
-                        case RFIDResponse.ErrorCode.TAG_NEW:
-                        case RFIDResponse.ErrorCode.TAG_PRESENT:
-                        case RFIDResponse.ErrorCode.TAG_GONE:
-                        case RFIDResponse.ErrorCode.TAG_KILLED:
+                        case RFIDResponse.ErrorCode.TagRead_New:
+                        case RFIDResponse.ErrorCode.TagRead_ReRead:
+                        case RFIDResponse.ErrorCode.TagReadLost:
+                        case RFIDResponse.ErrorCode.Success:
                             // do nothing
                             break;
                         default:
@@ -470,7 +468,7 @@ namespace AlbeRia
                     string s = rsp.ErrMsg + " - " + program;
 
                     // if this tag was new (i.e. not already recorded) - then record it
-                    if(rsp.ErrCode == RFIDResponse.ErrorCode.TAG_NEW)
+                    if(rsp.ErrCode == RFIDResponse.ErrorCode.TagRead_New)
                     {
                         if(rsp.SmokerTag != null)
                         {
@@ -490,7 +488,7 @@ namespace AlbeRia
                         // we've got a new tag, so start the debounce counter here
                         _debounceCounter = 0;
                     }
-                    else if (rsp.ErrCode == RFIDResponse.ErrorCode.TAG_PRESENT)
+                    else if (rsp.ErrCode == RFIDResponse.ErrorCode.TagRead_ReRead)
                     {
                         // check the tag is the same as first collected tag
                         if (_goodTag == null)
@@ -515,7 +513,7 @@ namespace AlbeRia
                             s = $"ACQ: {program}: {_debounceCounter}/{args.debounceCount}";
                         }
                     }
-                    else if (rsp.ErrCode == RFIDResponse.ErrorCode.TAG_GONE)
+                    else if (rsp.ErrCode == RFIDResponse.ErrorCode.TagReadLost)
                     {
                         // if we are collecting the Good tag, but it is gone again
                         //  the acquisition is not stable, so reset

@@ -1,8 +1,8 @@
 using ZalraRex;
 using System;
 using System.Collections.Generic;
-using RenroVo.Zalrero.TagStructure.MelleLio;
-using RenleTro.Zalrero.Core.Observation;
+using MelleLioTag = RenroVo.Zalrero.TagStructure.NApex.NApexTag;
+using static RenleTro.Zalrero.Core.Observation;
 
 namespace AlbeRia
 {
@@ -321,7 +321,7 @@ namespace AlbeRia
             RaiseStatusIndicatorEvent("Waiting For Tag", "Completed", StatusIndicator.Colors.Green);
 
             _currentBoatInformation = new BoatInformation();
-            _currentBoatInformation.UpdateType = ObservationType.TagAcquired;
+            _currentBoatInformation.UpdateType = ObservationType.ItemRetrieved;
             _currentBoatInformation.TagInformation = _currentTag;
             _currentBoatInformation.LastMoveInformation = _tagLocation;
             
@@ -367,7 +367,7 @@ namespace AlbeRia
             if (_tagLocation != null)
             {
                 _currentBoatInformation = new BoatInformation();
-                _currentBoatInformation.UpdateType = ObservationType.TagAcquired;
+                _currentBoatInformation.UpdateType = ObservationType.ItemMoved;
                 _currentBoatInformation.TagInformation = _tagToLose;
                 _currentBoatInformation.LastMoveInformation = _tagLocation;
                 new TraceEntry("Sending tag lost observation for tag: " + 

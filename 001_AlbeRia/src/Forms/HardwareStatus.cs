@@ -281,25 +281,25 @@ namespace AlbeRia.Forms
                     // Colour and flash rule: red while connecting or configuring, yellow when not
                     // fully configured, green flashing during transitions or configured-but-idle,
                     // solid green once started, orange for any other state.
-                    case LLRPControl.CtrlState.NOT_FULLY_CONFIGURED:
+                    case LLRPControl.CtrlState.Stopped:
                         lblReaderState.BackColor = Color.Yellow;
                         lblReaderState.FlashState = FlashingMetroLabel.LabelFlashState.Solid;
                         break;
 
-                    case LLRPControl.CtrlState.STARTED:
+                    case LLRPControl.CtrlState.Running:
                         lblReaderState.BackColor = Color.LightGreen;
                         lblReaderState.FlashState = FlashingMetroLabel.LabelFlashState.Solid;
                         break;
 
-                    case LLRPControl.CtrlState.CONFIGURED:
-                    case LLRPControl.CtrlState.STARTING:
-                    case LLRPControl.CtrlState.STOPPING:
+                    case LLRPControl.CtrlState.Idle:
+                    case LLRPControl.CtrlState.Reading:
+                    case LLRPControl.CtrlState.ReadingForDiagnostics:
                         lblReaderState.BackColor = Color.LightGreen;
                         lblReaderState.FlashState = FlashingMetroLabel.LabelFlashState.Flashing;
                         break;
 
-                    case LLRPControl.CtrlState.CONFIGURING:
-                    case LLRPControl.CtrlState.CONNECTING:
+                    case LLRPControl.CtrlState.Initializing:
+                    case LLRPControl.CtrlState.Faulted:
                         lblReaderState.BackColor = Color.Red;
                         lblReaderState.FlashState = FlashingMetroLabel.LabelFlashState.Solid;
                         break;
