@@ -4,7 +4,8 @@
 # load drawings), puts the stand-ins' config (stubs/AlbeRia.config) where AppConfig reads it, runs AlbeRia.exe
 # (under xvfb-run when there is no display) and stops the stand-ins when it exits.
 # Environment: SKIP_BUILD=1 skips the build; RUN_DIR (default /tmp/alberia-run) gets the stand-ins' logs and
-# the reader's input pipe: write tag lines to $RUN_DIR/reader.in to put tags into (or take them out of) its field;
+# the reader's input pipe: write the reader's command lines to $RUN_DIR/reader.in to put tags into its field or take
+# them out (e.g. echo "add <PC hex> <EPC hex>" > $RUN_DIR/reader.in; "remove <EPC hex>"; see stubs/RfidReader);
 # READER_ARGS are passed to the reader stand-in.
 set -euo pipefail
 ROOT="$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)"
