@@ -1,7 +1,7 @@
 namespace AlbeRia
 {
   using RenleTro.Zalrero.Core;
-  using static RenleTro.Zalrero.Core.Shipping;
+  using RenleTro.Zalrero.Core.Shipping;
   using System.Collections.Generic;
 
   /// <summary>

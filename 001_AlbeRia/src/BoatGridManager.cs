@@ -1,7 +1,7 @@
 using ZalraRex;
 using RenroVo.Zalrero.TagStructure;
 using RenleTro.Zalrero.Core;
-using static RenleTro.Zalrero.Core.Shipping;
+using RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -1,5 +1,5 @@
 using RenleTro.Zalrero.Core;
-using static RenleTro.Zalrero.Core.Shipping;
+using RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;

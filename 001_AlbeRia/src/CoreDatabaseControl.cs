@@ -3,7 +3,7 @@ using RenroVo.Zalrero.TagStructure;
 using RenroVo.Zalrero.TagStructure.NApex;
 using RenleTro.RFID.EPCglobal.TDS;
 using RenleTro.Zalrero.Core;
-using static RenleTro.Zalrero.Core.Shipping;
+using RenleTro.Zalrero.Core.Shipping;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -8,7 +8,7 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
-using static RenleTro.Zalrero.Core.Shipping;
+using RenleTro.Zalrero.Core.Shipping;
 
 namespace AlbeRia
 {

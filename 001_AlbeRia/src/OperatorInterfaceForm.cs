@@ -12,7 +12,7 @@ using static AlbeRia.InternetConnectivityMonitor;
 using RenleTro.Zalrero.Core;
 using RenroVo.Zalrero.TagStructure;
 using RenroVo.Zalrero.TagStructure.NApex;
-using static RenleTro.Zalrero.Core.Shipping;
+using RenleTro.Zalrero.Core.Shipping;
 using System.Linq;
 using AlbeRia.Forms;
 
