@@ -1,12 +1,5 @@
 namespace ZalraRex
 {
-    public interface IActionStatusUpdater : IStatusUpdater
-    {
-
-        event EnhancedEventHandler ActionEvent;
-    }
-
-
     public class ActionStatusUpdate : StatusUpdate, IActionStatusUpdater
     {
         public event EnhancedEventHandler ActionEvent;

@@ -5,7 +5,6 @@ using MetroFramework;
 
 namespace ZalraRex
 {
-    public delegate void ShowAxisManualControlMessageBoxDelegate(string motion, bool isError);
 
     public partial class AxisManualControl : UserControl
     {

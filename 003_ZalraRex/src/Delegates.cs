@@ -39,12 +39,16 @@ namespace ZalraRex
     public delegate void CountChangedEvent(int NewCount);
     public delegate void DebugLoggerNewDataEventHandler(string message);
     public delegate void ExceptionEventDelegate(ExceptionInfo exceptionInfo);
-    public delegate void ReadInputBack(int address, bool currentstate, string name);
     /// <summary>
     /// A state machine step is an iterator that yields the WaitFor conditions it must pause on.
     /// </summary>
     public delegate IEnumerable<WaitFor> StateMachineMethod();
-    public delegate void UpdateIOPoint(int address, bool state);
-    public delegate void UpdateIOPointState();
+    /// <summary>
+    /// One state of a state machine: starts the state and returns its name. It sets quitBeforeExecute
+    /// when there is nothing to wait for, or writes an error into error.
+    /// </summary>
+    public delegate string WaitFor(ref string error, ref bool quitBeforeExecute);
+    public delegate void UpdateTagStatusEventDelegate(List<Tag> e);
+    public delegate void WriterEventHandler(WriteEventArgs e);
     #endregion Delegates
 }

@@ -208,9 +208,9 @@ namespace ZalraRex
             // 
             // statusIndicatorRetracted
             // 
-            this.statusIndicatorRetracted.Address = ((uint)(0u));
+            this.statusIndicatorRetracted.Address = 0;
             this.statusIndicatorRetracted.AddressLabelText = "";
-            this.statusIndicatorRetracted.AddressWidth = ((uint)(0u));
+            this.statusIndicatorRetracted.AddressWidth = 0;
             this.statusIndicatorRetracted.ButtonLabelText = "Retracted";
             this.statusIndicatorRetracted.ColorBackground = false;
             this.statusIndicatorRetracted.ColorSelected = ZalraRex.StatusIndicator.Colors.Green;
@@ -225,9 +225,9 @@ namespace ZalraRex
             // 
             // statusIndicatorExtendedOne
             // 
-            this.statusIndicatorExtendedOne.Address = ((uint)(0u));
+            this.statusIndicatorExtendedOne.Address = 0;
             this.statusIndicatorExtendedOne.AddressLabelText = "";
-            this.statusIndicatorExtendedOne.AddressWidth = ((uint)(0u));
+            this.statusIndicatorExtendedOne.AddressWidth = 0;
             this.statusIndicatorExtendedOne.ButtonLabelText = "Extended 1";
             this.statusIndicatorExtendedOne.ColorBackground = false;
             this.statusIndicatorExtendedOne.ColorSelected = ZalraRex.StatusIndicator.Colors.Green;
@@ -242,9 +242,9 @@ namespace ZalraRex
             // 
             // statusIndicatorExtendedTwo
             // 
-            this.statusIndicatorExtendedTwo.Address = ((uint)(0u));
+            this.statusIndicatorExtendedTwo.Address = 0;
             this.statusIndicatorExtendedTwo.AddressLabelText = "";
-            this.statusIndicatorExtendedTwo.AddressWidth = ((uint)(0u));
+            this.statusIndicatorExtendedTwo.AddressWidth = 0;
             this.statusIndicatorExtendedTwo.ButtonLabelText = "Extended 2";
             this.statusIndicatorExtendedTwo.ColorBackground = false;
             this.statusIndicatorExtendedTwo.ColorSelected = ZalraRex.StatusIndicator.Colors.Green;

@@ -6,7 +6,6 @@ namespace ZalraRex
     public delegate void ReadAnalogBack(int address, double CurrentVoltage, string name);
     public delegate void UpdateIOPoint(int Address, bool State);
     public delegate void UpdateIOPointState();
-    public delegate void UpdateAnalogVoltage(IOPoint ioPoint);
 
     /// <summary>
     /// Base class for hardware logic-based input/output point.

@@ -288,8 +288,6 @@ namespace ZalraRex
             }
         }
 
-        public delegate void UpdateTagStatusEventDelegate(List<Tag> e);
-
         /// <summary>
         /// Copies the changed value onto the first tag with that name and then pushes the whole tag
         /// list out.

@@ -3,8 +3,6 @@ using System.Diagnostics;
 
 namespace ZalraRex
 {
-    public delegate void SignalFlagEventDelegate();
-    public delegate void SignalFlagEventWithMessageDelegate(string Message);
     
     /// <summary>
     /// Status class provides a mechanism to read or wait for a particular status flag to be set.

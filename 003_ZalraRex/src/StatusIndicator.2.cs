@@ -606,7 +606,14 @@ namespace ZalraRex
             Red,
             Yellow,
             Blue,
-            None
+            None,
+            Orange,
+            Gray,
+            /// <summary>Names read by the program's status updaters.</summary>
+            RED = Red,
+            GREEN = Green,
+            /// <summary>Asks a display to go back to its own colour.</summary>
+            Original
         }
 
         public Int32 Address
@@ -734,6 +741,20 @@ namespace ZalraRex
                         if (_colorBackground)
                         {
                             LabelIndicator.BackColor = System.Drawing.Color.LightSkyBlue;
+                        }
+                        break;
+                    case Colors.Orange:
+                        LabelIndicator.BackgroundImage = _bigColors ? Properties.Resources.bullet_ball_glass_orange48 : Properties.Resources.bullet_ball_glass_orange;
+                        if (_colorBackground)
+                        {
+                            LabelIndicator.BackColor = System.Drawing.Color.Orange;
+                        }
+                        break;
+                    case Colors.Gray:
+                        LabelIndicator.BackgroundImage = _bigColors ? Properties.Resources.bullet_ball_glass_gray48 : Properties.Resources.bullet_ball_glass_gray;
+                        if (_colorBackground)
+                        {
+                            LabelIndicator.BackColor = System.Drawing.Color.Gray;
                         }
                         break;
                     case Colors.None:

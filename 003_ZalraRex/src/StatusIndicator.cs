@@ -3,13 +3,6 @@ using System.Linq;
 
 namespace ZalraRex
 {
-    public delegate void StatusIndicatorUpdate(StatusIndicatorUpdateArgs args);
-
-    public interface IStatusUpdater
-    {
-        event StatusIndicatorUpdate StatusIndicatorUpdateEvent;
-        StatusIndicatorUpdateArgs UpdateInfo { get; }
-    }
 
    
 

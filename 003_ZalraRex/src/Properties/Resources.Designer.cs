@@ -150,6 +150,46 @@ namespace ZalraRex.Properties {
         /// <summary>
         ///   Looks up a localized resource of type System.Drawing.Bitmap.
         /// </summary>
+        internal static System.Drawing.Bitmap bullet_ball_glass_gray {
+            get {
+                object obj = ResourceManager.GetObject("bullet_ball_glass_gray", resourceCulture);
+                return ((System.Drawing.Bitmap)(obj));
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized resource of type System.Drawing.Bitmap.
+        /// </summary>
+        internal static System.Drawing.Bitmap bullet_ball_glass_gray48 {
+            get {
+                object obj = ResourceManager.GetObject("bullet_ball_glass_gray48", resourceCulture);
+                return ((System.Drawing.Bitmap)(obj));
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized resource of type System.Drawing.Bitmap.
+        /// </summary>
+        internal static System.Drawing.Bitmap bullet_ball_glass_orange {
+            get {
+                object obj = ResourceManager.GetObject("bullet_ball_glass_orange", resourceCulture);
+                return ((System.Drawing.Bitmap)(obj));
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized resource of type System.Drawing.Bitmap.
+        /// </summary>
+        internal static System.Drawing.Bitmap bullet_ball_glass_orange48 {
+            get {
+                object obj = ResourceManager.GetObject("bullet_ball_glass_orange48", resourceCulture);
+                return ((System.Drawing.Bitmap)(obj));
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized resource of type System.Drawing.Bitmap.
+        /// </summary>
         internal static System.Drawing.Bitmap bullet_ball_glass_green {
             get {
                 object obj = ResourceManager.GetObject("bullet_ball_glass_green", resourceCulture);
