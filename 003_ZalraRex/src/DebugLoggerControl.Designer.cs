@@ -109,6 +109,7 @@ namespace ZalraRex
             this.rbVerbose.TabIndex = 11;
             this.rbVerbose.Text = "Verbose";
             this.rbVerbose.UseSelectable = true;
+            this.rbVerbose.CheckedChanged += new System.EventHandler(this.Logging_CheckedChanged);
             // 
             // rbError
             // 
@@ -121,6 +122,7 @@ namespace ZalraRex
             this.rbError.TabStop = true;
             this.rbError.Text = "Error";
             this.rbError.UseSelectable = true;
+            this.rbError.CheckedChanged += new System.EventHandler(this.Logging_CheckedChanged);
             // 
             // rbWarning
             // 
@@ -131,6 +133,7 @@ namespace ZalraRex
             this.rbWarning.TabIndex = 9;
             this.rbWarning.Text = "Warning";
             this.rbWarning.UseSelectable = true;
+            this.rbWarning.CheckedChanged += new System.EventHandler(this.Logging_CheckedChanged);
             // 
             // rbInfo
             // 
@@ -141,6 +144,7 @@ namespace ZalraRex
             this.rbInfo.TabIndex = 8;
             this.rbInfo.Text = "Info";
             this.rbInfo.UseSelectable = true;
+            this.rbInfo.CheckedChanged += new System.EventHandler(this.Logging_CheckedChanged);
             // 
             // rbOff
             // 
@@ -151,6 +155,7 @@ namespace ZalraRex
             this.rbOff.TabIndex = 7;
             this.rbOff.Text = "Off";
             this.rbOff.UseSelectable = true;
+            this.rbOff.CheckedChanged += new System.EventHandler(this.Logging_CheckedChanged);
             // 
             // lblName
             // 

@@ -92,6 +92,7 @@ namespace ZalraRex
             this.lblPassword.WaterMarkColor = System.Drawing.Color.FromArgb(109, 109, 109);
             this.lblPassword.WaterMarkFont = new System.Drawing.Font("Segoe UI", 12F, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Pixel);
             this.lblPassword.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.passField_KeyPress);
+            this.lblPassword.TextChanged += new System.EventHandler(this.passField_TextChanged);
             // lblConfirmPassword
             this.lblConfirmPassword.CustomButton.Image = null;
             this.lblConfirmPassword.CustomButton.Location = new System.Drawing.Point(472, 2);
@@ -132,7 +133,7 @@ namespace ZalraRex
             this.btnCancel.UseSelectable = true;
             // btnOk
             this.btnOk.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right)));
-            this.btnOk.DialogResult = System.Windows.Forms.DialogResult.OK;
+            this.btnOk.Click += new System.EventHandler(this.okBtn_Click);
             this.btnOk.DisplayFocus = true;
             this.btnOk.FontSize = MetroFramework.MetroButtonSize.Tall;
             this.btnOk.Location = new System.Drawing.Point(373, 211);

@@ -205,6 +205,7 @@ namespace ZalraRex
             this.txtDeviceTerminal.SelectionStart = 0;
             this.txtDeviceTerminal.ShortcutsEnabled = true;
             this.txtDeviceTerminal.Size = new System.Drawing.Size(413, 97);
+            this.txtDeviceTerminal.KeyDown += new System.Windows.Forms.KeyEventHandler(this.txtTerminal_KeyDown);
             this.txtDeviceTerminal.TabIndex = 32;
             this.txtDeviceTerminal.UseSelectable = true;
             this.txtDeviceTerminal.WaterMarkColor = System.Drawing.Color.FromArgb(((int)(((byte)(109)))), ((int)(((byte)(109)))), ((int)(((byte)(109)))));

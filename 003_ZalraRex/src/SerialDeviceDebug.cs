@@ -18,6 +18,7 @@ namespace ZalraRex
         public void Init(IDeviceConnectionDebug SerialDevice)
         {
             _deviceConnection = SerialDevice;
+            _deviceConnection.ResponseEvent += _deviceConnection_ResponseEvent;
             lblComPort.Text = SerialDevice.Connection.ConnectionName;
             debugLoggerControlSerialDevice.SetupTraceListener(SerialDevice.Connection.Name, TraceLevel.Error);
             lblTerminalName.Text = SerialDevice.Name + " " + lblTerminalName.Text;

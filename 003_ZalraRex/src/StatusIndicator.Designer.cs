@@ -53,6 +53,7 @@ namespace ZalraRex
             this.checkBoxIndicator.Text = "Name";
             this.checkBoxIndicator.TextAlign = System.Drawing.ContentAlignment.MiddleRight;
             this.checkBoxIndicator.UseSelectable = true;
+            this.checkBoxIndicator.MouseUp += new System.Windows.Forms.MouseEventHandler(this.checkBoxIndicator_MouseUp);
             // 
             // lblIndicator
             // 
@@ -69,6 +70,7 @@ namespace ZalraRex
             this.lblIndicator.Text = "Name";
             this.lblIndicator.TextAlign = System.Drawing.ContentAlignment.MiddleCenter;
             this.lblIndicator.Visible = false;
+            this.lblIndicator.MouseClick += new System.Windows.Forms.MouseEventHandler(this.labelIndicator_MouseClick);
             // 
             // lblAddress
             // 
@@ -81,6 +83,7 @@ namespace ZalraRex
             this.lblAddress.Text = "Address";
             this.lblAddress.TextAlign = System.Drawing.ContentAlignment.MiddleCenter;
             this.lblAddress.WrapToLine = true;
+            this.lblAddress.MouseClick += new System.Windows.Forms.MouseEventHandler(this.lblAddress_MouseClick);
             // 
             // panel
             // 

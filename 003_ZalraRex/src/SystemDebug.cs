@@ -233,13 +233,13 @@ namespace ZalraRex
             if (e.NewValue == CheckState.Checked)
             {
                 // add debug settings
-                debugLoggerControlSystem.AddExtraDevices(chkLstBoxDebugItems.Items[e.Index].ToString());
+                debugLoggerControlSystem.AddExtraDevices(chkLstBoxDebugItems.Items[e.Index].Text);
                 
             }
             else
             {
                 // remove extra debug settings
-                debugLoggerControlSystem.RemoveDevice(chkLstBoxDebugItems.Items[e.Index].ToString());
+                debugLoggerControlSystem.RemoveDevice(chkLstBoxDebugItems.Items[e.Index].Text);
             }
         }
 
@@ -419,6 +419,8 @@ namespace ZalraRex
             this.chkLstBoxDebugItems.UseCompatibleStateImageBehavior = false;
             this.chkLstBoxDebugItems.UseSelectable = true;
             this.chkLstBoxDebugItems.View = System.Windows.Forms.View.List;
+            this.chkLstBoxDebugItems.ContextMenuStrip = this.contextMenuSystemDebug;
+            this.chkLstBoxDebugItems.ItemCheck += new System.Windows.Forms.ItemCheckEventHandler(this.chkLstBoxDebugItems_ItemCheck);
             // 
             // label1
             // 

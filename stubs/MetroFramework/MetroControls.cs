@@ -103,6 +103,10 @@ namespace MetroFramework.Controls
     public class MetroListView : ListView, IMetroControl
     {
         MetroThemeStyle _theme; MetroColorStyle _style;
+        // The Metro list view draws its own items when OwnerDraw is set: here the default drawing.
+        protected override void OnDrawItem(DrawListViewItemEventArgs e) { e.DrawDefault = true; base.OnDrawItem(e); }
+        protected override void OnDrawSubItem(DrawListViewSubItemEventArgs e) { e.DrawDefault = true; base.OnDrawSubItem(e); }
+        protected override void OnDrawColumnHeader(DrawListViewColumnHeaderEventArgs e) { e.DrawDefault = true; base.OnDrawColumnHeader(e); }
         public MetroThemeStyle Theme { get => _theme; set { _theme = value; Invalidate(); } }
         public MetroColorStyle Style { get => _style; set { _style = value; Invalidate(); } }
         public override Color BackColor { get => MetroPaint.BackColor(_theme); set => base.BackColor = value; }
