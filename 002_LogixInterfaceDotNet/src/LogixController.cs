@@ -85,7 +85,7 @@ namespace LogixInterfaceDotNet
         [DllImport("LogixInterface_x86", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
         private static extern int LI_ReadUSIntArray_x86(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]byte[] valuesOut);
         [DllImport("LogixInterface_x86", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
-        private static extern int LI_ReadBoolArray_x86(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]bool[] valuesOut);
+        private static extern int LI_ReadBoolArray_x86(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray), Out] bool[] valuesOut);
         [DllImport("LogixInterface_x86", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
         private static extern int LI_ReadRealArray_x86(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]float[] valuesOut);
         [DllImport("LogixInterface_x86", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
@@ -204,7 +204,7 @@ namespace LogixInterfaceDotNet
         [DllImport("LogixInterface_x64", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
         private static extern int LI_ReadUSIntArray_x64(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]byte[] valuesOut);
         [DllImport("LogixInterface_x64", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
-        private static extern int LI_ReadBoolArray_x64(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]bool[] valuesOut);
+        private static extern int LI_ReadBoolArray_x64(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray), Out] bool[] valuesOut);
         [DllImport("LogixInterface_x64", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
         private static extern int LI_ReadRealArray_x64(IntPtr PtrCLogixController, [MarshalAs(UnmanagedType.LPStr)] string tagName, ulong arraySize, [MarshalAs(UnmanagedType.LPArray)]float[] valuesOut);
         [DllImport("LogixInterface_x64", CharSet = CharSet.Ansi, CallingConvention = CallingConvention.Cdecl)]
