@@ -264,7 +264,7 @@ Imports System.Xml.Serialization
     Public Shared Function TagTypeToString(TagType As RenroVo.Zalrero.TagStructure.Zalrero128.TagType)
         Select Case TagType
             Case Zalrero128.TagType.Pontoon : Return "Pontoon"
-            Case Zalrero128.TagType.Alum : Return "Aluminum"
+            Case Zalrero128.TagType.Aluminum : Return "Aluminum"
             Case Zalrero128.TagType.Fiberglass : Return "Fiberglass"
             Case Zalrero128.TagType.Trailer : Return "Trailer"
             Case Else : Return "?"
