@@ -356,6 +356,8 @@ namespace ZalraRex
 
 				var connection = new SocketServerConnection(address.ToString(), LineEnding.ToString());
 				connection.Init(address.ToString(), port);
+				// Replies already end with LineEnding, as on the serial link.
+				connection.DoAppendEOT = false;
 				SetByteStreamConnection(connection);
 			}
 			catch (Exception ex)
@@ -446,41 +448,91 @@ namespace ZalraRex
         }
 
         /// <summary>
-        /// Checks only that exactly GET_REQUEST_ARGUMENT_COUNT values follow the command; when the
-        /// count matches, nothing is sent back.
+        /// The request counts include the command, which the handlers no longer receive. Answers
+        /// the point in the IO_LIST form, e.g. "{Type=Input,Address=3,Label=X,State=On,IsForced=False}".
         /// </summary>
         private void HandleGetRequest(String[] arguments)
         {
-            if (arguments.Length != GET_REQUEST_ARGUMENT_COUNT)
+            if (arguments.Length != GET_REQUEST_ARGUMENT_COUNT - 1)
             {
                 SendErrorResponse(GET_IO_COMMAND, ErrorResponse.WrongNumberOfArguments);
+                return;
             }
 
-
+            var ioPoint = FindIOPoint(GET_IO_COMMAND, arguments);
+            if (ioPoint != null)
+            {
+                SendBackgroundData(GetIOPointTransmissionString(ioPoint));
+            }
         }
 
         /// <summary>
-        /// Checks only that exactly SET_REQUEST_ARGUMENT_COUNT values follow the command; when the
-        /// count matches, nothing is sent back.
+        /// Sets an output and answers it as GET_IO does; its State follows once the controller
+        /// reports the write back. An input answers an error.
         /// </summary>
         private void HandleSetRequest(String[] arguments)
         {
-            if (arguments.Length != SET_REQUEST_ARGUMENT_COUNT)
+            if (arguments.Length != SET_REQUEST_ARGUMENT_COUNT - 1)
             {
                 SendErrorResponse(SET_IO_COMMAND, ErrorResponse.WrongNumberOfArguments);
+                return;
+            }
+
+            var ioPoint = FindIOPoint(SET_IO_COMMAND, arguments);
+            if (ioPoint is InputPoint)
+            {
+                SendErrorResponse(SET_IO_COMMAND, ErrorResponse.OutputNotFound, arguments);
+            }
+            else if (ioPoint != null)
+            {
+                ((OutputPoint)ioPoint).State = IsOn(arguments[2]);
+                SendBackgroundData(GetIOPointTransmissionString(ioPoint));
             }
         }
 
         /// <summary>
-        /// Checks only that exactly FORCE_REQUEST_ARGUMENT_COUNT values follow the command; when
-        /// the count matches, nothing is sent back.
+        /// Forces an input or output to the state and answers it as GET_IO does.
         /// </summary>
         private void HandleForceRequest(String[] arguments)
         {
-            if (arguments.Length != FORCE_REQUEST_ARGUMENT_COUNT)
+            if (arguments.Length != FORCE_REQUEST_ARGUMENT_COUNT - 1)
             {
                 SendErrorResponse(FORCE_IO_COMMAND, ErrorResponse.WrongNumberOfArguments);
+                return;
             }
+
+            var ioPoint = FindIOPoint(FORCE_IO_COMMAND, arguments);
+            if (ioPoint != null)
+            {
+                ioPoint.ForceState(IsOn(arguments[2]));
+                SendBackgroundData(GetIOPointTransmissionString(ioPoint));
+            }
+        }
+
+        /// <summary>
+        /// Finds the point by "[ADDRESS], [TYPE(Input|Output)]" in this server's lists, or answers
+        /// an error and returns null.
+        /// </summary>
+        private IOPoint FindIOPoint(String originalRequest, String[] arguments)
+        {
+            int address;
+            bool isOutput = arguments[1].Trim().Equals("Output", StringComparison.OrdinalIgnoreCase);
+            bool isInput = arguments[1].Trim().Equals("Input", StringComparison.OrdinalIgnoreCase);
+            IOPoint ioPoint = null;
+            if (int.TryParse(arguments[0].Trim(), out address))
+            {
+                ioPoint = isOutput ? (IOPoint)_outputPoints.Find(p => p.Address == address) : isInput ? _inputPoints.Find(p => p.Address == address) : null;
+            }
+            if (ioPoint == null)
+            {
+                SendErrorResponse(originalRequest, isOutput ? ErrorResponse.OutputNotFound : ErrorResponse.InputNotFound, arguments);
+            }
+            return ioPoint;
+        }
+
+        private static bool IsOn(String state)
+        {
+            return state.Trim().Equals("On", StringComparison.OrdinalIgnoreCase);
         }
 		#endregion
 		#region Sending Data

@@ -35,6 +35,52 @@ namespace ZalraRex
         }
 
         /// <summary>
+        /// Connects the RSLinx OPC server and adds a subscribed group with an item "[topic]name" per
+        /// tag, whose client handle is the tag's Handle; then starts the write timer.
+        /// </summary>
+        public override void Connect()
+        {
+            try
+            {
+                _rsLinxOPCServer = new OPCServer();
+                _rsLinxOPCServer.Connect("RSLinx OPC Server", "");
+                _LinxOPCGroup = _rsLinxOPCServer.OPCGroups.Add(Name);
+                _LinxOPCGroup.IsSubscribed = true;
+                foreach (Tag item in _tagList)
+                {
+                    new TraceEntry(string.Format("Adding Tag: {0} int val: {1}", item.Name, item.Handle), TraceLevel.Verbose, Name);
+                    _LinxOPCGroup.OPCItems.AddItem(string.Format("[{0}]{1}", _topicName, item.Name), item.Handle);
+                }
+                _LinxOPCGroup.DataChange += _LinxOPCGroup_DataChange;
+
+                _tmrTagWrite.Elapsed += _tmrTagWrite_Elapsed;
+                _tmrTagWrite.Start();
+            }
+            catch (Exception ex)
+            {
+                new TraceEntry(string.Format("Error Initializing OPC Server: {0}", ex.Message), TraceLevel.Error, Name);
+                RaiseExceptionEvent(ex.HResult, ex.Message, ex);
+            }
+        }
+
+        public override void Disconnect()
+        {
+            try
+            {
+                _tmrTagWrite.Stop();
+                _tmrTagWrite.Elapsed -= _tmrTagWrite_Elapsed;
+                _LinxOPCGroup.DataChange -= _LinxOPCGroup_DataChange;
+                _rsLinxOPCServer.OPCGroups.RemoveAll();
+                _rsLinxOPCServer.Disconnect();
+            }
+            catch (Exception ex)
+            {
+                new TraceEntry(string.Format("Error Disconnecting OPC Server: {0}", ex.Message), TraceLevel.Error, Name);
+                RaiseExceptionEvent(ex.HResult, ex.Message, ex);
+            }
+        }
+
+        /// <summary>
         /// Returns null on any failure, including an unset group, so callers must tell null from a
         /// real value.
         /// </summary>
