@@ -42,8 +42,9 @@ namespace ZalraRex.Tests
         {
             var input = new InputPoint(true, 1, "In1", "Part present", 0);
             var output = new OutputPoint(2, "Out1", "Clamp", false);
-            var written = new BlockingCollection<string>();
-            output.WriteBack += (address, state, name) => written.Add(address + "=" + state);
+            // The constructor's own write of Off may come late; only the write of On counts.
+            var written = new BlockingCollection<int>();
+            output.WriteBack += (address, state, name) => { if (state) written.Add(address); };
             int port = FreePort();
             var server = new IODebugServer(IPAddress.Loopback, port, new[] { input }, new[] { output });
             server.Begin();
@@ -57,8 +58,8 @@ namespace ZalraRex.Tests
                     Assert.Equal("{Type=Input,Address=1,Label=Part present,State=On,IsForced=False}", Ask(stream, "GET_IO,1,Input"));
 
                     Assert.Equal("{Type=Output,Address=2,Label=Clamp,State=Off,IsForced=False}", Ask(stream, "SET_IO,2,Output,On"));
-                    Assert.True(written.TryTake(out string write, TimeoutMS));
-                    Assert.Equal("2=True", write);
+                    Assert.True(written.TryTake(out int address, TimeoutMS));
+                    Assert.Equal(2, address);
 
                     Assert.Equal("{Type=Input,Address=1,Label=Part present,State=Off,IsForced=True}", Ask(stream, "FORCE_IO,1,Input,Off"));
                     Assert.Equal("Error,GET_IO,", Ask(stream, "GET_IO,1"));
