@@ -321,7 +321,7 @@ namespace AlbeRia
                         {
                             // Virtual tags are left out, so only real tags with a repeated AssetId
                             // block the load.
-                            if (args.AssetList.Where(item => item.TagType != TagType.Virtual).GroupBy(item => item.AssetId)
+                            if (args.AssetList.Where(item => item.TagType != TagType.Unknown).GroupBy(item => item.AssetId)
                                 .Any(group => group.Count() > 1))
                             {
                                 _parentForm.lblSelectedLoad.Text = "Load : None";
