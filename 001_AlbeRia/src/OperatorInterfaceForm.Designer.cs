@@ -286,7 +286,7 @@ namespace AlbeRia
             // 
             // columnBoatsMarkerVisible
             // 
-            this.columnBoatsMarkerVisible.FlatStyle = System.Windows.Forms.FlatStyle.Popup;
+            this.columnBoatsMarkerVisible.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
             this.columnBoatsMarkerVisible.HeaderText = "Marker";
             this.columnBoatsMarkerVisible.MinimumWidth = 6;
             this.columnBoatsMarkerVisible.Name = "columnBoatsMarkerVisible";

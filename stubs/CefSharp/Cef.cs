@@ -3,6 +3,7 @@
 // address it was told to load and the scripts it was handed.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace CefSharp
@@ -80,15 +81,21 @@ namespace CefSharp.WinForms
             ConsoleMessage?.Invoke(this, new ConsoleMessageEventArgs(script, Address, 0));
         }
 
+        /// <summary>Shows the address, then the lines it was handed, newest first.</summary>
         private void Show(string line)
         {
             lock (_lines)
             {
-                _lines.Add(line);
-                if (_lines.Count > MaxLines) _lines.RemoveAt(0);
+                _lines.Insert(0, line);
+                if (_lines.Count > MaxLines) _lines.RemoveAt(MaxLines);
             }
-            if (!IsHandleCreated) { _text.Lines = _lines.ToArray(); return; }
-            BeginInvoke(new MethodInvoker(() => { lock (_lines) _text.Lines = _lines.ToArray(); }));
+            if (!IsHandleCreated) { _text.Lines = Text(); return; }
+            BeginInvoke(new MethodInvoker(() => _text.Lines = Text()));
+        }
+
+        private string[] Text()
+        {
+            lock (_lines) return new[] { "Address: " + Address }.Concat(_lines).ToArray();
         }
     }
 }
