@@ -89,11 +89,11 @@ namespace CefSharp.WinForms
                 _lines.Insert(0, line);
                 if (_lines.Count > MaxLines) _lines.RemoveAt(MaxLines);
             }
-            if (!IsHandleCreated) { _text.Lines = Text(); return; }
-            BeginInvoke(new MethodInvoker(() => _text.Lines = Text()));
+            if (!IsHandleCreated) { _text.Lines = ShownLines(); return; }
+            BeginInvoke(new MethodInvoker(() => _text.Lines = ShownLines()));
         }
 
-        private string[] Text()
+        private string[] ShownLines()
         {
             lock (_lines) return new[] { "Address: " + Address }.Concat(_lines).ToArray();
         }
