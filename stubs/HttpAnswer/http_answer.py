@@ -1,7 +1,8 @@
 #!/usr/bin/env python3
 # Stand-in for two web servers of the code: the external-address service (ExternalIPAddressServer: "/"
 # answers the caller's own address) and the load-drawing file server (PDFPrefix:
-# "/GetFile.ashx?file=NAME" answers the file NAME from the folder given, default files/ beside this script).
+# "/GetFile.ashx?file=NAME" answers the file NAME from the folder given, default files/ beside this script,
+# which holds placeholder drawings for the loads of the Core stand-in's data).
 # Usage: http_answer.py [--host 127.0.0.1] [--port 80] [--files DIR]
 import argparse
 import os
