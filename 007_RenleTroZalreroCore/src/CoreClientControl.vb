@@ -127,6 +127,7 @@ Public Class CoreClientControl
     End Sub
     Public Sub New(EndPointName As String, SerialNumber As String)
         Init(EndPointName, SerialNumber)
+        mRemoteUri = Nothing
         AppLogger.LogMsg(LogLevel.DEBUG, "CoreClientControl.New(EndPointName As String, SerialNumber As String)  mEPName", mEPName.ToString)
         mCoreClient = New CoreClient(mInstance, mEPName)
     End Sub
@@ -813,13 +814,13 @@ Public Class CoreClientControl
                 Else
                     ' Restart and failed calls signal this event. The old channel is closed first,
                     ' and the event is reset before the client is rebuilt. The new client takes
-                    ' only mEPName, and the stopwatch restarts so the next attempt waits for
+                    ' mEPName and the remote URI, if one was given, and the stopwatch restarts so the next attempt waits for
                     ' ConnectRetryTime_ms.
                     If mCoreChangedEvent.WaitOne(0, False) Then
                         CloseComm()
                         mCoreChangedEvent.Reset()
                         RaiseEvent ConnectionStatusChanged(Me, False)
-                        mCoreClient = New CoreClient(mInstance, mEPName)
+                        mCoreClient = If(String.IsNullOrWhiteSpace(mRemoteUri), New CoreClient(mInstance, mEPName), New CoreClient(mInstance, mEPName, mRemoteUri))
                         ConnectStopWatch = Stopwatch.StartNew
                     End If
                     If Not IsConnected Then
@@ -1066,8 +1067,9 @@ Public Class CoreClientControl
             mCoreClient.Abort()
         Finally
             ' mCoreClient is always Nothing afterwards and the token is cleared, so IsConnected is
-            ' False. In this class, only ThreadMain creates a new client.
+            ' False. In this class, only ThreadMain creates a new client, told to by the event.
             mCoreClient = Nothing
+            mCoreChangedEvent.Set()
         End Try
         mAuthToken = Nothing
     End Sub

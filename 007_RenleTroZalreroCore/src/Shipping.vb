@@ -3,7 +3,7 @@ Imports System.Runtime.Serialization
 ''' <summary>
 ''' Container for the load header, load line and response message types.
 ''' </summary>
-Public Class Shipping
+Namespace Shipping
     ''' <summary>
     ''' Header for one shipping load.
     ''' </summary>
@@ -288,7 +288,7 @@ Public Class Shipping
             ShipDtlList = ShpDtlLst
         End Sub
     End Class
-End Class
+End Namespace
 
 ''' <summary>
 ''' Flat row that merges header and line fields. It is not a data contract. Ord_Line and

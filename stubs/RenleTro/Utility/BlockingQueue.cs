@@ -1,0 +1,56 @@
+// Stand-in for the maker's RenleTro.Utility library (not served by any registry): a bounded
+// first-in first-out queue shared between threads.
+using System.Collections.Generic;
+using System.Threading;
+
+namespace RenleTro.Utility
+{
+    public class BlockingQueue<T>
+    {
+        private readonly Queue<T> _queue = new Queue<T>();
+        private readonly int _capacity;
+        private readonly ManualResetEvent _waitDequeue = new ManualResetEvent(false);
+
+        public BlockingQueue(int capacity) { _capacity = capacity; }
+
+        /// <summary>Signalled while the queue holds an item to dequeue.</summary>
+        public WaitHandle WaitDequeue => _waitDequeue;
+
+        public int Count { get { lock (_queue) return _queue.Count; } }
+
+        public bool IsEmpty => Count == 0;
+
+        public bool IsFull => Count >= _capacity;
+
+        /// <summary>Adds an item, waiting while the queue is full.</summary>
+        public void Enqueue(T item)
+        {
+            lock (_queue)
+            {
+                while (_queue.Count >= _capacity) Monitor.Wait(_queue);
+                _queue.Enqueue(item);
+                _waitDequeue.Set();
+                Monitor.PulseAll(_queue);
+            }
+        }
+
+        /// <summary>Removes the oldest item, waiting while the queue is empty.</summary>
+        public T Dequeue()
+        {
+            lock (_queue)
+            {
+                while (_queue.Count == 0) Monitor.Wait(_queue);
+                T item = _queue.Dequeue();
+                if (_queue.Count == 0) _waitDequeue.Reset();
+                Monitor.PulseAll(_queue);
+                return item;
+            }
+        }
+
+        /// <summary>The oldest item, left in the queue; throws when the queue is empty.</summary>
+        public T Peek()
+        {
+            lock (_queue) return _queue.Peek();
+        }
+    }
+}
