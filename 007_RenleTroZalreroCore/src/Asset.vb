@@ -20,7 +20,7 @@ Public Class Asset
     <DataMember(Order:=3)>
     Public TagSerialNumber As Long
     <DataMember(Order:=4)>
-    Public TagType As Zalrero128.TagType
+    Public TagType As Zalrero128.TagType = Zalrero128.TagType.Unknown
     <DataMember(Order:=5)>
     Public Description As String
     <DataMember(Order:=6)>
