@@ -84,8 +84,8 @@ Public Class CoreClientControlTests
                 Assert.Equal("In Process", svc.Data.Lines.Single(Function(d) d.RowPointer = "RP-101").AssetShipStatus)
             End SyncLock
 
-            Assert.True(ctl.LogObservation(NewObservation("3000E2801160600002071A2B3C4D")))
-            Assert.True(WaitFor(Function() Observed(svc, "3000E2801160600002071A2B3C4D")))
+            Assert.True(ctl.LogObservation(NewObservation("3000.E280.1160.6000.0207.1A2B.3C4D")))
+            Assert.True(WaitFor(Function() Observed(svc, "3000.E280.1160.6000.0207.1A2B.3C4D")))
         Finally
             RemoveHandler CoreCallbackHandler.LoadStatusChangedEvent, handler
             ctl.ShutdownWithWait(10000)
@@ -144,12 +144,12 @@ Public Class CoreClientControlTests
         Dim host As ServiceHost = Nothing
         Try
             ctl.Start()
-            Assert.True(ctl.LogObservation(NewObservation("3000E2801160600002071A2B3C4E")))
+            Assert.True(ctl.LogObservation(NewObservation("3000.E280.1160.6000.0207.1A2B.3C4E")))
             Assert.True(WaitFor(Function() Directory.GetFiles(store).Length = 1))
 
             Dim svc As New CoreService(CoreData.Load(DataFile))
             host = svc.Open(uri)
-            Assert.True(WaitFor(Function() Observed(svc, "3000E2801160600002071A2B3C4E"), 40000))
+            Assert.True(WaitFor(Function() Observed(svc, "3000.E280.1160.6000.0207.1A2B.3C4E"), 40000))
             Assert.True(WaitFor(Function() Directory.GetFiles(store).Length = 0))
         Finally
             ctl.ShutdownWithWait(10000)
