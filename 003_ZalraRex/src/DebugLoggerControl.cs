@@ -263,6 +263,7 @@ namespace ZalraRex
         /// </summary>
         private void copyToolStripMenuItem_Click(object sender, EventArgs e)
         {
+            txtStatusLog.Copy();
         }
 
         /// <summary>
@@ -270,6 +271,7 @@ namespace ZalraRex
         /// </summary>
         private void cutToolStripMenuItem_Click(object sender, EventArgs e)
         {
+            txtStatusLog.Cut();
         }
 
         /// <summary>
@@ -277,6 +279,8 @@ namespace ZalraRex
         /// </summary>
         private void setLineCountToolStripMenuItem_Click(object sender, EventArgs e)
         {
+            using (var dialog = new DataEntryDialog("Set Line Count", "Lines kept on screen", _linesOfLogging, int.MaxValue, 1))
+                if (dialog.ShowDialog(this) == DialogResult.OK) _linesOfLogging = (int)dialog.ResultData;
         }
            /// <summary>
         /// SELECT ALL

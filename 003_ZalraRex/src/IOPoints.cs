@@ -66,15 +66,15 @@ namespace ZalraRex
         /// <param name="state"></param>
         public virtual void ForceState(bool state)
         {
-            // The invert is applied here, and UpdateStateFromController below applies it again
-            // while IsForced is still false, so an inverted point ends up in the negated state.
-            // _saveState is overwritten by that call, which leaves it equal to the stored state.
+            // The invert turns the shown state into the controller's, which UpdateStateFromController
+            // below inverts back while IsForced is still false. _saveState keeps the controller's
+            // state, as CancelForce hands it to UpdateStateFromController.
             if (this._invert)
             {
                 state = !state;
             }
 
-            _saveState = _state;
+            _saveState = this._invert ? !_state : _state;
             if (this._state != state)
             {
                 this._state = state;

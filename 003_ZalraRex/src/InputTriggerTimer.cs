@@ -90,8 +90,8 @@ namespace ZalraRex
             if (_timer != null)
             {
                 _timer.Enabled = false;
-                // After Quit, _timer is null, so a later input change or Reset would dereference
-                // null; the input handlers are removed first to limit that.
+                // After Quit, _timer is null; the input handlers are removed below so that no input
+                // change reaches it.
                 _timer = null;
             }
             if (_InputToTriggerOn != null)
@@ -157,7 +157,8 @@ namespace ZalraRex
 
         public void Reset()
         {
-            _timer.Enabled = false;
+            if (_timer != null)
+                _timer.Enabled = false;
             _IsTimeElapsed = false;
         }
     }

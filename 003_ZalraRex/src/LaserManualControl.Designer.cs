@@ -145,6 +145,7 @@ namespace ZalraRex
             this._softwareEnable.Name = "_softwareEnable";
             this._softwareEnable.Size = new System.Drawing.Size(261, 34);
             this._softwareEnable.TabIndex = 2;
+            this._softwareEnable.StatusIndicatorStateChange += new StatusIndicatorUpdate(this._softwareEnable_StatusIndicatorStateChange);
             // 
             // _fireLaser
             // 
@@ -160,6 +161,7 @@ namespace ZalraRex
             this._fireLaser.Name = "_fireLaser";
             this._fireLaser.Size = new System.Drawing.Size(261, 34);
             this._fireLaser.TabIndex = 1;
+            this._fireLaser.StatusIndicatorStateChange += new StatusIndicatorUpdate(this._fireLaser_StatusIndicatorStateChange);
             // 
             // _status
             // 
@@ -208,6 +210,7 @@ namespace ZalraRex
             this._gasOn.Name = "_gasOn";
             this._gasOn.Size = new System.Drawing.Size(261, 34);
             this._gasOn.TabIndex = 3;
+            this._gasOn.StatusIndicatorStateChange += new StatusIndicatorUpdate(this._gasOn_StatusIndicatorStateChange);
             // 
             // _gasPressureSensor
             // 

@@ -86,17 +86,23 @@ namespace ZalraRex
 
         private void _gasOn_StatusIndicatorStateChange(StatusIndicatorUpdateArgs e)
         {
+            _assistGasSolenoid.State = _gasOn.IndicatorButtonPressed;
         }
 
         private void _softwareEnable_StatusIndicatorStateChange(StatusIndicatorUpdateArgs e)
         { 
-
+            _laser.LaserSoftwareEnable = _softwareEnable.IndicatorButtonPressed;
+            _softwareEnable.ButtonLabelText = _laser.LaserSoftwareEnable ? "Enabled" : "Disabled";
+            _softwareEnable.ColorSelected = _laser.LaserSoftwareEnable ? StatusIndicator.Colors.Green : StatusIndicator.Colors.Red;
         }
 
         private void _fireLaser_StatusIndicatorStateChange(StatusIndicatorUpdateArgs e)
         {
             try
             {
+                if (_fireLaser.IndicatorButtonPressed) _laser.TurnOnLaser(); else _laser.TurnOffLaser();
+                _fireLaser.ButtonLabelText = _fireLaser.IndicatorButtonPressed ? "ON" : "OFF";
+                _fireLaser.ColorSelected = _fireLaser.IndicatorButtonPressed ? StatusIndicator.Colors.Yellow : StatusIndicator.Colors.Red;
             }
             catch (Exception ex)
             {

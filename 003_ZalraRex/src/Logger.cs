@@ -131,18 +131,14 @@ namespace ZalraRex
 
             try
             {
-                // The directory name is lower-cased. A failure here is traced only, and the
-                // fallback message names the current directory, which is not used.
-                fullpath = (Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location).ToLower()).ToString();
+                // A failure here is traced only, and the fallback message names the current
+                // directory, which is not used.
+                fullpath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + Path.DirectorySeparatorChar;
             }
             catch (Exception e)
             {
                 new TraceEntry("Error, Log Path not found: " + e.Message +", Setting path to: " + Directory.GetCurrentDirectory(), TraceLevel.Error, typeof(Logger), "General");
             }
-
-            // The computed application folder is always overwritten with this fixed folder, so the
-            // lookup above serves only to trace a failure.
-            fullpath = @"c:\programdata\examplevendor\tracker\";
 
             return fullpath;
         }

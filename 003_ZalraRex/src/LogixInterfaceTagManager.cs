@@ -83,6 +83,7 @@ namespace ZalraRex
         {
             try
             {
+                _plc.OpenDevice();
                 foreach (var item in _tagList)
                 {
                     new TraceEntry(string.Format("Adding Tag: {0} int val: {1}", item.Name, item.Handle), TraceLevel.Verbose, Name);
@@ -103,10 +104,8 @@ namespace ZalraRex
                 foreach (var item in _tagList)
                 {
                     var val = _plc.ReadTag(item.Name, item.CIPType);
-                    // Dictionary.Add throws on a repeated name, so a tag listed twice lands in the
-                    // catch below and the timers never start.
-                    _tagValueTracker.Add(item.Name, val);
-                    _tagMap.Add(item.Name, item);
+                    _tagValueTracker[item.Name] = val;
+                    _tagMap[item.Name] = item;
                     item.Value = val;
                 }
 

@@ -177,14 +177,13 @@ namespace ZalraRex
             private Encoding _encoding;
             public StringWriterWithEncoding(Encoding encode)
             {
-                // The encoding is only stored here and handed back by EncodingProp.
                 this._encoding = encode;
             }
 
             /// <summary>
-            /// Gets the encoding supplied to the constructor.
+            /// Gets the encoding supplied to the constructor, which the XML declaration names.
             /// </summary>
-            public Encoding EncodingProp
+            public override Encoding Encoding
             {
                 get { return this._encoding; }
             }

@@ -27,6 +27,9 @@ namespace ZalraRex
 
         private ContextMenuStrip _contextMenuStrip;
 
+        /// <summary>Raised when the operator presses or releases the indicator button.</summary>
+        public event StatusIndicatorUpdate StatusIndicatorStateChange;
+
         private int _addressWidth;
 
         private const string FORCED_IO_STRING = "(F)";
@@ -408,6 +411,7 @@ namespace ZalraRex
                 {
                     _plcTag.On = !_plcTag.On;
                 }
+                StatusIndicatorStateChange?.Invoke(new StatusIndicatorUpdateArgs(ButtonLabelText, AddressLabelText, ColorSelected));
             }
         }
         #endregion
@@ -516,10 +520,11 @@ namespace ZalraRex
         {
             try
             {
-                // The update is posted only when InvokeRequired is true. A state change raised on
-                // the UI thread is not applied here.
+                // Same marshalling as for the axis handler.
                 if (InvokeRequired)
                     BeginInvoke(new UpdateIOStateDelegate(UpdateIOState), state);
+                else
+                    UpdateIOState(state);
             }
             catch (Exception ex)
             {

@@ -146,13 +146,13 @@ namespace ZalraRex
 
             // get and store the execution directory of this assembly for later use
             string executionPath = System.IO.Path.GetDirectoryName
-                                ( System.Reflection.Assembly.GetExecutingAssembly().Location ).ToLower().ToString ();
+                                ( System.Reflection.Assembly.GetExecutingAssembly().Location );
 
             // open and deserialize the debug file, load the controls,  always error trapping
             try
             {
                 // open, deserialize, and add the new controls
-                this.DeserializeFile(executionPath + "\\" + DefaultDebugFileName);
+                this.DeserializeFile(Path.Combine(executionPath, DefaultDebugFileName));
                 // The listener is set up only after deserializing succeeds, so a missing or bad
                 // file goes straight to the catch.
                 debugLoggerControlSystem.SetupTraceListener("System", TraceLevel.Verbose, true);                   
