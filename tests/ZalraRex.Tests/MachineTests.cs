@@ -1,0 +1,242 @@
+using System;
+using System.Collections.Concurrent;
+using System.Collections.Generic;
+using System.Linq;
+using Xunit;
+using static ZalraRex.Tests.Kit;
+
+namespace ZalraRex.Tests
+{
+    /// <summary>L3 actuator state machines, L4 IO points, L12 counting and timing, L13 machine parts.</summary>
+    public class MachineTests
+    {
+        private static SafetySystem EnabledSafety(InputPoint enable)
+        {
+            var safety = new SafetySystem("Safety", false, null, enable, null);
+            enable.UpdateStateFromController(true);
+            WaitUntil(() => !safety.Cancel);
+            return safety;
+        }
+
+        private static IEventArgs Await(ConcurrentQueue<IEventArgs> events)
+        {
+            WaitUntil(() => events.Count > 0);
+            events.TryDequeue(out var e);
+            return e;
+        }
+
+        [Fact]
+        public void ActuatorMachinesMoveTheirPointsAndComplete()
+        {
+            var safety = EnabledSafety(new InputPoint(0, "Enable", "I:0"));
+            var extended = new InputPoint(1, "Extended", "I:1");
+            var retracted = new InputPoint(true, 2, "Retracted", "I:2", 0);
+            var cylinder = new StateMachineAirCylinder("Clamp", extended, retracted,
+                Wire(new OutputPoint(1, "Extend"), (extended, true), (retracted, false)), 2000, 10, safety);
+            var done = new ConcurrentQueue<IEventArgs>();
+            cylinder.StateMachineCompleteEvent += done.Enqueue;
+
+            cylinder.ExtendCylinder();
+            Assert.False(Await(done).IsError);
+            Assert.True(extended.On && retracted.Off && cylinder.ExtendOutput.On);
+            cylinder.RetractCylinder();
+            Assert.False(Await(done).IsError);
+            Assert.True(retracted.On && cylinder.ExtendOutput.Off);
+
+            var timer = new StateMachineTimer("Dwell", safety) { TimerIntervalTimeMS = 50, NextTask = StateMachineTimer.Tasks.WaitOnTimer };
+            timer.StateMachineCompleteEvent += done.Enqueue;
+            timer.Go();
+            Assert.Equal("Dwell Completed", Await(done).Description);
+
+            var tag = new Tag(1, "Ready", 0);
+            var waiter = new StateMachineTagManager(new LogixInterfaceTagManager()) { CurrentTag = tag, ReadValue = 1, NextTask = StateMachineTagManager.Tasks.Read };
+            waiter.StateMachineCompleteEvent += done.Enqueue;
+            waiter.Go();
+            System.Threading.Thread.Sleep(100);
+            Assert.True(waiter.IsBusy);
+            tag.Value = 1;
+            Assert.False(Await(done).IsError);
+
+            var closed = new InputPoint(true, 3, "Closed", "I:3", 0);
+            var locked = new InputPoint(4, "Locked", "I:4");
+            var door = new StateMachineLockingDoor("Door", closed, locked, Wire(new OutputPoint(2, "Lock"), (locked, true)), 2000, safety);
+            door.StateMachineCompleteEvent += done.Enqueue;
+            door.LockDoor();
+            Assert.False(Await(done).IsError);
+            Assert.True(locked.On);
+        }
+
+        [Fact]
+        public void ActuatorTimesOutAndSafetyDropCancels()
+        {
+            var enable = new InputPoint(0, "Enable", "I:0");
+            var safety = EnabledSafety(enable);
+            var extended = new InputPoint(1, "Extended", "I:1");
+            var cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(new OutputPoint(1, "Extend")), 200, 0, safety);
+            var done = new ConcurrentQueue<IEventArgs>();
+            cylinder.StateMachineCompleteEvent += done.Enqueue;
+
+            cylinder.ExtendCylinder();
+            var timeout = Await(done);
+            Assert.True(timeout.IsError);
+            Assert.Equal("Timeout executing Cylinder Extend", timeout.Description);
+
+            cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(new OutputPoint(2, "Extend")), 5000, 0, safety);
+            cylinder.StateMachineCompleteEvent += done.Enqueue;
+            cylinder.ExtendCylinder();
+            WaitUntil(() => cylinder.IsBusy);
+            enable.UpdateStateFromController(false);
+            var cancel = Await(done);
+            Assert.True(cancel.IsError);
+            Assert.Equal("Safety System Not Enabled", cancel.Description);
+        }
+
+        [Fact]
+        public void InvertedInputShowsItsForceAndReturnsToTheControllerState()
+        {
+            var input = new InputPoint(5, "Guard", "I:5", true);
+            var shown = new ConcurrentQueue<bool>();
+            input.NewState += (address, state) => shown.Enqueue(state);
+            input.UpdateStateFromController(true);
+            Assert.False(input.State);
+            Assert.True(input.NonInvertedState);
+
+            input.ForceOn();
+            Assert.True(input.State && input.IsForced);
+            input.UpdateStateFromController(false);
+            Assert.True(input.State);
+            input.CancelForce();
+            Assert.False(input.IsForced);
+            Assert.True(input.State);
+
+            input.ForceOff();
+            input.CancelForce();
+            Assert.True(input.State);
+
+            var output = Wire(new OutputPoint(6, "Horn"));
+            output.ForceOn();
+            WaitUntil(() => output.State);
+            output.State = false;
+            Assert.True(output.State);
+            output.CancelForce();
+            WaitUntil(() => !output.State);
+        }
+
+        [Fact]
+        public void CountersTimersAndSwitchesFollowTheirInputs()
+        {
+            var batch = new BatchCounter("Batch");
+            var reached = new List<string>();
+            batch.BatchCountReachedEvent += e => reached.Add(e.Description);
+            batch.SetPresetCount(2);
+            batch.Increment();
+            Assert.Equal("1/2", batch.ToString());
+            batch.Increment();
+            Assert.Equal(new[] { "Batch Count: 2 Reached" }, reached);
+            Assert.Equal(0, batch.CurrentCount);
+
+            var counts = new List<int>();
+            var counter = new ResetableCounter("Parts", 5);
+            counter.NewCountEvent += counts.Add;
+            counter.Increment();
+            counter.StatusUpdateAction();
+            Assert.Equal(0, counter.CurrentCount);
+            Assert.Equal(6, counts[0]);
+
+            var sensor = new InputPoint(7, "Part", "I:7");
+            var trigger = new InputTriggerTimer(sensor, 50, true, true, false, "Jam");
+            int fired = 0;
+            trigger.TimerDoneEvent += (s, e) => fired++;
+            sensor.UpdateStateFromController(true);
+            WaitUntil(() => trigger.IsTimeElapsed);
+            trigger.Reset();
+            Assert.False(trigger.IsTimeElapsed);
+            trigger.Quit();
+            trigger.Reset();
+            Assert.Equal(1, fired);
+
+            var debounced = new DebouncedInputPoint(sensor, 3, 10);
+            sensor.UpdateStateFromController(false);
+            WaitUntil(() => !debounced.State);
+
+            var one = new InputPoint(8, "One", "I:8");
+            var two = new InputPoint(9, "Two", "I:9");
+            var selector = new FourPositionRotarySwitch(one, two, "Auto", "Off", "Manual", "Setup");
+            two.UpdateStateFromController(true);
+            WaitUntil(() => selector.Position3.Selected);
+            Assert.False(selector.Position2.Selected);
+
+            var cycle = new CycleTimer("Cycle");
+            var shown = new List<string>();
+            cycle.StatusIndicatorUpdateEvent += e => shown.Add(e.ButtonLabelText);
+            cycle.Start();
+            System.Threading.Thread.Sleep(20);
+            cycle.Stop();
+            Assert.NotEmpty(shown);
+        }
+
+        private class Puffer : IPuffer
+        {
+            public OutputPoint PuffOutput { get; } = Wire(new OutputPoint(20, "Puff"));
+            public string Name => "Puffer";
+            public event EnhancedEventHandler PufferEvent;
+            public void StartPuff(int ms) { PuffOutput.On = true; PufferEvent?.Invoke(new EventParams(Name, "Puff")); }
+            public void StartPuff() => StartPuff(0);
+            public void StopPuff() => PuffOutput.On = false;
+        }
+
+        private class PartMachine : StateMachine
+        {
+            public PartMachine() { _name = "Test"; _timeoutMS = 1000; }
+            protected override void Cleanup() { }
+            public override void AutoMode() => StartSMTask(_ =>
+            {
+                RaiseTestResultEvent(new TestResult("Leak", TestStatus.GO, 0.5, DateTime.Now));
+                RaiseCompleteEvent();
+            });
+        }
+
+        [Fact]
+        public void MachinePartsDriveTheirOutputs()
+        {
+            var vacuumSensor = new InputPoint(10, "VacOK", "I:10");
+            var vacuum = new VacuumAndPuff(new Puffer(), "Cup", vacuumSensor, Wire(new OutputPoint(10, "Vac"), (vacuumSensor, true)), 20);
+            var events = new ConcurrentQueue<IEventArgs>();
+            vacuum.VacuumCompleteEvent += events.Enqueue;
+            vacuum.StartVacuumThenPuff(50, 10);
+            Assert.Equal("Vacuum Complete", Await(events).Description);
+            WaitUntil(() => vacuum.Puffer.PuffOutput.On && vacuum.VacuumOutput.Off);
+
+            var ready = new InputPoint(11, "Ready", "I:11");
+            var shot = Wire(new OutputPoint(11, "Shot"), (ready, false));
+            var dispenser = new Dispenser("Glue", ready, shot, Wire(new OutputPoint(12, "Enable")), false, 2000);
+            dispenser.DispenserEvent += events.Enqueue;
+            Assert.Throws<TraceException>(() => dispenser.StartDispense(1));
+            dispenser.Enable = true;
+            WaitUntil(() => dispenser.Enable);
+            dispenser.StartDispense(2);
+            Assert.Equal("Dispense Complete", Await(events).Description);
+
+            var amber = Wire(new OutputPoint(13, "Amber"));
+            var red = Wire(new OutputPoint(14, "Red"));
+            var green = Wire(new OutputPoint(15, "Green"));
+            var tower = new TowerLightManager(amber, red, green);
+            tower.ChangeState(TowerLightManager.States.SolidOrange);
+            WaitUntil(() => amber.On && red.On && green.Off);
+            tower.ChangeState(TowerLightManager.States.BlinkyGreen);
+            WaitUntil(() => green.On);
+            WaitUntil(() => green.Off);
+            tower.ChangeState(TowerLightManager.States.Off);
+
+            var station = new Station("Leak", 3, new PartMachine());
+            var part = new PartBase("P-1");
+            part.ChangeStations(station);
+            var complete = new ConcurrentQueue<IEventArgs>();
+            station.StationCompleteEvent += (s, e) => complete.Enqueue(e);
+            station.Run(part);
+            Assert.False(Await(complete).IsError);
+            Assert.Equal(3, Assert.Single(part.TestResults).StationNumber);
+            Assert.False(station.Status.Flag);
+        }
+    }
+}

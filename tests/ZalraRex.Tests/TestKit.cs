@@ -1,0 +1,53 @@
+using System;
+using System.Diagnostics;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+namespace ZalraRex.Tests
+{
+    /// <summary>Helpers shared by the tests: waiting, private fields, and a plant that answers outputs.</summary>
+    internal static class Kit
+    {
+        public static T Field<T>(object owner, string name) =>
+            (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+
+        public static void Invoke(object owner, string method, params object[] args) =>
+            owner.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(owner, args);
+
+        /// <summary>Waits (pumping the UI when a form is open) until done holds, then asserts it.</summary>
+        public static void WaitUntil(Func<bool> done, int ms = 5000)
+        {
+            var watch = Stopwatch.StartNew();
+            while (!done() && watch.ElapsedMilliseconds < ms)
+            {
+                Application.DoEvents();
+                Thread.Sleep(5);
+            }
+            Assert.True(done());
+        }
+
+        /// <summary>The controller: each write to an output comes back as its state, and moves the given inputs.</summary>
+        public static OutputPoint Wire(OutputPoint output, params (InputPoint input, bool whenOn)[] inputs)
+        {
+            output.WriteBack += (address, state, name) =>
+            {
+                output.UpdateStateFromController(state);
+                foreach (var (input, whenOn) in inputs)
+                    input.UpdateStateFromController(state == whenOn);
+            };
+            return output;
+        }
+
+        public static Form Show(Control control)
+        {
+            var form = new Form { Width = 900, Height = 700 };
+            control.Dock = DockStyle.Fill;
+            form.Controls.Add(control);
+            form.Show();
+            Application.DoEvents();
+            return form;
+        }
+    }
+}
