@@ -414,14 +414,14 @@ namespace ZalraRex
         #region Delegates
 
         /// <summary>
-        /// Returns false with no door; callers treat that as a failure and abort the move.
+        /// Returns true with no door, so a stacker without one moves straight away.
         /// </summary>
         private bool DoorLockUnlock(bool Lock)
         {
             if (_door == null)
             {
                 new TraceEntry("Stacker Doesn't have a door", TraceLevel.Info, this.Name);
-                return false;
+                return true;
             }
             else
             {
