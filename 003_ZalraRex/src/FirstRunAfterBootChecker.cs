@@ -46,7 +46,10 @@ namespace ZalraRex
 
             //we have to delay the deletion of the file until the next boot so that
             //any later run before a reboot still finds the file
-            if (NativeMethods.MoveFileEx(file, null, MoveFileFlags.DelayUntilReboot) == false)
+            bool scheduled;
+            try { scheduled = NativeMethods.MoveFileEx(file, null, MoveFileFlags.DelayUntilReboot); }
+            catch (TypeLoadException) { scheduled = false; } // no MoveFileEx under Mono on Linux
+            if (scheduled == false)
                 new TraceEntry(string.Format("Could not schedule lock file \"{0}\" for deletion on reboot", file), TraceLevel.Warning, typeof(FirstRunAfterBootChecker).Name);
             else
             {
