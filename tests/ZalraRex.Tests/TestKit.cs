@@ -10,11 +10,19 @@ namespace ZalraRex.Tests
     /// <summary>Helpers shared by the tests: waiting, private fields, and a plant that answers outputs.</summary>
     internal static class Kit
     {
-        public static T Field<T>(object owner, string name) =>
-            (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+        private const BindingFlags Private = BindingFlags.NonPublic | BindingFlags.Instance;
+
+        /// <summary>The first base class (from the object's own type up) that holds the member.</summary>
+        private static M Find<M>(object owner, Func<Type, M> member) where M : class
+        {
+            for (var type = owner.GetType(); ; type = type.BaseType)
+                if (member(type) is M found) return found;
+        }
+
+        public static T Field<T>(object owner, string name) => (T)Find(owner, t => t.GetField(name, Private)).GetValue(owner);
 
         public static void Invoke(object owner, string method, params object[] args) =>
-            owner.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(owner, args);
+            Find(owner, t => t.GetMethod(method, Private)).Invoke(owner, args);
 
         /// <summary>Waits (pumping the UI when a form is open) until done holds, then asserts it.</summary>
         public static void WaitUntil(Func<bool> done, int ms = 5000)
