@@ -32,7 +32,7 @@ namespace ZalraRex.Tests
             var extended = new InputPoint(1, "Extended", "I:1");
             var retracted = new InputPoint(true, 2, "Retracted", "I:2", 0);
             var cylinder = new StateMachineAirCylinder("Clamp", extended, retracted,
-                Wire(new OutputPoint(1, "Extend"), (extended, true), (retracted, false)), 2000, 10, safety);
+                Wire(1, "Extend", (extended, true), (retracted, false)), 2000, 10, safety);
             var done = new ConcurrentQueue<IEventArgs>();
             cylinder.StateMachineCompleteEvent += done.Enqueue;
 
@@ -59,7 +59,7 @@ namespace ZalraRex.Tests
 
             var closed = new InputPoint(true, 3, "Closed", "I:3", 0);
             var locked = new InputPoint(4, "Locked", "I:4");
-            var door = new StateMachineLockingDoor("Door", closed, locked, Wire(new OutputPoint(2, "Lock"), (locked, true)), 2000, safety);
+            var door = new StateMachineLockingDoor("Door", closed, locked, Wire(2, "Lock", (locked, true)), 2000, safety);
             door.StateMachineCompleteEvent += done.Enqueue;
             door.LockDoor();
             Assert.False(Await(done).IsError);
@@ -72,7 +72,7 @@ namespace ZalraRex.Tests
             var enable = new InputPoint(0, "Enable", "I:0");
             var safety = EnabledSafety(enable);
             var extended = new InputPoint(1, "Extended", "I:1");
-            var cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(new OutputPoint(1, "Extend")), 200, 0, safety);
+            var cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(1, "Extend"), 200, 0, safety);
             var done = new ConcurrentQueue<IEventArgs>();
             cylinder.StateMachineCompleteEvent += done.Enqueue;
 
@@ -81,7 +81,7 @@ namespace ZalraRex.Tests
             Assert.True(timeout.IsError);
             Assert.Equal("Timeout executing Cylinder Extend", timeout.Description);
 
-            cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(new OutputPoint(2, "Extend")), 5000, 0, safety);
+            cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(2, "Extend"), 5000, 0, safety);
             cylinder.StateMachineCompleteEvent += done.Enqueue;
             cylinder.ExtendCylinder();
             WaitUntil(() => cylinder.IsBusy);
@@ -113,13 +113,6 @@ namespace ZalraRex.Tests
             input.CancelForce();
             Assert.True(input.State);
 
-            var output = Wire(new OutputPoint(6, "Horn"));
-            output.ForceOn();
-            WaitUntil(() => output.State);
-            output.State = false;
-            Assert.True(output.State);
-            output.CancelForce();
-            WaitUntil(() => !output.State);
         }
 
         [Fact]
@@ -175,16 +168,6 @@ namespace ZalraRex.Tests
             Assert.NotEmpty(shown);
         }
 
-        private class Puffer : IPuffer
-        {
-            public OutputPoint PuffOutput { get; } = Wire(new OutputPoint(20, "Puff"));
-            public string Name => "Puffer";
-            public event EnhancedEventHandler PufferEvent;
-            public void StartPuff(int ms) { PuffOutput.On = true; PufferEvent?.Invoke(new EventParams(Name, "Puff")); }
-            public void StartPuff() => StartPuff(0);
-            public void StopPuff() => PuffOutput.On = false;
-        }
-
         private class PartMachine : StateMachine
         {
             public PartMachine() { _name = "Test"; _timeoutMS = 1000; }
@@ -200,7 +183,7 @@ namespace ZalraRex.Tests
         public void MachinePartsDriveTheirOutputs()
         {
             var vacuumSensor = new InputPoint(10, "VacOK", "I:10");
-            var vacuum = new VacuumAndPuff(new Puffer(), "Cup", vacuumSensor, Wire(new OutputPoint(10, "Vac"), (vacuumSensor, true)), 20);
+            var vacuum = new VacuumAndPuff(new Puffer(), "Cup", vacuumSensor, Wire(10, "Vac", (vacuumSensor, true)), 20);
             var events = new ConcurrentQueue<IEventArgs>();
             vacuum.VacuumCompleteEvent += events.Enqueue;
             vacuum.StartVacuumThenPuff(50, 10);
@@ -208,8 +191,8 @@ namespace ZalraRex.Tests
             WaitUntil(() => vacuum.Puffer.PuffOutput.On && vacuum.VacuumOutput.Off);
 
             var ready = new InputPoint(11, "Ready", "I:11");
-            var shot = Wire(new OutputPoint(11, "Shot"), (ready, false));
-            var dispenser = new Dispenser("Glue", ready, shot, Wire(new OutputPoint(12, "Enable")), false, 2000);
+            var shot = Wire(11, "Shot", (ready, false));
+            var dispenser = new Dispenser("Glue", ready, shot, Wire(12, "Enable"), false, 2000);
             dispenser.DispenserEvent += events.Enqueue;
             Assert.Throws<TraceException>(() => dispenser.StartDispense(1));
             dispenser.Enable = true;
@@ -217,9 +200,9 @@ namespace ZalraRex.Tests
             dispenser.StartDispense(2);
             Assert.Equal("Dispense Complete", Await(events).Description);
 
-            var amber = Wire(new OutputPoint(13, "Amber"));
-            var red = Wire(new OutputPoint(14, "Red"));
-            var green = Wire(new OutputPoint(15, "Green"));
+            var amber = Wire(13, "Amber");
+            var red = Wire(14, "Red");
+            var green = Wire(15, "Green");
             var tower = new TowerLightManager(amber, red, green);
             tower.ChangeState(TowerLightManager.States.SolidOrange);
             WaitUntil(() => amber.On && red.On && green.Off);

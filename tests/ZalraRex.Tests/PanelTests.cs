@@ -37,7 +37,7 @@ namespace ZalraRex.Tests
         {
             var io = new IOPoints();
             var input = new InputPoint(1, "Door", "I:1");
-            var output = Wire(new OutputPoint(2, "Horn", "O:2", false));
+            var output = Wire(2, "Horn");
             io.InputPoints.Add(input);
             io.OutputPoints.Add(output);
             io.AnalogOutputs.Add(new AnalogOutput("Valve", 3, 1.5, 0, 10));
@@ -106,14 +106,14 @@ namespace ZalraRex.Tests
             var extended = new InputPoint(1, "Extended", "I:1");
             var retracted = new InputPoint(true, 2, "Retracted", "I:2", 0);
             var cylinder = new StateMachineAirCylinder("Clamp", extended, retracted,
-                Wire(new OutputPoint(1, "Extend"), (extended, true), (retracted, false)), 2000, 0, safety);
+                Wire(1, "Extend", (extended, true), (retracted, false)), 2000, 0, safety);
             var panel = new AirCylinderManualControl();
             panel.Init(cylinder);
             var one = new InputPoint(3, "One", "I:3");
             var two = new InputPoint(4, "Two", "I:4");
             var back = new InputPoint(true, 5, "Back", "I:5", 0);
             var twoStage = new StateMachineDoubleExtendAirCylinder("Pusher", one, two, back,
-                Wire(new OutputPoint(2, "Push"), (one, true), (two, true), (back, false)), 2000, 0, safety);
+                Wire(2, "Push", (one, true), (two, true), (back, false)), 2000, 0, safety);
             var panel2 = new DoubleExtendAirCylinderManualControl();
             panel2.Init(twoStage);
             using (var form = Show(panel))
@@ -130,30 +130,20 @@ namespace ZalraRex.Tests
             }
         }
 
-        private class Puffer : IPuffer
-        {
-            public OutputPoint PuffOutput { get; } = Wire(new OutputPoint(20, "Puff"));
-            public string Name => "Puffer";
-            public event EnhancedEventHandler PufferEvent;
-            public void StartPuff(int ms) { PuffOutput.On = true; PufferEvent?.Invoke(new EventParams(Name, "Puff")); }
-            public void StartPuff() => StartPuff(0);
-            public void StopPuff() => PuffOutput.On = false;
-        }
-
         [Fact]
         public void StackerVacuumAndAnalogPanelsDriveTheirOutputs()
         {
             var empty = new InputPoint(1, "Empty", "I:1");
-            var up = Wire(new OutputPoint(1, "Up"));
+            var up = Wire(1, "Up");
             up.WriteBack += (address, on, name) => { if (on) empty.UpdateStateFromController(true); };
-            var slow = Wire(new OutputPoint(4, "Slow"));
+            var slow = Wire(4, "Slow");
             var stacker = new StateMachineStacker("Stacker", null, empty, new InputPoint(2, "OverTravel", "I:2"), up,
-                Wire(new OutputPoint(2, "Down")), Wire(new OutputPoint(3, "Clockwise")), slow, 2000, 2000);
+                Wire(2, "Down"), Wire(3, "Clockwise"), slow, 2000, 2000);
             var stackerPanel = new ManualControlStacker();
             stackerPanel.Init(stacker);
 
             var vacuumSensor = new InputPoint(5, "VacOK", "I:5");
-            var vacuum = new VacuumAndPuff(new Puffer(), "Cup", vacuumSensor, Wire(new OutputPoint(5, "Vac"), (vacuumSensor, true)));
+            var vacuum = new VacuumAndPuff(new Puffer(), "Cup", vacuumSensor, Wire(5, "Vac", (vacuumSensor, true)));
             var vacuumPanel = new ManualControlVacuumPuff();
             vacuumPanel.Init(vacuum);
 
@@ -247,7 +237,7 @@ namespace ZalraRex.Tests
             var device = new Device();
             var axisPanel = new AxisManualControl();
             axisPanel.Init(device);
-            var gas = Wire(new OutputPoint(1, "Gas"));
+            var gas = Wire(1, "Gas");
             var laserPanel = new LaserManualControl();
             laserPanel.Init(device, new InputPoint(true, 1, "GasOK", "I:1", 0), gas);
             var readerPanel = new ReaderManualControl();
@@ -289,6 +279,7 @@ namespace ZalraRex.Tests
         public void StateMachinePanelWedgeAndDataEntryDialog()
         {
             var manager = new LogixInterfaceTagManager();
+            manager.Init("PLC", 20, new List<Tag>(), null);
             var tag = new Tag(1, "Count", 0, typeof(int));
             var machine = new StateMachineTagManager(manager) { CurrentTag = tag, WriteValue = 5 };
             var panel = new StateMachineManualControl();

@@ -37,8 +37,10 @@ namespace ZalraRex.Tests
         }
 
         /// <summary>The controller: each write to an output comes back as its state, and moves the given inputs.</summary>
-        public static OutputPoint Wire(OutputPoint output, params (InputPoint input, bool whenOn)[] inputs)
+        /// <remarks>Built without an initial write, which the pool could hand on after a later one.</remarks>
+        public static OutputPoint Wire(int address, string name, params (InputPoint input, bool whenOn)[] inputs)
         {
+            var output = new OutputPoint { Address = address, Name = name, Label = "O:" + address };
             output.WriteBack += (address, state, name) =>
             {
                 output.UpdateStateFromController(state);
@@ -57,5 +59,16 @@ namespace ZalraRex.Tests
             Application.DoEvents();
             return form;
         }
+    }
+
+    /// <summary>A caller's puffer: puffing turns its output on.</summary>
+    internal class Puffer : IPuffer
+    {
+        public OutputPoint PuffOutput { get; } = Kit.Wire(20, "Puff");
+        public string Name => "Puffer";
+        public event EnhancedEventHandler PufferEvent;
+        public void StartPuff(int ms) { PuffOutput.On = true; PufferEvent?.Invoke(new EventParams(Name, "Puff")); }
+        public void StartPuff() => StartPuff(0);
+        public void StopPuff() => PuffOutput.On = false;
     }
 }
