@@ -167,14 +167,15 @@ namespace ZalraRex.Tests
             Assert.False(FirstRunAfterBootChecker.IsFirstRunAfterBoot());
 
             var results = new ConcurrentQueue<string>();
-            var variables = new Variables();
-            variables.VariableRetrievedEvent += (name, value) => results.Enqueue(name + "=" + value);
-            variables.VariableRetrievalFailureEvent += (name, error) => results.Enqueue(name + " failed");
-            variables.GetVariableAsync("Lot");
-            WaitUntil(() => results.Count == 1);
-            variables.GetVariableAsync("Hull");
+            foreach (var variable in new[] { "Lot", "Hull" })
+            {
+                var variables = new Variables();
+                variables.VariableRetrievedEvent += (name, value) => results.Enqueue(name + "=" + value);
+                variables.VariableRetrievalFailureEvent += (name, error) => results.Enqueue(name + " failed");
+                variables.GetVariableAsync(variable);
+            }
             WaitUntil(() => results.Count == 2);
-            Assert.Equal(new[] { "Lot=42", "Hull failed" }, results);
+            Assert.Equal(new[] { "Hull failed", "Lot=42" }, results.OrderBy(r => r));
 
             var queue = new ProducerConsumer();
             string consumed = null;

@@ -64,6 +64,20 @@ namespace ZalraRex.Tests
             door.LockDoor();
             Assert.False(Await(done).IsError);
             Assert.True(locked.On);
+
+            var servoOn = new InputPoint(5, "ServoOn", "I:5");
+            var homeEnd = new InputPoint(6, "HomeEnd", "I:6");
+            var slide = new StateMachineIA("Slide", 2000, safety, new List<InputPoint> { new InputPoint(7, "Bit0", "I:7") },
+                new InputPoint(8, "Move", "I:8"), new InputPoint(9, "PositionEnd", "I:9"), servoOn, homeEnd, new InputPoint(true, 10, "Alarm", "I:10", 0),
+                new List<OutputPoint> { Wire(30, "Position0") }, Wire(31, "Servo", (servoOn, true)), Wire(32, "Reset"), Wire(33, "Trigger"),
+                Wire(34, "Stop"), Wire(35, "Home", (homeEnd, true)), new List<int>());
+            slide.StateMachineCompleteEvent += done.Enqueue;
+            slide.Init();
+            Assert.False(Await(done).IsError);
+            slide.MoveHome();
+            WaitUntil(() => { homeEnd.UpdateStateFromController(homeEnd.State); return done.Count > 0; }); // the PLC's scans
+            Assert.False(Await(done).IsError);
+            Assert.True(servoOn.On);
         }
 
         [Fact]
