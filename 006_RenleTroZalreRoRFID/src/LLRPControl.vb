@@ -245,16 +245,9 @@ Public Class LLRPControl
 
     'This method allows setting of one or more parameters
     Public Sub SetAntennaConfiguration(ByVal Config As AntennaConfig)
-        ' An existing entry is updated in place, so any reference a caller already holds sees the
-        ' new values. A new entry stores the caller's Config object itself.
-        If mAntennaConfig.Contains(Config.AntennaId) Then
-            Dim AntennaConfig As AntennaConfig = CType(mAntennaConfig(Config.AntennaId), AntennaConfig)
-            AntennaConfig.TxPower_dBm = Config.TxPower_dBm
-            AntennaConfig.RxSens_dBm = Config.RxSens_dBm
-            AntennaConfig.Enabled = Config.Enabled
-        Else
-            mAntennaConfig.Add(Config.AntennaId, Config)
-        End If
+        ' The table holds AntennaControl entries (every reader of it casts to that), so the values
+        ' are stored through the per-value overload.
+        SetAntennaConfiguration(Config.AntennaId, Config.Enabled, Config.TxPower_dBm, Config.RxSens_dBm)
     End Sub
 
     ''' <summary>
