@@ -76,6 +76,7 @@ namespace RfidReader
                             PC = f[1].ToUpperInvariant(), EPC = f[2].ToUpperInvariant(),
                             Antenna = f.Length > 3 ? int.Parse(f[3], CultureInfo.InvariantCulture) : 1,
                             TID = f.Length > 4 && IsHex(f[4]) ? f[4].ToUpperInvariant()
+                                : _field.TryGetValue(f[2].ToUpperInvariant(), out TagInField known) ? known.TID
                                 : "E2801160" + (++_tidSerial).ToString("X16", CultureInfo.InvariantCulture)
                         };
                         _field[tag.EPC] = tag;
@@ -108,8 +109,13 @@ namespace RfidReader
                         string[] lines = written == DateTime.MinValue ? new string[0] : File.ReadAllLines(path);
                         lock (_field)
                         {
-                            _field.Clear();
-                            foreach (string l in lines.Where(l => l.Trim().Length > 0)) Out.WriteLine(Command("add " + l));
+                            var listed = new List<string>();
+                            foreach (string l in lines.Where(l => l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries).Length >= 2))
+                            {
+                                Out.WriteLine(Command("add " + l));
+                                listed.Add(l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries)[1].ToUpperInvariant());
+                            }
+                            foreach (string epc in _field.Keys.Except(listed).ToList()) Out.WriteLine(Command("remove " + epc));
                         }
                     }
                     Thread.Sleep(500);

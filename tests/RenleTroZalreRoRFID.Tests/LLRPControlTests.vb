@@ -1,0 +1,83 @@
+Imports System.Threading
+Imports RenleTro.ZalreRo.RFID
+Imports RfidReader
+Imports Xunit
+Imports ErrorCode = RenleTro.ZalreRo.RFID.LLRPControl.RFIDResponse.ErrorCode
+
+''' <summary>An LLRPControl on the stand-in reader (in-process, free port), with what it raises.</summary>
+Public Class ReaderRig
+    Implements IDisposable
+
+    Public Const LostTime_ms As Integer = 1000
+    Public ReadOnly Reader As New ReaderServer(0) With {.Serial = "SR-T1", .Id = "0016251049BC"}
+    Public ReadOnly Control As LLRPControl
+    Public ReadOnly Responses As New List(Of LLRPControl.RFIDResponse)
+    Public ReadOnly Connected As New List(Of Boolean)
+
+    Public Sub New()
+        Reader.Start()
+        Control = New LLRPControl("127.0.0.1:" & Reader.Port, LostTime_ms)
+        AddHandler Control.ConnectionStatusChanged, AddressOf OnConnectionStatusChanged
+        AddHandler Control.RFIDCommandResponse, AddressOf OnResponse
+        Control.Start()
+        Assert.True(WaitFor(Function() Control.IsIdle), "reader not reached")
+    End Sub
+
+    Private Sub OnConnectionStatusChanged(ByVal IsConnected As Boolean)
+        SyncLock Connected
+            Connected.Add(IsConnected)
+        End SyncLock
+    End Sub
+
+    Private Sub OnResponse(ByVal sender As Object, ByVal RspList As List(Of LLRPControl.RFIDResponse))
+        SyncLock Responses
+            Responses.AddRange(RspList)
+        End SyncLock
+    End Sub
+
+    Public Function Seen(ByVal Match As Func(Of LLRPControl.RFIDResponse, Boolean)) As List(Of LLRPControl.RFIDResponse)
+        SyncLock Responses
+            Return Responses.Where(Match).ToList()
+        End SyncLock
+    End Function
+
+    Public Shared Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Timeout_ms As Integer = 8000) As Boolean
+        Dim Deadline As DateTime = DateTime.UtcNow.AddMilliseconds(Timeout_ms)
+        Do Until Condition()
+            If DateTime.UtcNow > Deadline Then Return False
+            Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Control.ShutdownWithWait(10000)
+        Reader.Dispose()
+    End Sub
+End Class
+
+Public Class LLRPControlTests
+    <Fact>
+    Public Sub Start_ConnectsReachesIdleAndGivesActivationKey()
+        Using Rig As New ReaderRig()
+            SyncLock Rig.Connected
+                Assert.Equal({True}, Rig.Connected)
+            End SyncLock
+            Assert.Equal("SR-T1|00-16-25-10-49-BC", Rig.Control.ActivationKey)
+            Assert.Equal(4, Rig.Control.NumAntennas)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SetAntennaConfiguration_ChangesPowerAskedOfReader()
+        Using Rig As New ReaderRig()
+            Rig.Control.SetAntennaConfiguration(New LLRPControl.AntennaConfig(2, 25.1, 0, True))
+            Rig.Control.EnableRead()
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Reader.AskedPower(2) = 25.0))
+
+            Rig.Control.SetAntennaConfiguration(2, True, 30.0, 0)
+            Rig.Control.ChangeAntennaConfig()
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Reader.AskedPower(2) = 30.0))
+        End Using
+    End Sub
+End Class
