@@ -1,5 +1,8 @@
 Imports System.Threading
 Imports RenleTro.ZalreRo.RFID
+Imports RenleTro.RFID.EPCglobal.TDS
+Imports RenleTro.Utility
+Imports RenroVo.Zalrero.TagStructure
 Imports RfidReader
 Imports Xunit
 Imports ErrorCode = RenleTro.ZalreRo.RFID.LLRPControl.RFIDResponse.ErrorCode
@@ -33,6 +36,21 @@ Public Class ReaderRig
         SyncLock Responses
             Responses.AddRange(RspList)
         End SyncLock
+    End Sub
+
+    ''' <summary>Puts the tag into the reader's field on antenna 1, as a user's typed line does.</summary>
+    Public Sub PutInField(ByVal Tag As EPCMemory)
+        Reader.Command("add " & Tag.ProtocolControl.ToString("X4") & " " & ArrayEx.AsString(Tag.GetEPCData(), "X4") & " 1")
+    End Sub
+
+    Public Sub TakeOut(ByVal Tag As EPCMemory)
+        Reader.Command("remove " & ArrayEx.AsString(Tag.GetEPCData(), "X4"))
+    End Sub
+
+    ''' <summary>Antenna 1 enabled and reading started.</summary>
+    Public Sub EnableRead()
+        Control.SetAntennaConfiguration(1, True, 25.0, 0)
+        Control.EnableRead()
     End Sub
 
     Public Function Seen(ByVal Match As Func(Of LLRPControl.RFIDResponse, Boolean)) As List(Of LLRPControl.RFIDResponse)
@@ -78,6 +96,39 @@ Public Class LLRPControlTests
             Rig.Control.SetAntennaConfiguration(2, True, 30.0, 0)
             Rig.Control.ChangeAntennaConfig()
             Assert.True(ReaderRig.WaitFor(Function() Rig.Reader.AskedPower(2) = 30.0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnableRead_ReportsTagNewOnceThenReReadThenLostOnceTakenOut()
+        Using Rig As New ReaderRig()
+            Rig.EnableRead()
+            Dim Tag As New Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ABC12345D678")
+            Rig.PutInField(Tag)
+
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_ReRead).Count >= 3))
+            Dim NewReads = Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_New)
+            Assert.Equal("ABC12345D678", Assert.Single(NewReads).SmokerTag.HIN)
+            Assert.Empty(Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagReadLost))
+
+            Rig.TakeOut(Tag)
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagReadLost).Count > 0))
+            Assert.Equal("ABC12345D678", Assert.Single(Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagReadLost)).SmokerTag.HIN)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnableRead_ReportsTrailerTagVinAndUnknownTagAsInvalidType()
+        Using Rig As New ReaderRig()
+            Rig.EnableRead()
+            Rig.PutInField(New ZalreroTrl128(ZalreroTrl128.FilterValues.SingleItem, ZalreroTrl128.TagType.Trailer, "5ABCDEFGHJK000123"))
+            Rig.Reader.Command("add 3000 3034257BF7194E4000001A85 1")
+
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Seen(Function(r) r.ErrCode = ErrorCode.InvalidTagTypeRead).Count > 0 AndAlso
+                                                  Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_New).Count > 0))
+            Dim Trailer = Assert.Single(Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_New))
+            Assert.Equal("5ABCDEFGHJK000123", Trailer.SmokerTrlTag.VIN)
+            Assert.Null(Trailer.SmokerTag)
         End Using
     End Sub
 End Class
