@@ -614,11 +614,11 @@ namespace ZalraRex
             None,
             Orange,
             Gray,
+            /// <summary>Asks a display to go back to its own colour.</summary>
+            Original,
             /// <summary>Names read by the program's status updaters.</summary>
             RED = Red,
-            GREEN = Green,
-            /// <summary>Asks a display to go back to its own colour.</summary>
-            Original
+            GREEN = Green
         }
 
         public Int32 Address
