@@ -149,6 +149,9 @@ namespace AlbeRia
                 _ioContainer.Init(tagRFIDController, rfidReader, stateMachineBoatTracker, rgsController, databaseControl, mapsController, connectivityMonitor);
                 _settingsDebugForm = new SettingsDebugForm();
                 _settingsDebugForm.Init(_ioContainer);
+                // Saved antenna settings go to the tracker's antenna, which hands them on to the reader.
+                _settingsDebugForm.SettingsSavedEvent += e => { stateMachineBoatTracker.AntennaNumber = AppConfigManager.Configuration.RFIDReaderAntennaNumber;
+                    stateMachineBoatTracker.AntennaPower = AppConfigManager.Configuration.RFIDReaderAntennaPowerDbm; };
                 hardwareStatus.Init(_ioContainer);
 
                 _operatorInterfaceForm = new OperatorInterfaceForm(_ioContainer, this);
@@ -177,6 +180,8 @@ namespace AlbeRia
                 // Centering runs after the full-screen change so it uses the final form width.
                 ProgramControlGlobal.CenterControlInForm(this, pnlHardwareStatus, ProgramControlGlobal.CenterType.Horizontal);
                 ProgramControlGlobal.CenterControlInForm(this, btnMainInterface, ProgramControlGlobal.CenterType.Horizontal);
+                // The startup tick finishes the start once the form is up.
+                tmrStartup.Enabled = true;
             }
             catch (Exception ex)
             {
@@ -402,9 +407,10 @@ namespace AlbeRia
         {
             // Log out of privileged mode
             tmrStartup.Enabled = false;
+            _initialized = true;
+            ApplyPreviousApplicationState();
             // Every session starts at operator level, whatever level the saved state holds.
             btnLogout_Click(this, EventArgs.Empty);
-            _initialized = true;
             // Alignment happens here and not in the constructor, because the button sizes are
             // final only after load.
             AlignGroupboxToButtons();
@@ -513,7 +519,7 @@ namespace AlbeRia
             // written while the form is half built.
             if (!_initialized) return;
 
-            ApplicationState newState = new ApplicationState();
+            ApplicationState newState = ProgramControlGlobal.GlobalState;
             string errorMessage = String.Empty;
             string appStateFilePath = AppConfigManager.Configuration.ApplicationStateFileName;
             bool success = newState.SaveToFile(appStateFilePath, ref errorMessage);
@@ -556,6 +562,10 @@ namespace AlbeRia
                     "Failed To Load Application State", MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 // we couldn't get a previous state, or we don't have one, so save the new one
                 SaveApplicationState();
+            }
+            else
+            {
+                ProgramControlGlobal.GlobalState = previousState;
             }
         }
 

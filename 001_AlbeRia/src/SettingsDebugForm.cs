@@ -54,10 +54,10 @@ namespace AlbeRia
                 systemDebug.Init( AppConfigManager.Configuration.DebugFileNameToAutoLoad );
 
                 // Init the serialLocationController device debug widget.
-                if (!AppConfigManager.Configuration.LocationLoopbackEnabled)
+                // Both the serial device and the loopback (TCP) source are TAIP controllers, so the
+                // widget shows the TAIP traffic of either.
+                if (ioContainer.LocationController is TAIPLocationController)
                 {
-                    // The cast assumes the device is a TAIPLocationController whenever loopback is
-                    // off. With loopback on, the serial debug widget is never initialised.
                     locationServerSerialDebug.Init( (TAIPLocationController)ioContainer.LocationController );
                 }
                 
@@ -121,6 +121,7 @@ namespace AlbeRia
             {
                 simplifiedSettings.HidingPage();
                 SettingsManager.SaveSettings();
+                SettingsSavedEvent?.Invoke( new EventParams() );
                 // Restores the configured theme only when leaving from the settings page, after
                 // the settings are saved, so the saved theme value is what gets applied.
                 this.Theme = (MetroThemeStyle)Enum.Parse( typeof( MetroThemeStyle ), AppConfigManager.Configuration.ApplicationTheme );   // We should re-set the theme to the settings theme because the settings screen will change the global theme in order to view different themes.
@@ -152,12 +153,17 @@ namespace AlbeRia
                 if( prevTab == tabPageSettings )
                 {
                     simplifiedSettings.HidingPage();  
+                    SettingsManager.SaveSettings();
+                    SettingsSavedEvent?.Invoke( new EventParams() );
                     // Enum.Parse throws if the configured theme name is not a MetroThemeStyle
                     // member; this handler has no catch.
                     this.Theme = (MetroThemeStyle)Enum.Parse( typeof( MetroThemeStyle ), AppConfigManager.Configuration.ApplicationTheme );   // We should re-set the theme to the settings theme because the settings screen will change the global theme in order to view different themes.
                     ApplicationData.Theme = this.Theme;
                 }                
             }
+            // The all-settings page shows the values as they are now, edits of the settings page included.
+            if (this.tabControl.SelectedTab == tabPageAllSettings)
+                settingsManager.Init();
             // Remember the settings page we're now on.
             this.tabControl.Tag = this.tabControl.SelectedTab;
         }

@@ -57,6 +57,7 @@ namespace AlbeRia {
 		/// reflects the stored values.
 		/// </summary>
 		public void ShowingPage() {
+			this.bigButtonNumericEditRFIDAntennaNumber.SetValue(AppConfigManager.Configuration.RFIDReaderAntennaNumber);
 			this.bigButtonNumericEditRFIDAntenna1Power.SetValue(AppConfigManager.Configuration.RFIDReaderAntennaPowerDbm);
 			this.bigButtonNumericEditAcquireDebounceCount.SetValue(AppConfigManager.Configuration.RFIDReaderConnectionAcquiredDebounceCount);
 			this.bigButtonNumericEditLostTime.SetValue(AppConfigManager.Configuration.RFIDReaderConnectionLostDebounceMS);
@@ -68,6 +69,7 @@ namespace AlbeRia {
 		/// "Dark" or "Light".
 		/// </summary>
 		public void HidingPage() {
+			AppConfigManager.Configuration.RFIDReaderAntennaNumber = bigButtonNumericEditRFIDAntennaNumber.GetIntValue();
 			AppConfigManager.Configuration.RFIDReaderAntennaPowerDbm = bigButtonNumericEditRFIDAntenna1Power.GetDoubleValue();
 			AppConfigManager.Configuration.RFIDReaderConnectionAcquiredDebounceCount = bigButtonNumericEditAcquireDebounceCount.GetIntValue();
 			AppConfigManager.Configuration.RFIDReaderConnectionLostDebounceMS = bigButtonNumericEditLostTime.GetIntValue();

@@ -145,6 +145,8 @@ namespace MetroFramework.Controls
     public class MetroTabPage : TabPage, IMetroControl
     {
         MetroThemeStyle _theme; MetroColorStyle _style;
+        // The tab control's header font is for the tabs alone: a page's controls keep the default font they are laid out for.
+        public MetroTabPage() { Font = DefaultFont; }
         public MetroThemeStyle Theme { get => _theme; set { _theme = value; Invalidate(); } }
         public MetroColorStyle Style { get => _style; set { _style = value; Invalidate(); } }
         public override Color BackColor { get => MetroPaint.BackColor(_theme); set => base.BackColor = value; }
