@@ -157,16 +157,8 @@ namespace ZalraRex
                 // file goes straight to the catch.
                 debugLoggerControlSystem.SetupTraceListener("System", TraceLevel.Verbose, true);                   
 
-                // aut load checkboxes
+                // aut load checkboxes: each checked item is added as a trace source by its check event
                 this.LoadCheckBoxes();
-
-                // add checked debug items
-                foreach (DebugItem item in _newList.Items)
-                {
-                    // Every item in the file is added as a trace source, whatever its selected
-                    // flag.
-                    debugLoggerControlSystem.AddExtraDevices(item.name);
-                }
 
             }
             catch
