@@ -926,6 +926,7 @@ namespace AlbeRia
             lblErrorPDF.BringToFront();
             // The on-screen keyboard button needs this form as parent to type into it.
             btnOnScreenKeyboardHINSearch.SetParentForm(this);
+            btnOnScreenKeyboardHINSearch.FocusControl = txtNewSearch;
         }
 
         void CoreCallbackHandler_RFIDTagReadEvent(RFIDTagReadInfo TagInfo)

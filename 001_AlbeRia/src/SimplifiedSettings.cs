@@ -47,6 +47,9 @@ namespace AlbeRia {
 			_parentForm = parentForm;
 
 			onScreenKeyboardButton.SetParentForm(_parentForm);
+			// The keyboard types into the editor that had the focus last.
+			foreach (BigButtonNumericEdit edit in new[] { bigButtonNumericEditRFIDAntennaNumber, bigButtonNumericEditRFIDAntenna1Power, bigButtonNumericEditAcquireDebounceCount, bigButtonNumericEditLostTime })
+				edit.NumericUpDownControl.Enter += (s, e) => onScreenKeyboardButton.FocusControl = (Control)s;
 			// The keyboard is anchored to the parent form, with its top 200 pixels above the
 			// form's bottom edge.
 			onScreenKeyboardButton.PositionKeyboard(_parentForm.Location.X, _parentForm.Location.Y + _parentForm.Height - 200);
