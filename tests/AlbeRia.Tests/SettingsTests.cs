@@ -128,6 +128,18 @@ public class SettingsTests
         }
     }
 
+    [Fact] // P15: the settings page's keyboard types into the editor that had the focus last
+    public void KeyboardTargetsTheFocusedSettingsEditor()
+    {
+        using (var form = Form())
+        {
+            var page = F<SimplifiedSettings>(form, "simplifiedSettings");
+            var power = F<BigButtonNumericEdit>(page, "bigButtonNumericEditRFIDAntenna1Power").NumericUpDownControl;
+            typeof(Control).GetMethod("OnEnter", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(power, new object[] { EventArgs.Empty });
+            Assert.Same(power, F<OnScreenKeyboardButton>(page, "onScreenKeyboardButton").FocusControl);
+        }
+    }
+
     [Fact] // P16: dark mode off on the settings page -> saved as Light and applied to the forms shown next
     public void DarkModeOffGivesTheLightTheme()
     {
