@@ -733,7 +733,7 @@ namespace AlbeRia
             {
                 int colIndex = e.ColumnIndex;
 
-                if (colIndex != _markerVisibleColumnIndex)
+                if (colIndex != _markerVisibleColumnIndex && colIndex != _removeMarkerColumnIndex)
                     return;
 
                 int rowIndex = e.RowIndex;
@@ -948,7 +948,7 @@ namespace AlbeRia
                     {
                         if (asset.AssetId != null)
                         {
-                            new TraceEntry("Error Loading/Unloading Asset :" + asset.AssetId + ", in _boatGrid_CellClick: {Ex.Message}", System.Diagnostics.TraceLevel.Error, "System");
+                            new TraceEntry($"Error Loading/Unloading Asset :{asset.AssetId}, in _boatGrid_CellClick: {Ex.Message}", System.Diagnostics.TraceLevel.Error, "System");
                         }
                         else
                         {

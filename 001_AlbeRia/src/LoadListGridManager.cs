@@ -301,7 +301,7 @@ namespace AlbeRia
             {
                 if (args.error)
                 {
-                    _parentForm.lblSelectedLoad.Text = "Load : None";
+                    _parentForm.lblSelectedLoad.Text = "Load: None";
                     DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to retrieve assets for load! (Is there an asset in the ShippingDtl table, but not the AssetMaster?) Error: {args.errorString}", "Asset Retrieval Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Failed to retrieve assets for load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                 }
@@ -311,7 +311,7 @@ namespace AlbeRia
                     // selected.
                     if (args.AssetList.Count == 0)
                     {
-                        _parentForm.lblSelectedLoad.Text = "Load : None";
+                        _parentForm.lblSelectedLoad.Text = "Load: None";
                         DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"No Assets On load! Please correct this database error, then try again. {args.errorString}", "Asset Retrieval Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , No Assets On Load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                     }
@@ -324,7 +324,7 @@ namespace AlbeRia
                             if (args.AssetList.Where(item => item.TagType != TagType.Unknown).GroupBy(item => item.AssetId)
                                 .Any(group => group.Count() > 1))
                             {
-                                _parentForm.lblSelectedLoad.Text = "Load : None";
+                                _parentForm.lblSelectedLoad.Text = "Load: None";
                                 DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Duplicate Hin/Vin detected on load! Please correct this database error, then try again. {args.errorString}", "Asset Retrieval", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 _ = new TraceEntry($"Error in _coreDatabaseControl_GetAssetListCompleteEvent , Duplicate HIN/VIN Found On Load. Dialog Result: {dialogResult}", TraceLevel.Error, "System");
                             }
@@ -340,7 +340,7 @@ namespace AlbeRia
                         }
                         catch (Exception ex)
                         {
-                            _parentForm.lblSelectedLoad.Text = "Load : None";
+                            _parentForm.lblSelectedLoad.Text = "Load: None";
                             DialogResult dialogResult = MetroMessageBox.Show(_parentForm, $"Failed to display assets for load! {ex.Message}", "Asset Retrieval", MessageBoxButtons.OK, MessageBoxIcon.Error);
                             _ = new TraceEntry($"_coreDatabaseControl_GetAssetListCompleteEvent error dialog result: {dialogResult}", TraceLevel.Info, "System");
                         }

@@ -937,6 +937,11 @@ namespace AlbeRia
         /// </summary>
         void CoreCallbackHandler_LoadStatusChangedEvent(LoadStatus newLoadStatus)
         {
+            if (InvokeRequired)
+            {
+                BeginInvoke(new MethodInvoker(() => { CoreCallbackHandler_LoadStatusChangedEvent(newLoadStatus); }));
+                return;
+            }
             UpdateAssetLoadStatus(newLoadStatus.AssetId, newLoadStatus.LoadStatus, newLoadStatus.RowPointer);
         }
 

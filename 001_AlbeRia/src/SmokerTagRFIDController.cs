@@ -207,6 +207,7 @@ namespace AlbeRia
                 }
                 foreach (RFIDResponse rsp in RFIDRspList)
                 {
+                    sStatus = "";
                     if (rsp.SmokerTag == null && rsp.SmokerTrlTag == null)
                     {
                         LoseTagStatusEvent?.Invoke(this, new LoseTagStatusEventArgs($"ERR: Not a ZalreRo tag"));
@@ -405,6 +406,7 @@ namespace AlbeRia
                 // we look for all errors
                 foreach (RFIDResponse rsp in RFIDRspList)
                 {
+                    sStatus = "";
                     if (rsp.SmokerTag == null && rsp.SmokerTrlTag == null)
                     {
                         AcquireTagStatusEvent?.Invoke(this, new AcquireTagStatusEventArgs($"ERR: Not a ZalreRo tag"));
@@ -509,7 +511,6 @@ namespace AlbeRia
                         }
                         else
                         {
-                            _debounceCounter++;
                             s = $"ACQ: {program}: {_debounceCounter}/{args.debounceCount}";
                         }
                     }
