@@ -480,7 +480,8 @@ namespace AlbeRia
         /// </summary>
         private void IsInternetConnectionStrong()
         {
-            const string url = "www.google.com";
+            // The host of the external-address server (ExternalIPAddressServer) is pinged.
+            string url = new Uri(AppConfigManager.Configuration.ExternalIPAddressServer).Host;
 
             try
             {
