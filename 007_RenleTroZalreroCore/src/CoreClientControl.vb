@@ -1064,7 +1064,11 @@ Public Class CoreClientControl
             End If
 
         Catch ex As Exception
-            mCoreClient.Abort()
+            Try
+                mCoreClient.Abort()
+            Catch abortEx As Exception
+                ' Under Mono, Abort first builds a channel that was never made, which fails while Core is down.
+            End Try
         Finally
             ' mCoreClient is always Nothing afterwards and the token is cleared, so IsConnected is
             ' False. In this class, only ThreadMain creates a new client, told to by the event.

@@ -19,7 +19,8 @@ namespace MetroFramework.Controls
         public bool UseCustomBackColor { get; set; }
         public bool UseCustomForeColor { get; set; }
         public override Color BackColor { get => UseCustomBackColor ? base.BackColor : MetroPaint.BackColor(_theme); set => base.BackColor = value; }
-        public override Color ForeColor { get => UseCustomForeColor ? base.ForeColor : MetroPaint.ForeColor(_theme); set => base.ForeColor = value; }
+        Color _foreColor; // a custom text colour is the label's own, not one taken from its themed parent
+        public override Color ForeColor { get => UseCustomForeColor ? (_foreColor.IsEmpty ? DefaultForeColor : _foreColor) : MetroPaint.ForeColor(_theme); set => base.ForeColor = _foreColor = value; }
         public MetroLabelSize FontSize { get => _size; set { _size = value; Font = MetroFonts.Get((int)_size, (int)_weight); } }
         public MetroLabelWeight FontWeight { get => _weight; set { _weight = value; Font = MetroFonts.Get((int)_size, (int)_weight); } }
         public bool WrapToLine { get; set; }
