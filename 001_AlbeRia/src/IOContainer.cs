@@ -63,6 +63,7 @@ namespace AlbeRia
         public void ShutdownAll()
         {
             this.ShutdownRFID();
+            this.ShutdownLLRP();
             this.ShutdownGPS();
             this.ShutdownCore();
             this.ShutdownBoatTracker();
