@@ -114,6 +114,8 @@ namespace AlbeRia.Tests
             return form;
         }
 
+        private bool StationOnLine() { lock (_core.Data) return _core.Data.Stations.SingleOrDefault()?.StnStatus.IsOnLine == true; }
+
         [Fact]
         public void StartShowsStatusBoardAndReaderConnectionStartsCoreAndOperatorScreen()
         {
@@ -134,12 +136,12 @@ namespace AlbeRia.Tests
                 string Label(string name) => Field<MetroLabel>(board, name).Text;
                 try
                 {
-                    WaitUntil(() => operatorScreenOpened && Label("lblCoreStatus") == "Core Status: Connected" && Label("lblGPSStatus").StartsWith("GPS: Locked"));
+                    WaitUntil(() => operatorScreenOpened && Label("lblCoreStatus") == "Core Status: Connected" && Label("lblGPSStatus").StartsWith("GPS: Locked")
+                        && StationOnLine());
                 }
                 finally { back.Dispose(); form.Close(); form._operatorInterfaceForm?.Dispose(); }
 
                 Assert.Equal("RFID Status: Connected", Label("lblReaderStatus"));
-                lock (_core.Data) Assert.True(_core.Data.Stations.Single().StnStatus.IsOnLine);
                 Assert.Same(ProgramControlGlobal.IOSystem, Field<IOContainer>(form, "_ioContainer"));
             }
         }
