@@ -1,6 +1,7 @@
 // Stand-in for the maker's RenleTro.Utility library (not served by any registry): a bounded
 // first-in first-out queue shared between threads.
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Threading;
 
 namespace RenleTro.Utility
@@ -23,13 +24,34 @@ namespace RenleTro.Utility
         public bool IsFull => Count >= _capacity;
 
         /// <summary>Adds an item, waiting while the queue is full.</summary>
-        public void Enqueue(T item)
+        public void Enqueue(T item) => Enqueue(item, Timeout.Infinite);
+
+        /// <summary>Adds the item once the queue has room, waiting at most timeoutMs; false (item dropped) if it stays full.</summary>
+        public bool Enqueue(T item, int timeoutMs)
         {
             lock (_queue)
             {
-                while (_queue.Count >= _capacity) Monitor.Wait(_queue);
+                var waited = Stopwatch.StartNew();
+                while (_queue.Count >= _capacity)
+                {
+                    int left = timeoutMs == Timeout.Infinite ? Timeout.Infinite : timeoutMs - (int)waited.ElapsedMilliseconds;
+                    if (left != Timeout.Infinite && left <= 0) return false;
+                    Monitor.Wait(_queue, left);
+                }
                 _queue.Enqueue(item);
                 _waitDequeue.Set();
+                Monitor.PulseAll(_queue);
+                return true;
+            }
+        }
+
+        /// <summary>Drops every queued item.</summary>
+        public void Clear()
+        {
+            lock (_queue)
+            {
+                _queue.Clear();
+                _waitDequeue.Reset();
                 Monitor.PulseAll(_queue);
             }
         }
