@@ -2204,13 +2204,14 @@ namespace LogixInterfaceDotNet
                 case "UDINT": return typeof(uint);
                 case "DINT": return typeof(int);
                 case "ULINT": return typeof(ulong);
-                case "LWORD": return typeof(long);
+                case "LINT": return typeof(long);
+                case "LWORD": return typeof(ulong);
                 case "REAL": return typeof(float);
                 case "LREAL": return typeof(double);
                 case "STRING": return typeof(string);
             }
 
-            // Names outside the listed set, such as "LINT", throw.
+            // Names outside the listed set throw.
             throw new Exception($"Invalid CIP data type: {dataType}");
         }
 

@@ -70,7 +70,10 @@ namespace LogixInterfaceDotNet.Tests
         {
             Assert.Equal(typeof(int), LogixController.GetCIPType("dint"));
             Assert.Equal(typeof(string), LogixController.GetCIPType("STRING"));
-            Assert.Throws<Exception>(() => LogixController.GetCIPType("LINT"));
+            Assert.Equal(typeof(long), LogixController.GetCIPType("LINT"));
+            var plc = OpenController("127.0.0.1/ciptypes");
+            plc.WriteLWord("Mask", 18000000000000000000UL);
+            Assert.Equal(18000000000000000000UL, plc.ReadTag("Mask", LogixController.GetCIPType("LWORD")));
             Assert.Equal("True", LogixController.CIPTypeToString(true, typeof(bool)));
             Assert.True(LogixController.IsValidCIPType(typeof(double)));
             Assert.False(LogixController.IsValidCIPType(typeof(decimal)));
