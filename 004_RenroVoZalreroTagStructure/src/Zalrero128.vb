@@ -27,14 +27,14 @@ Public Class Zalrero128
     Private Const RegexPattern_TagType As String = "([1-9]|1[0-5])"
     ''' <summary>HIN 1 Value [0-9 A-Z a-z]{3}</summary>
     Private Const RegexPattern_HIN1 As String = "([A-Z,a-z,0-9]{3})"
-    ''' <summary>HIN 2 Value ([1-9]|[1-9][0-9]|[1-9][1-9][0-9]|[1-9][1-9][1-9][0-9]|[1-9][1-9][1-9][1-9][0-9])</summary>
-    Private Const RegexPattern_HIN2 As String = "([1-9]|[1-9][0-9]|[1-9][1-9][0-9]|[1-9][1-9][1-9][0-9]|[1-9][1-9][1-9][1-9][0-9])"
+    ''' <summary>HIN 2 Value ([1-9][0-9]{0,4})</summary>
+    Private Const RegexPattern_HIN2 As String = "([1-9][0-9]{0,4})"
     ''' <summary>HIN 3 Value [0-9 A-Z a-z]{1}</summary>
     Private Const RegexPattern_HIN3 As String = "([A-Z,a-z,0-9]{1})"
-    ''' <summary>HIN 4 Value ([1-9]|[1-9][0-9]|[1-9][1-9][0-9])</summary>
-    Private Const RegexPattern_HIN4 As String = "([1-9]|[1-9][0-9]|[1-9][1-9][0-9])"
+    ''' <summary>HIN 4 Value ([1-9][0-9]{0,2})</summary>
+    Private Const RegexPattern_HIN4 As String = "([1-9][0-9]{0,2})"
 
-    ''' <summary>Zalrero-128 URI Tag Body Regular Expression Pattern [0-3].([1-9]|1[0-5]).[A-Z,a-z,0-9]{3}.([1-9]|[1-9][0-9]|[1-9][1-9][0-9]|[1-9][1-9][1-9][0-9]|[1-9][1-9][1-9][1-9][0-9]).[A-Z,a-z,0-9]{1}.([1-9]|[1-9][0-9]|[1-9][1-9][0-9])</summary>
+    ''' <summary>Zalrero-128 URI Tag Body Regular Expression Pattern [0-3].([1-9]|1[0-5]).[A-Z,a-z,0-9]{3}.([1-9][0-9]{0,4}).[A-Z,a-z,0-9]{1}.([1-9][0-9]{0,2})</summary>
     Public Const UriRegexPatternTagBody As String = RegexPattern_FilterValue &
         "\." & RegexPattern_TagType &
         "\." & RegexPattern_HIN1 &

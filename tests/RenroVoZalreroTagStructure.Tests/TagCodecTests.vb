@@ -31,6 +31,10 @@ Public Class TagCodecTests
         Assert.Equal(("ABC12345D678", Zalrero128.TagType.Fiberglass, Zalrero128.FilterValues.Grouping), (back.HIN, back.Tag_Type, back.FilterValue))
         Assert.Equal("urn:napex:tag:zalrero-128:1.Fiberglass.ABC12345D678", back.GetTagUriString())
         Assert.Equal(tag, Zalrero128.ParseTagEncodingURI("zalrero-128:1.3.ABC.12345.D.678"))
+        For Each hin In {"ZAL10001A626", "ZAL01050A105"}
+            Dim pontoon As New Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, hin)
+            Assert.Equal(pontoon, Zalrero128.ParseTagEncodingURI($"urn:napex:tag:zalrero-128:0.1.ZAL.{pontoon.HIN_2}.A.{pontoon.HIN_4}"))
+        Next
         Assert.Null(ZalreroTrl128.TryConvertTagHexToZalreroTrl128(tag.GetHexStringFull()))
     End Sub
 
