@@ -624,10 +624,10 @@ Public Class LLRPControl
 
             RaiseEvent ConnectionStatusChanged(True)
 
-            ' mReadEnabled keeps the host's last read request across a reconnect, so the state
-            ' returns to Running or Idle to match it.
+            ' mReadEnabled keeps the host's last read request across a reconnect, so reading is
+            ' resumed as EnableRead does (Running, or Faulted if that fails), or the state is Idle.
             If (mReadEnabled) Then
-                ChangeState(CtrlState.Running)
+                ChangeState(If(HandleEnableRead(), CtrlState.Running, CtrlState.Faulted))
             Else
                 ChangeState(CtrlState.Idle)
             End If

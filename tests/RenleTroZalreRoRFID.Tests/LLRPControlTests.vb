@@ -39,8 +39,8 @@ Public Class ReaderRig
     End Sub
 
     ''' <summary>Puts the tag into the reader's field on antenna 1, as a user's typed line does.</summary>
-    Public Sub PutInField(ByVal Tag As EPCMemory)
-        Reader.Command("add " & Tag.ProtocolControl.ToString("X4") & " " & ArrayEx.AsString(Tag.GetEPCData(), "X4") & " 1")
+    Public Sub PutInField(ByVal Tag As EPCMemory, Optional ByVal Into As ReaderServer = Nothing)
+        Call If(Into, Reader).Command("add " & Tag.ProtocolControl.ToString("X4") & " " & ArrayEx.AsString(Tag.GetEPCData(), "X4") & " 1")
     End Sub
 
     Public Sub TakeOut(ByVal Tag As EPCMemory)
@@ -129,6 +129,22 @@ Public Class LLRPControlTests
             Dim Trailer = Assert.Single(Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_New))
             Assert.Equal("5ABCDEFGHJK000123", Trailer.SmokerTrlTag.VIN)
             Assert.Null(Trailer.SmokerTag)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReaderDroppedWhileReading_ResumesReadingWhenBackOnSamePort()
+        Using Rig As New ReaderRig()
+            Rig.EnableRead()
+            Assert.True(ReaderRig.WaitFor(Function() Not Rig.Control.IsIdle))
+            Dim Port As Integer = Rig.Reader.Port
+            Rig.Reader.Dispose()
+            Assert.True(ReaderRig.WaitFor(Function() Rig.Connected.Contains(False)))
+            Using Again As New ReaderServer(Port)
+                Again.Start()
+                Rig.PutInField(New Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ZAL10001A626"), Again)
+                Assert.True(ReaderRig.WaitFor(Function() Rig.Seen(Function(r) r.ErrCode = ErrorCode.TagRead_New AndAlso r.SmokerTag.HIN = "ZAL10001A626").Count = 1))
+            End Using
         End Using
     End Sub
 End Class
