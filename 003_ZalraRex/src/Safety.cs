@@ -99,9 +99,8 @@ namespace ZalraRex
             }
 
             DoorLocks = null;
-            // Cancel starts out equal to the enable input's current state, so a system that is
-            // already enabled at startup begins cancelled.
-            _cancel = _systemEnable.On;
+            // Cancel starts out set while the enable input is off.
+            _cancel = !_systemEnable.On;
 
         }
 

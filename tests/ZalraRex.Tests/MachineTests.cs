@@ -106,6 +106,21 @@ namespace ZalraRex.Tests
         }
 
         [Fact]
+        public void SafetyEnabledAtStartRunsAndDisabledRefuses()
+        {
+            var done = new ConcurrentQueue<IEventArgs>();
+            foreach (var enabled in new[] { true, false })
+            {
+                var extended = new InputPoint(1, "Extended", "I:1");
+                var safety = new SafetySystem("Safety", false, null, new InputPoint(enabled, 0, "Enable", "I:0", 0), null);
+                var cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(1, "Extend", (extended, true)), 2000, 0, safety);
+                cylinder.StateMachineCompleteEvent += done.Enqueue;
+                cylinder.ExtendCylinder();
+                Assert.Equal(enabled ? "Clamp Completed" : "Safety System Not Enabled", Await(done).Description);
+            }
+        }
+
+        [Fact]
         public void InvertedInputShowsItsForceAndReturnsToTheControllerState()
         {
             var input = new InputPoint(5, "Guard", "I:5", true);
