@@ -239,13 +239,13 @@ namespace ZalraRex
         {
             if (_stackerOverTravelInput.Off)
             {
-                // Requests the lock, then polls up to 10 x 100 ms (about 1 s) for the locked input
-                // before moving.
-                _door.DoorLockOutput.TurnOn();
+                // With a door, requests the lock, then polls up to 10 x 100 ms (about 1 s) for the
+                // locked input before moving.
+                _door?.DoorLockOutput.TurnOn();
                 MoveSpeed = Speeds.FAST;
                 for (int i = 0; i < 10; i++)
                 {
-                    if (_door.DoorLockedInput.On)
+                    if (_door == null || _door.DoorLockedInput.On)
                     {
                         break;
                     }
@@ -263,11 +263,11 @@ namespace ZalraRex
             // Only moves when not already at the empty position.
             if (_stackerEmptyInput.Off)
             {
-                _door.DoorLockOutput.TurnOn();
+                _door?.DoorLockOutput.TurnOn();
                 MoveSpeed = Speeds.FAST;
                 for (int i = 0; i < 10; i++)
                 {
-                    if (_door.DoorLockedInput.On)
+                    if (_door == null || _door.DoorLockedInput.On)
                     {
                         break;
                     }

@@ -250,5 +250,20 @@ namespace ZalraRex.Tests
             Assert.Equal(3, Assert.Single(part.TestResults).StationNumber);
             Assert.False(station.Status.Flag);
         }
+
+        [Fact]
+        public void DoorlessStackerMovesToTheBottom()
+        {
+            var overTravel = new InputPoint(2, "OverTravel", "I:2");
+            var down = Wire(2, "Down");
+            var stacker = new StateMachineStacker("Stacker", null, new InputPoint(1, "Empty", "I:1"), overTravel, Wire(1, "Up"),
+                down, Wire(3, "Clockwise"), Wire(4, "Slow"), 2000, 2000);
+            var done = new ConcurrentQueue<IEventArgs>();
+            stacker.MoveToBottomComplete += done.Enqueue;
+            stacker.MoveToBottom();
+            WaitUntil(() => down.On);
+            overTravel.UpdateStateFromController(true);
+            Assert.Equal("At Bottom", Await(done).Description);
+        }
     }
 }
