@@ -405,6 +405,7 @@ namespace ZalraRex
                     return false;
                 }
                 _inProcess = true;
+                _error = string.Empty;
                 _signalError = SignalError;
                 bool Skiped = false;
                 SetupSafetyManager();

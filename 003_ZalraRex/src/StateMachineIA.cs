@@ -606,13 +606,14 @@ namespace ZalraRex
 
         /// <summary>
         /// Drops both triggers and the position outputs so no motion command stays active after a
-        /// fault.
+        /// fault; the old position is then the one the slide reports.
         /// </summary>
         protected override void OnError()
         {
             _outputHomeTrigger.State = false;
             _outputTrigger.State = false;
             ClearOutputPositions();
+            GetCurrentPosition();
         }
 
         #endregion

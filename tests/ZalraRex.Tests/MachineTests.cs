@@ -265,5 +265,30 @@ namespace ZalraRex.Tests
             overTravel.UpdateStateFromController(true);
             Assert.Equal("At Bottom", Await(done).Description);
         }
+
+        [Fact]
+        public void FailedSlideMoveIsRetried()
+        {
+            var bit0 = new InputPoint(true, 7, "Bit0", "I:7", 0); // the slide stands at 1
+            var end = new InputPoint(true, 9, "PositionEnd", "I:9", 0);
+            var trigger = Wire(33, "Trigger", (end, false));
+            int moves = 0;
+            trigger.WriteBack += (address, on, name) => { if (on) moves++; };
+            var slide = new StateMachineIA("Slide", 2000, EnabledSafety(new InputPoint(0, "Enable", "I:0")), new List<InputPoint> { bit0 },
+                new InputPoint(8, "Move", "I:8"), end, new InputPoint(true, 5, "ServoOn", "I:5", 0), new InputPoint(6, "HomeEnd", "I:6"),
+                new InputPoint(true, 10, "Alarm", "I:10", 0), new List<OutputPoint> { Wire(30, "Position0") }, Wire(31, "Servo"),
+                Wire(32, "Reset"), trigger, Wire(34, "Stop"), Wire(35, "Home"), new List<int>());
+            var done = new ConcurrentQueue<IEventArgs>();
+            slide.StateMachineCompleteEvent += done.Enqueue;
+            slide.Init();
+            Assert.False(Await(done).IsError);
+            foreach (var (position, fails) in new[] { (0, true), (0, true), (1, false) }) // 0 is not reached; 1 is where it stands
+            {
+                slide.SetPosition(position);
+                slide.MoveToPosition();
+                Assert.Equal(fails, Await(done).IsError);
+            }
+            Assert.Equal(2, moves);
+        }
     }
 }
