@@ -29,7 +29,8 @@ namespace ZalraRex
                 return;
             }
 
-            _stateMachine.CurrentPart = Part;
+            if (!_isEmpty)
+                _stateMachine.CurrentPart = Part;
 
             Run();
         }

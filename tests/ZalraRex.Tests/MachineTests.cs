@@ -290,5 +290,15 @@ namespace ZalraRex.Tests
             }
             Assert.Equal(2, moves);
         }
+
+        [Fact]
+        public void EmptyStationCompletesWithAPart()
+        {
+            var station = new Station("Unload", 4, true);
+            var complete = new ConcurrentQueue<IEventArgs>();
+            station.StationCompleteEvent += (s, e) => complete.Enqueue(e);
+            station.Run(new PartBase("P-2"));
+            Assert.Equal("Empty Station -- Already done", Await(complete).Description);
+        }
     }
 }
