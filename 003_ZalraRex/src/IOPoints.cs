@@ -38,12 +38,13 @@ namespace ZalraRex
         /// <param name="state"></param>
         public void UpdateStateFromController(bool state)
         {
-            // While forced, the value read from the controller is only kept in _saveState, to be
-            // applied when the force is cancelled, and no update event is raised. When not forced,
-            // the invert flag is applied and listeners are notified on the thread pool even if the
-            // state did not change.
+            // While forced, an input's value read from the controller is only kept in _saveState, to
+            // be applied when the force is cancelled, and no update event is raised (an output's
+            // read-back is its forced value: _saveState keeps what the program asked). When not
+            // forced, the invert flag is applied and listeners are notified on the thread pool even
+            // if the state did not change.
             if (this.IsForced)
-                _saveState = state;
+                _saveState = this is InputPoint ? state : _saveState;
 
             else
             {
@@ -67,14 +68,16 @@ namespace ZalraRex
         public virtual void ForceState(bool state)
         {
             // The invert turns the shown state into the controller's, which UpdateStateFromController
-            // below inverts back while IsForced is still false. _saveState keeps the controller's
-            // state, as CancelForce hands it to UpdateStateFromController.
+            // below inverts back while IsForced is false. _saveState keeps the controller's
+            // state from before the first force, as CancelForce hands it to UpdateStateFromController.
             if (this._invert)
             {
                 state = !state;
             }
 
-            _saveState = this._invert ? !_state : _state;
+            if (!this.IsForced)
+                _saveState = this._invert ? !_state : _state;
+            this.IsForced = false;
             if (this._state != state)
             {
                 this._state = state;
@@ -511,11 +514,11 @@ namespace ZalraRex
         /// <param name="state"></param>
         public override void ForceState(bool state)
         {
-            // IsForced is cleared first so that the State setter sends the requested value to the
-            // controller rather than storing it in _saveState.
-            IsForced = false;
-            State = state;
+            // Written as the State setter would (only on a change), but after the base call has
+            // kept the program's value in _saveState and set IsForced, so the read-back can't reach it.
+            bool write = state != this._state;
             base.ForceState(state);
+            if (write) { this.WriteState(state); }
         }
 
         /// <summary>
@@ -523,10 +526,10 @@ namespace ZalraRex
         /// </summary>
         public override void CancelForce()
         {
-            // Writes _saveState after the base call has cleared IsForced. Since WriteState runs
-            // only on a change, the write is skipped if _saveState equals the current state.
+            // Writes _saveState, the value the program last asked for, after the base call has
+            // cleared IsForced and shown it.
             base.CancelForce();
-            this.State = _saveState;
+            this.WriteState(_saveState);
         }
 
         /// <summary>

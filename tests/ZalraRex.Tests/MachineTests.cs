@@ -145,6 +145,27 @@ namespace ZalraRex.Tests
         }
 
         [Fact]
+        public void ReforcedPointsReturnToTheSensorAndProgramStates()
+        {
+            var input = new InputPoint(5, "Guard", "I:5", true);
+            input.UpdateStateFromController(false);
+            input.ForceState(true);
+            input.ForceState(false);
+            Assert.False(input.State);
+            input.CancelForce();
+            Assert.True(input.State);
+
+            var plc = false;
+            var output = Wire(6, "Horn");
+            output.WriteBack += (address, on, name) => plc = on;
+            output.ForceOn();
+            WaitUntil(() => plc);
+            output.ForceOn();
+            output.CancelForce();
+            WaitUntil(() => !plc && output.Off);
+        }
+
+        [Fact]
         public void CountersTimersAndSwitchesFollowTheirInputs()
         {
             var batch = new BatchCounter("Batch");
