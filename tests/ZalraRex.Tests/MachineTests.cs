@@ -106,6 +106,21 @@ namespace ZalraRex.Tests
         }
 
         [Fact]
+        public void SafetyEnabledAtStartRunsAndDisabledRefuses()
+        {
+            var done = new ConcurrentQueue<IEventArgs>();
+            foreach (var enabled in new[] { true, false })
+            {
+                var extended = new InputPoint(1, "Extended", "I:1");
+                var safety = new SafetySystem("Safety", false, null, new InputPoint(enabled, 0, "Enable", "I:0", 0), null);
+                var cylinder = new StateMachineAirCylinder("Clamp", extended, null, Wire(1, "Extend", (extended, true)), 2000, 0, safety);
+                cylinder.StateMachineCompleteEvent += done.Enqueue;
+                cylinder.ExtendCylinder();
+                Assert.Equal(enabled ? "Clamp Completed" : "Safety System Not Enabled", Await(done).Description);
+            }
+        }
+
+        [Fact]
         public void InvertedInputShowsItsForceAndReturnsToTheControllerState()
         {
             var input = new InputPoint(5, "Guard", "I:5", true);
@@ -127,6 +142,27 @@ namespace ZalraRex.Tests
             input.CancelForce();
             Assert.True(input.State);
 
+        }
+
+        [Fact]
+        public void ReforcedPointsReturnToTheSensorAndProgramStates()
+        {
+            var input = new InputPoint(5, "Guard", "I:5", true);
+            input.UpdateStateFromController(false);
+            input.ForceState(true);
+            input.ForceState(false);
+            Assert.False(input.State);
+            input.CancelForce();
+            Assert.True(input.State);
+
+            var plc = false;
+            var output = Wire(6, "Horn");
+            output.WriteBack += (address, on, name) => plc = on;
+            output.ForceOn();
+            WaitUntil(() => plc);
+            output.ForceOn();
+            output.CancelForce();
+            WaitUntil(() => !plc && output.Off);
         }
 
         [Fact]
@@ -234,6 +270,56 @@ namespace ZalraRex.Tests
             Assert.False(Await(complete).IsError);
             Assert.Equal(3, Assert.Single(part.TestResults).StationNumber);
             Assert.False(station.Status.Flag);
+        }
+
+        [Fact]
+        public void DoorlessStackerMovesToTheBottom()
+        {
+            var overTravel = new InputPoint(2, "OverTravel", "I:2");
+            var down = Wire(2, "Down");
+            var stacker = new StateMachineStacker("Stacker", null, new InputPoint(1, "Empty", "I:1"), overTravel, Wire(1, "Up"),
+                down, Wire(3, "Clockwise"), Wire(4, "Slow"), 2000, 2000);
+            var done = new ConcurrentQueue<IEventArgs>();
+            stacker.MoveToBottomComplete += done.Enqueue;
+            stacker.MoveToBottom();
+            WaitUntil(() => down.On);
+            overTravel.UpdateStateFromController(true);
+            Assert.Equal("At Bottom", Await(done).Description);
+        }
+
+        [Fact]
+        public void FailedSlideMoveIsRetried()
+        {
+            var bit0 = new InputPoint(true, 7, "Bit0", "I:7", 0); // the slide stands at 1
+            var end = new InputPoint(true, 9, "PositionEnd", "I:9", 0);
+            var trigger = Wire(33, "Trigger", (end, false));
+            int moves = 0;
+            trigger.WriteBack += (address, on, name) => { if (on) moves++; };
+            var slide = new StateMachineIA("Slide", 2000, EnabledSafety(new InputPoint(0, "Enable", "I:0")), new List<InputPoint> { bit0 },
+                new InputPoint(8, "Move", "I:8"), end, new InputPoint(true, 5, "ServoOn", "I:5", 0), new InputPoint(6, "HomeEnd", "I:6"),
+                new InputPoint(true, 10, "Alarm", "I:10", 0), new List<OutputPoint> { Wire(30, "Position0") }, Wire(31, "Servo"),
+                Wire(32, "Reset"), trigger, Wire(34, "Stop"), Wire(35, "Home"), new List<int>());
+            var done = new ConcurrentQueue<IEventArgs>();
+            slide.StateMachineCompleteEvent += done.Enqueue;
+            slide.Init();
+            Assert.False(Await(done).IsError);
+            foreach (var (position, fails) in new[] { (0, true), (0, true), (1, false) }) // 0 is not reached; 1 is where it stands
+            {
+                slide.SetPosition(position);
+                slide.MoveToPosition();
+                Assert.Equal(fails, Await(done).IsError);
+            }
+            Assert.Equal(2, moves);
+        }
+
+        [Fact]
+        public void EmptyStationCompletesWithAPart()
+        {
+            var station = new Station("Unload", 4, true);
+            var complete = new ConcurrentQueue<IEventArgs>();
+            station.StationCompleteEvent += (s, e) => complete.Enqueue(e);
+            station.Run(new PartBase("P-2"));
+            Assert.Equal("Empty Station -- Already done", Await(complete).Description);
         }
     }
 }
