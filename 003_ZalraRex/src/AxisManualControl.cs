@@ -250,24 +250,20 @@ namespace ZalraRex
 
         private void btnHome_Click(object sender, EventArgs e)
         {
-            // Handlers are attached before the obstruction check, so they stay subscribed even
-            // when the move is refused.
-            _axis.ErrorEvent += _axis_ErrorEvent;
-            _axis.HomeCompleteEvent += _axis_HomeCompleteEvent;
-
             if (!IsObstructed())
             {
+                _axis.ErrorEvent += _axis_ErrorEvent;
+                _axis.HomeCompleteEvent += _axis_HomeCompleteEvent;
                 _axis.Home();
             }
         }
 
         private void btnGoCommandMove_Click(object sender, EventArgs e)
         {
-            _axis.ErrorEvent += _axis_ErrorEvent;
-            _axis.MotionCompleteEvent += _axis_MotionCompleteEvent;
-
             if (!IsObstructed())
             {
+                _axis.ErrorEvent += _axis_ErrorEvent;
+                _axis.MotionCompleteEvent += _axis_MotionCompleteEvent;
                 if (rdbtnAbsMove.Checked)
                 {
                     _axis.AbsoluteMove((double)this.numericUpDownMoveUnits.Value);

@@ -203,7 +203,7 @@ namespace ZalraRex.Tests
             public string PositionUnits { get; set; } = "mm";
             public string VelocityUnits { get; set; } = "mm/s";
             public bool IsEnabled => true;
-            public bool CheckObstructed => false;
+            public bool CheckObstructed { get; set; }
             public event MotionCompleteEventHandler HomeCompleteEvent;
             public event MotionCompleteEventHandler MotionCompleteEvent;
             public event EnhancedEventHandler ErrorEvent { add { } remove { } }
@@ -272,6 +272,25 @@ namespace ZalraRex.Tests
                 Field<Button>(readerPanel, "btnRFIDAutoScan").PerformClick();
                 Assert.Equal(new[] { "Scan 1000" }, device.Calls);
                 Assert.Contains("BOAT-42", Field<TextBox>(readerPanel, "richTextBoxRFID").Text);
+            }
+        }
+
+        [Fact] // a move refused for an obstruction leaves no handlers behind: the next move opens one box
+        public void RefusedMovesLeaveOneBoxPerGoodMove()
+        {
+            var device = new Device { CheckObstructed = true };
+            var panel = new AxisManualControl();
+            panel.Init(device);
+            var messages = new List<string>();
+            using (var form = Show(panel))
+            using (Dismiss(messages, form))
+            {
+                Field<Button>(panel, "btnGoCommandMove").PerformClick();
+                Field<Button>(panel, "btnHome").PerformClick();
+                device.CheckObstructed = false;
+                Field<Button>(panel, "btnGoCommandMove").PerformClick();
+                Field<Button>(panel, "btnHome").PerformClick();
+                Assert.Equal(new[] { "Error: Axis Obstruction", "Error: Axis Obstruction", "Motion Completed", "Home Completed" }, messages);
             }
         }
 
