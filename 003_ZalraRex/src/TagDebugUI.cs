@@ -251,12 +251,13 @@ namespace ZalraRex
         }
         /// <summary>
         /// FullRowSelect with MultiSelect off means the selected cells are this row's name and
-        /// value, in column order.
+        /// value, in column order. Mono also raises this while only one cell of the row is
+        /// selected, so it waits for both.
         /// </summary>
         private void dgvTags_SelectionChanged(object sender, EventArgs e)
         {
             DataGridViewSelectedCellCollection selectedCells = dgvTags.SelectedCells;
-            if (selectedCells.Count == 0)
+            if (selectedCells.Count < 2)
             {
                 return;
             }

@@ -60,6 +60,35 @@ namespace ZalraRex.Tests
             Assert.Empty(errors);
         }
 
+        [Fact] // a clicked row fills the name and value boxes (Mono raises SelectionChanged before the whole row is selected)
+        public void ClickedTagRowIsTheOneWritten()
+        {
+            var plc = new LogixController("127.0.0.1/tagclick");
+            plc.OpenDevice();
+            plc.WriteTag("Speed", 5);
+            plc.WriteTag("Count", 7);
+            var manager = new LogixInterfaceTagManager();
+            manager.Init("PLC", 20, new List<Tag> { new Tag(1, "Speed", 0), new Tag(2, "Count", 0) }, new LogixController("127.0.0.1/tagclick"));
+            manager.Connect();
+            var ui = new TagDebugUI();
+            ui.Init(manager);
+            using (var form = Show(ui))
+            {
+                var grid = Field<DataGridView>(ui, "dgvTags");
+                foreach (var name in new[] { "Speed", "Count" })
+                {
+                    var cell = grid.GetCellDisplayRectangle(0, grid.Rows.Cast<DataGridViewRow>().First(r => name.Equals(r.Cells[0].Value)).Index, false);
+                    Kit.Invoke(grid, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
+                    Kit.Invoke(grid, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
+                }
+                Field<TextBox>(ui, "txtTagData").Text = "12";
+                Field<Button>(ui, "btnWrite").PerformClick();
+                WaitUntil(() => 12.Equals(plc.ReadTag("Count", typeof(int))));
+                Assert.Equal(5, plc.ReadTag("Speed", typeof(int)));
+            }
+            manager.IsActive = false;
+        }
+
         [Fact]
         public void TraceReachesLoggerWindowsAndLogFile()
         {
