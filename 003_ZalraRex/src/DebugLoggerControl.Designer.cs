@@ -235,6 +235,8 @@ namespace ZalraRex
             this.txtStatusLog.CustomButton.Theme = MetroFramework.MetroThemeStyle.Light;
             this.txtStatusLog.CustomButton.UseSelectable = true;
             this.txtStatusLog.CustomButton.Visible = false;
+            this.txtStatusLog.ContextMenu = null; // Mono's own text box menu would win over the strip
+            this.txtStatusLog.ContextMenuStrip = this.contextMenuStatusLog;
             this.txtStatusLog.Dock = System.Windows.Forms.DockStyle.Fill;
             this.txtStatusLog.Lines = new string[0];
             this.txtStatusLog.Location = new System.Drawing.Point(0, 110);

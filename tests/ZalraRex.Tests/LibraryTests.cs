@@ -144,6 +144,23 @@ namespace ZalraRex.Tests
             Assert.Contains(",Gate,Verbose,gate opened", File.ReadAllText(log));
         }
 
+        [Fact] // right-click on the status log opens the log's own menu (Clear, Select All...), not Mono's text box menu
+        public void StatusLogRightClickOpensItsMenu()
+        {
+            var logger = new DebugLoggerControl();
+            using (var form = Show(logger))
+            {
+                var box = Field<TextBox>(logger, "txtStatusLog");
+                // Mono's own menu would block here: a click beside it, posted from another thread, closes it
+                using (new System.Threading.Timer(_ => form.BeginInvoke((Action)(() =>
+                    Kit.Invoke(form, "WndProc", Message.Create(form.Handle, 0x201, IntPtr.Zero, IntPtr.Zero)))), null, 2000, -1))
+                    Kit.Invoke(box, "WndProc", Message.Create(box.Handle, 0x7B, box.Handle, (IntPtr)(-1))); // WM_CONTEXTMENU
+                var menu = Field<ContextMenuStrip>(logger, "contextMenuStatusLog");
+                WaitUntil(() => menu.Visible);
+                menu.Close();
+            }
+        }
+
         public class Settings { public string Name = "Boat ü"; public int Count = 3; }
 
         private class Variables : VariableManager
