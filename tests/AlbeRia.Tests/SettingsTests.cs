@@ -128,6 +128,18 @@ public class SettingsTests
         }
     }
 
+    [Fact] // P14: a "System" entry shows once: SystemDebug's own listener is "System", so debuglist.xml doesn't list it
+    public void DebugPageShowsSystemEntriesOnce()
+    {
+        using (var form = Form())
+        {
+            var logger = F<DebugLoggerControl>(F<SystemDebug>(form, "systemDebug"), "debugLoggerControlSystem");
+            F<CheckBox>(logger, "cbLogToFile").Checked = false;
+            new TraceEntry("system step", TraceLevel.Info, "System");
+            Assert.Single(F<TextBoxBase>(logger, "txtStatusLog").Text.Split('\n'), l => l.Contains("system step"));
+        }
+    }
+
     [Fact] // P15: the settings page's keyboard types into the editor that had the focus last
     public void KeyboardTargetsTheFocusedSettingsEditor()
     {
