@@ -8,7 +8,9 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Configuration;
 using System.ServiceModel;
+using System.ServiceModel.Configuration;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
@@ -49,6 +51,9 @@ namespace AlbeRia.Tests
         {
             string address = CoreService.AddressForPort(FreePort());
             _host = Core.Open(address);
+            // The program's endpoint (App.config, read by the Core client) points at this rig's Core.
+            var endpoints = ((ClientSection)ConfigurationManager.GetSection("system.serviceModel/client")).Endpoints;
+            endpoints.Cast<ChannelEndpointElement>().Single(e => e.Name == "netTcp_CoreMain").Address = new Uri(address);
             Token = Core.AuthenticateStation(Convert.ToBase64String(Encoding.UTF8.GetBytes("T|1"))).AuthToken;
             Reader.Start();
             int httpPort = FreePort();   // the external-address service: answers the caller's address
@@ -97,11 +102,11 @@ namespace AlbeRia.Tests
             gps.Start();
             Assert.True(WaitFor(() => _reader.IsIdle && gps.LocationValid), "reader or GPS not up");
             db.StartupCore(_reader.ActivationKey);   // as MainForm on the reader's Idle state
-            // The endpoint's address from App.config is replaced by the free port, as 007's RemoteUri allows.
-            var core = typeof(CoreDatabaseControl).GetField("_databaseControl", Any).GetValue(db);
-            ((CoreClientControl)typeof(CoreDatabase).GetField("_coreControl", Any).GetValue(core)).Restart(c.CoreControlEndPoint, address, _reader.ActivationKey);
             Form.StartMoveBoat();
-            Assert.True(WaitFor(() => F<Control>("lblOperatorCoreStatus").BackColor == Color.Green && net.IsInternetConnected), "Core or internet not up");
+            // Signed in at this rig's Core, subscribed (shown on the status board) and its first status sent.
+            var coreStatus = (Control)typeof(AlbeRia.Forms.HardwareStatus).GetField("lblCoreStatus", Any).GetValue(_status);
+            Assert.True(WaitFor(() => F<Control>("lblOperatorCoreStatus").BackColor == Color.Green && net.IsInternetConnected
+                && coreStatus.Text == "Core Status: Connected" && StatusSent(), 20000), "Core or internet not up");
         }
 
         public GoogleDynamicMapAPIController Map => IO.MapAPIController;
@@ -114,6 +119,7 @@ namespace AlbeRia.Tests
         public static void Click(DataGridView grid, int col, int row) =>
             typeof(DataGridView).GetMethod("OnCellClick", Any).Invoke(grid, new object[] { new DataGridViewCellEventArgs(col, row) });
         public ShippingDtl Line(string rowPointer) { lock (Core.Data) return Core.Data.Lines.Single(d => d.RowPointer == rowPointer); }
+        bool StatusSent() { lock (Core.Data) return Core.Data.Stations.Any(s => s.LastTransaction == "Status"); }
         public Observation[] Observed(Observation.ObservationType type) { lock (Core.Data) return Core.Data.Observations.Where(o => o.ObsType == type).ToArray(); }
 
         /// <summary>Refresh on the load list tab, then the load's group number clicked.</summary>
