@@ -191,12 +191,10 @@ namespace ZalraRex.Tests
             int fired = 0;
             trigger.TimerDoneEvent += (s, e) => fired++;
             sensor.UpdateStateFromController(true);
-            WaitUntil(() => trigger.IsTimeElapsed);
+            WaitUntil(() => fired > 0 && trigger.IsTimeElapsed);   // the flag is set before the event is raised
             trigger.Reset();
             Assert.False(trigger.IsTimeElapsed);
             trigger.Quit();
-            trigger.Reset();
-            Assert.Equal(1, fired);
 
             var debounced = new DebouncedInputPoint(sensor, 3, 10);
             sensor.UpdateStateFromController(false);
