@@ -46,9 +46,10 @@ namespace CefSharp.WinForms
 
     public class ChromiumWebBrowser : Control
     {
-        private const int MaxLines = 200;
+        private const int MaxLines = 20;
         private readonly TextBox _text = new TextBox { Multiline = true, ReadOnly = true, Dock = DockStyle.Fill, ScrollBars = ScrollBars.Vertical };
         private readonly List<string> _lines = new List<string>();
+        private bool _showPending;
 
         public ChromiumWebBrowser()
         {
@@ -81,13 +82,16 @@ namespace CefSharp.WinForms
             ConsoleMessage?.Invoke(this, new ConsoleMessageEventArgs(script, Address, 0));
         }
 
-        /// <summary>Shows the address, then the lines it was handed, newest first.</summary>
+        /// <summary>Shows the address, then the lines it was handed, newest first. Lines that come
+        /// while a redraw is still queued join that redraw (Mono lays the whole box out each time).</summary>
         private void Show(string line)
         {
             lock (_lines)
             {
                 _lines.Insert(0, line);
                 if (_lines.Count > MaxLines) _lines.RemoveAt(MaxLines);
+                if (IsHandleCreated && _showPending) return;
+                _showPending = IsHandleCreated;
             }
             if (!IsHandleCreated) { _text.Lines = ShownLines(); return; }
             BeginInvoke(new MethodInvoker(() => _text.Lines = ShownLines()));
@@ -95,7 +99,11 @@ namespace CefSharp.WinForms
 
         private string[] ShownLines()
         {
-            lock (_lines) return new[] { "Address: " + Address }.Concat(_lines).ToArray();
+            lock (_lines)
+            {
+                _showPending = false;
+                return new[] { "Address: " + Address }.Concat(_lines).ToArray();
+            }
         }
     }
 }
