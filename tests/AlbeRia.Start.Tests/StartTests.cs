@@ -217,11 +217,11 @@ namespace AlbeRia.Tests
                 WaitUntil(() => reader.IsIdle && gps.LocationValid);
                 core.StartupCore(reader.ActivationKey);
                 reader.EnableRead();
-                WaitUntil(() => !reader.IsIdle && _core.Data.Stations.Any(s => s.StnStatus.IsOnLine));
+                WaitUntil(() => !reader.IsIdle && StationOnLine());
 
                 io.ShutdownAll();
 
-                WaitUntil(() => reader.IsIdle && _core.Data.Stations.Single().LastTransaction == "Log Off");
+                WaitUntil(() => { lock (_core.Data) return reader.IsIdle && _core.Data.Stations.Single().LastTransaction == "Log Off"; });
                 Assert.False(gps.IsStarted);
                 Assert.False(monitor.IsStarted);
             }
