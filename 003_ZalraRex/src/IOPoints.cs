@@ -44,8 +44,10 @@ namespace ZalraRex
             // forced, the invert flag is applied and listeners are notified on the thread pool even
             // if the state did not change.
             if (this.IsForced)
-                _saveState = this is InputPoint ? state : _saveState;
-
+            {
+                if (this is InputPoint)
+                    _saveState = state;
+            }
             else
             {
                 // Invert states of points for proper presentation of indicators and functionality.
