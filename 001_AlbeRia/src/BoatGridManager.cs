@@ -724,7 +724,8 @@ namespace AlbeRia
         }
 
         /// <summary>
-        /// Only marker-checkbox changes act here. The hard-coded columns 5 (status) and 3 (type)
+        /// Only marker-checkbox and remove-marker changes act here; a remove-marker change takes the
+        /// marker and the row away. The hard-coded columns 5 (status) and 3 (type)
         /// follow the value order used in AddBoatToGrid.
         /// </summary>
         private void _boatGrid_CellValueChanged(object sender, DataGridViewCellEventArgs e)

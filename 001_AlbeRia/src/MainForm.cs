@@ -525,7 +525,7 @@ namespace AlbeRia
             bool success = newState.SaveToFile(appStateFilePath, ref errorMessage);
             if (success)
             {
-                // The saved object becomes the global state only after the write succeeds.
+                // The object saved is the global state itself, so it stays the global state.
                 ProgramControlGlobal.GlobalState = newState;
             }
             else

@@ -34,8 +34,8 @@ namespace ZalraRex
         private WaitFor WaitForDoor;
 
         /// <summary>
-        /// Starts in MoveToOverTravel at slow speed; without the Door overload _door stays null, so
-        /// every state-machine move fails early in DoorLockUnlock.
+        /// Starts in MoveToOverTravel at slow speed; without the Door overload _door stays null, and
+        /// DoorLockUnlock then lets every state-machine move go without a door.
         /// </summary>
         public StateMachineStacker(string Name, SafetySystem Safety, InputPoint StackerEmpty, InputPoint StackerOverTravel, OutputPoint StackerMoveUp,
             OutputPoint StackerMoveDown, OutputPoint StackerDirectionClockWise, OutputPoint StackerMoveSlow, int StackerMoveTimeoutMS,
@@ -321,7 +321,7 @@ namespace ZalraRex
 
         private void MoveUpNextStarterThread(object data)
         {
-            // The door must lock first; a stacker without a door never moves through this path.
+            // The door must lock first; a stacker without a door moves straight away.
             if (!DoorLockUnlock(true))
             {
                 return;

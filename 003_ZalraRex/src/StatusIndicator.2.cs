@@ -770,8 +770,8 @@ namespace ZalraRex
                         }
                         break;
                     default:
-                        // Only values outside the enum reach this branch. It sets the lamp to
-                        // green, and the Tag then stores that out-of-range value.
+                        // Colors.Original and values outside the enum reach this branch. It sets
+                        // the lamp to green, and the Tag then stores the value given.
                         LabelIndicator.BackgroundImage = Properties.Resources.bullet_ball_glass_green;
                         break;
                 }
