@@ -6,6 +6,7 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.Serialization;
 using System.ServiceModel;
 using System.ServiceModel.Configuration;
 using System.Threading;
@@ -36,6 +37,8 @@ namespace AlbeRia.Tests
         private readonly CoreService _core = new CoreService(CoreData.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CoreData.xml")));
         private readonly ServiceHost _host;
         private readonly int _gpsPort = FreePort();
+        private readonly string _configFile;
+        private readonly byte[] _configBefore;
 
         public StartTests()
         {
@@ -55,8 +58,12 @@ namespace AlbeRia.Tests
             Set("EngineerPassword", Engineer);
             Set("RequireCredentials", true);
             Set("ApplicationFullScreen", false);
-            string folder = (string)typeof(AppConfig).GetMethod("GetCommonAppDataPath", Private).Invoke(new AppConfig(), null);
-            config.Save(Path.Combine(folder, "AlbeRia.config"));
+            // An AppConfig made with its constructor would write the defaults where no config is installed.
+            var unwritten = FormatterServices.GetUninitializedObject(typeof(AppConfig));
+            string folder = Directory.CreateDirectory((string)typeof(AppConfig).GetMethod("GetCommonAppDataPath", Private).Invoke(unwritten, null)).FullName;
+            _configFile = Path.Combine(folder, "AlbeRia.config");
+            _configBefore = File.Exists(_configFile) ? File.ReadAllBytes(_configFile) : null;
+            config.Save(_configFile);
             AppConfigManager.Initialize();
             ProgramControlGlobal.GlobalState = new ApplicationState();
             ProgramControlGlobal.ShutdownFlag = false;
@@ -66,6 +73,8 @@ namespace AlbeRia.Tests
         {
             _host.Abort();
             _reader.Dispose();
+            // The installed config goes back as it was, or goes where there was none.
+            if (_configBefore != null) File.WriteAllBytes(_configFile, _configBefore); else File.Delete(_configFile);
         }
 
         private static int FreePort()

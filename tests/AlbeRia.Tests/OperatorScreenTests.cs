@@ -66,7 +66,7 @@ namespace AlbeRia.Tests
             }) { IsBackground = true }.Start();
             OperatorInterfaceForm.selectedShipList = null;
 
-            AppConfigManager.Initialize();
+            SettingsTests.UseConfigCopy();
             AppConfig c = AppConfigManager.Configuration;
             c.RFIDReaderIPAddress = "127.0.0.1:" + Reader.Port;
             c.RFIDReaderConnectionAcquiredDebounceCount = 3;

@@ -20,7 +20,10 @@ public class SettingsTests
 {
     static readonly string ConfigFile = Path.Combine(Path.GetTempPath(), $"alberia-settings-{Process.GetCurrentProcess().Id}.config");
 
-    public SettingsTests()
+    public SettingsTests() => UseConfigCopy();
+
+    /// <summary>AppConfigManager reads a fresh copy of the stand-ins' config, never the installed one.</summary>
+    internal static void UseConfigCopy()
     {
         File.Copy(Path.Combine(Root(), "stubs", "AlbeRia.config"), ConfigFile, true);
         var config = (AppConfig)FormatterServices.GetUninitializedObject(typeof(AppConfig));
