@@ -89,10 +89,12 @@ namespace ZalraRex
 
         private void LockDoorStarterThread(object data)
         {
-            // Already locked ends successfully without driving the output.
+            // If feedback already reads locked, the output is still turned on so the command
+            // matches the state.
             if (CheckLocked())
             {
                 new TraceEntry("Door already locked", System.Diagnostics.TraceLevel.Verbose, _name);
+                Lock();
                 RaiseCompleteEvent();
                 return;
             }

@@ -59,11 +59,16 @@ namespace ZalraRex.Tests
 
             var closed = new InputPoint(true, 3, "Closed", "I:3", 0);
             var locked = new InputPoint(4, "Locked", "I:4");
-            var door = new StateMachineLockingDoor("Door", closed, locked, Wire(2, "Lock", (locked, true)), 2000, safety);
+            var lockOutput = Wire(2, "Lock", (locked, true));
+            var door = new StateMachineLockingDoor("Door", closed, locked, lockOutput, 2000, safety);
             door.StateMachineCompleteEvent += done.Enqueue;
             door.LockDoor();
             Assert.False(Await(done).IsError);
             Assert.True(locked.On);
+            lockOutput.UpdateStateFromController(false); // the output reads off while the feedback still reads locked
+            door.LockDoor();
+            Assert.False(Await(done).IsError);
+            WaitUntil(() => lockOutput.On); // the output follows its write-back
 
             var servoOn = new InputPoint(5, "ServoOn", "I:5");
             var homeEnd = new InputPoint(6, "HomeEnd", "I:6");
