@@ -72,6 +72,8 @@ namespace ZalraRex
                     lstboxSteps.Items.Clear();
                 }
             }));
+            _sm.StateMachineCompleteEvent -= _sm_StateMachineCompleteEvent;
+            _sm.StateMachineStatusEvent -= _sm_StateMachineStatusEvent;
             _sm.StateMachineCompleteEvent += new EnhancedEventHandler(_sm_StateMachineCompleteEvent);
             _sm.StateMachineStatusEvent += new EnhancedEventHandler(_sm_StateMachineStatusEvent);
 
