@@ -92,7 +92,7 @@ namespace ZalraRex
 			}
 			catch (Exception e)
 			{
-				string errorString = String.Format("{0}", e.Message);
+				string errorString = e.Message;
 				new TraceEntry(TraceLevel.Verbose, _name, "Error Connecting: {0}", errorString);
 				ConnectionCompleteEvent?.Invoke(new ErrorEventArgs(_name, "Connection Error: " + errorString));
 			}
@@ -102,7 +102,7 @@ namespace ZalraRex
 		{
 			// The queued flag is passed as TestIfAlreadyConnected. ReconnectAll passes true and
 			// skips connected items; ConnectAll passes false and calls Connect on every item.
-			bool forceReconnect = (bool)data;
+			bool testIfAlreadyConnected = (bool)data;
 
 			string concatenatedConnectionErrorMessages = String.Empty;
 			foreach (IConnectable connection in _connectionList)
@@ -113,7 +113,7 @@ namespace ZalraRex
 					break;
 				try
 				{
-					ConnectOne(connection, forceReconnect);
+					ConnectOne(connection, testIfAlreadyConnected);
 				}
 				catch (Exception e)
 				{
@@ -186,7 +186,7 @@ namespace ZalraRex
 			}
 			catch (Exception e)
 			{
-				string errorString = String.Format("{0}", e.Message);
+				string errorString = e.Message;
 				new TraceEntry(TraceLevel.Verbose, _name, "Error Disconnecting: {0}", errorString);
 				ConnectionCompleteEvent?.Invoke(new ErrorEventArgs(_name,  "Disconnection Error: "  + errorString));
 			}
@@ -195,7 +195,7 @@ namespace ZalraRex
 		private void DisconnectAll(object data)
 		{
 			// DisconnectAll always queues true, so items already disconnected are skipped.
-			bool forceDisonnect = (bool)data;
+			bool testIfAlreadyDisconnected = (bool)data;
 
 			string concatenatedConnectionErrorMessages = String.Empty;
 			foreach (IConnectable connection in _connectionList)
@@ -204,7 +204,7 @@ namespace ZalraRex
 					break;
 				try
 				{
-					DisconnectOne(connection, forceDisonnect);
+					DisconnectOne(connection, testIfAlreadyDisconnected);
 				}
 				catch (Exception e)
 				{

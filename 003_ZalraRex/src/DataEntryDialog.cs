@@ -30,8 +30,8 @@ namespace ZalraRex
             lblDirections.Text = Directions;
             this.Text = Caption;
             // Maximum is set before Minimum. Both take the current value with them if it falls
-            // outside, and an exception is thrown if the limits cross; if Max is below the default
-            // minimum of 0, setting Maximum first lowers Minimum too.
+            // outside; if Max is below the default minimum of 0, setting Maximum first lowers
+            // Minimum too.
             numericUpDownData.Maximum = (decimal)Max;
             numericUpDownData.Minimum = (decimal)Min;
             // The initial value is clamped into the range because assigning a value outside it

@@ -41,14 +41,14 @@ namespace ZalraRex
         {
             // The sample count that applies depends on the direction: leaving ON uses the off
             // count, leaving OFF uses the on count.
-            int c = 0;
+            int numberOfSamplesToTest = 0;
             if (_state == true)
-                c = _samplesToSwitchToOff;
+                numberOfSamplesToTest = _samplesToSwitchToOff;
             else
             {
-                c = _samplesToSwitchToOn;
+                numberOfSamplesToTest = _samplesToSwitchToOn;
             }
-            if (c == 1)
+            if (numberOfSamplesToTest == 1)
             {
                 if (state != _state)
                 {
@@ -86,33 +86,33 @@ namespace ZalraRex
         {
             // The timer is paused while sampling so a slow pass cannot overlap the next tick.
             _sampleTimer.Enabled = false;
-            bool allStatesMatch = false;
+            bool anySampleDiffers = false;
             bool inputState = _input.State;
-            int _numberOfSamplesToTest = 0;
+            int numberOfSamplesToTest = 0;
             if(_state == true)
-                _numberOfSamplesToTest = _samplesToSwitchToOff;
+                numberOfSamplesToTest = _samplesToSwitchToOff;
             else
             {
-                _numberOfSamplesToTest = _samplesToSwitchToOn;
+                numberOfSamplesToTest = _samplesToSwitchToOn;
             }
             
 
 
             // Counts of 1 or less are skipped here; only the direct change handler can switch
             // those.
-            if (_numberOfSamplesToTest > 1)
+            if (numberOfSamplesToTest > 1)
             {
                 foreach (bool state in _sampleList)
                 {
                     if (inputState != state)
                     {
-                        // Despite its name, this flag is set when a stored sample differs from the
-                        // current reading, which restarts the run with this reading alone.
-                        allStatesMatch = true;
+                        // A stored sample that differs from the current reading restarts the run
+                        // with this reading alone.
+                        anySampleDiffers = true;
                         break;
                     }
                 }
-                if (allStatesMatch)
+                if (anySampleDiffers)
                 {
                     _sampleList.Clear();
                     _sampleList.Add(inputState);
@@ -122,14 +122,14 @@ namespace ZalraRex
                     // The list is capped at the needed count, so a steady input keeps it full
                     // without growing. For example, with a count of 3 and a stable new value, the
                     // switch fires on the third matching tick.
-                    if (_sampleList.Count < _numberOfSamplesToTest)
+                    if (_sampleList.Count < numberOfSamplesToTest)
                     {
                         _sampleList.Add(_input.State);
                     }
 
                     if (_state != inputState)
                     {
-                        if (_sampleList.Count == _numberOfSamplesToTest)
+                        if (_sampleList.Count == numberOfSamplesToTest)
                         {
                             new TraceEntry("Changing State for debounced input " + Name + " to : " + (inputState == true ? "ON" : "OFF"), System.Diagnostics.TraceLevel.Info, "IO");
                             if (NewState != null)

@@ -20,7 +20,7 @@ namespace ZalraRex
         {
             try
             {
-                List<string> tagBuffer = new List<string>();
+                List<string> fileNames = new List<string>();
 
                 //Validate the destination folder
                 if (!Directory.Exists(path))
@@ -31,9 +31,9 @@ namespace ZalraRex
                 {
                     // Replace strips every occurrence of the extension, not only the suffix, so
                     // "a.csv.csv" becomes "a".
-                    tagBuffer.Add(Path.GetFileName(file).Replace(extension, ""));                    
+                    fileNames.Add(Path.GetFileName(file).Replace(extension, ""));                    
                 }
-                return tagBuffer;
+                return fileNames;
             }
             catch (Exception ex)
             {

@@ -315,8 +315,8 @@ namespace ZalraRex
 		#region Settings
 		#region Serial Connection
 		/// <summary>
-		/// Opens the serial port at 115200 baud, 8 data bits, no parity, one stop bit and ASCII
-		/// encoding. Failures are only traced, which leaves any earlier connection in place.
+		/// Sets up the serial port at 115200 baud, 8 data bits, no parity, one stop bit and ASCII
+		/// encoding; Begin opens it. Failures are only traced, which leaves any earlier connection in place.
 		/// </summary>
 		public void SetByteStreamConnection(String serialPort)
 		{
@@ -419,8 +419,7 @@ namespace ZalraRex
         /// </summary>
         private void _byteStreamConnection_DataReceivedEvent(IEventArgs e)
         {
-            var description = e.Description;
-            var arguments = description.Split(Delimiter);
+            var arguments = e.Description.Split(Delimiter);
             if (arguments.Length == 0)
             {
                 SendErrorResponse("", ErrorResponse.EmptyCommand);
@@ -640,10 +639,10 @@ namespace ZalraRex
 			stringBuilder.Append(string.Format("{0}={1}", ADDRESS_IDENTIFIER, ioPoint.Address));
 			stringBuilder.Append(Delimiter);
 			
-			stringBuilder.Append("Label=" + ioPoint.Label);
+			stringBuilder.Append(string.Format("{0}={1}", LABEL_IDENTIFIER, ioPoint.Label));
 			stringBuilder.Append(Delimiter);
 			
-			stringBuilder.Append("State=" + state);
+			stringBuilder.Append(string.Format("{0}={1}", STATE_IDENTIFIER, state));
 			stringBuilder.Append(Delimiter);
 			
 			stringBuilder.Append(string.Format("{0}={1}", FORCE_IDENTIFIER, ioPoint.IsForced));

@@ -27,7 +27,7 @@ namespace ZalraRex
         public string Label { get { return this._label; } set { this._label = value; } }
         public int Address { get { return this._address; } set { this._address = value; } }
         /// <summary>
-        /// Indicates whether the point is forced using Rockwell Studio 5000+ tag-based force. Force functionality otherwise is done via software using <see cref="IOControl.ForceIO(IOPoint)"/>
+        /// Indicates whether the point is forced in software through ForceState, ForceOn or ForceOff; CancelForce clears it.
         /// </summary>
         public bool IsForced { get; set; } = false;
         /// <summary>
@@ -151,8 +151,7 @@ namespace ZalraRex
             // Every occurrence of "Input" is removed, not just a prefix. For example, "InputEStop"
             // becomes "EStop" and then "E Stop". A name that consists only of "Input" leaves an
             // empty string, which throws in GetName.
-            string str = Name.ToString().Replace("Input", "");
-            return GetName(str);
+            return GetName(Name.ToString().Replace("Input", ""));
         }
 
         /// <summary>
@@ -162,8 +161,7 @@ namespace ZalraRex
         /// <returns></returns>
         public static string GetOutputName(System.Enum Name)
         {
-            string str = Name.ToString().Replace("Output", "");
-            return GetName(str);
+            return GetName(Name.ToString().Replace("Output", ""));
         }
 
         // This code splits off the Caps and starts a new word whenever a Cap is found 

@@ -17,12 +17,8 @@ namespace ZalraRex
         /// <param name="message">Content information</param>
         public static void Write(string filename, string message)
         {
-            //getting the path of the files
-            string Path;
-            Path = GetAppPath();
-
             // This overload adds no extension, so filename must include it.
-            PrintFile(filename, Path, message);
+            PrintFile(filename, GetAppPath(), message);
         }
 
         /// <summary>
@@ -31,15 +27,12 @@ namespace ZalraRex
         /// <param name="message">Content information</param>
         public static void Write(string message)
         {
-            //getting the path of the files
-            string Path;
-            Path = GetAppPath();
             string Filename;
             // Daily file name, for example a message written on 14 March 2024 goes to
             // 2024-03-14.log.
             Filename = DateTime.Now.ToString("yyyy-MM-dd") + ".log";
 
-            PrintFile(Filename, Path, message);
+            PrintFile(Filename, GetAppPath(), message);
         }
 
         /// <summary>
@@ -53,13 +46,9 @@ namespace ZalraRex
         /// </param>
         public static void Write(string filename, string message, bool useDate)
         {
-            string Path;
-            //getting the path of the files
-            Path = GetAppPath();
-
             // The date is appended directly after the name with no separator. For example,
             // "Server" with useDate gives "Server2024-03-14.log".
-            PrintFile(filename + (useDate ? DateTime.Now.ToString("yyyy-MM-dd") : "") + ".log", Path, message);
+            PrintFile(filename + (useDate ? DateTime.Now.ToString("yyyy-MM-dd") : "") + ".log", GetAppPath(), message);
         }
 
         /// <summary>
@@ -116,7 +105,7 @@ namespace ZalraRex
             {
                 // Logging failures are reported through a trace entry and never thrown to the
                 // caller.
-                new TraceEntry("Error logging to file: "+e.Message.ToString(), TraceLevel.Error, typeof(Logger), "General");
+                new TraceEntry("Error logging to file: "+e.Message, TraceLevel.Error, typeof(Logger), "General");
             }
 
         }

@@ -97,8 +97,7 @@ namespace ZalraRex
 
                 foreach (var item in _tagList)
                 {
-                    Type type = _plc.GetTagType(item.Name);
-                    item.CIPType = type;
+                    item.CIPType = _plc.GetTagType(item.Name);
                 }
 
                 foreach (var item in _tagList)
@@ -166,8 +165,8 @@ namespace ZalraRex
                         val = _plc.ReadTag(sig.Name, sig.CIPType);
                     }
                     object prev = _tagValueTracker[sig.Name];
-                    object valType = Convert.ChangeType(val, sig.CIPType);
-                    object prevType = Convert.ChangeType(prev, sig.CIPType);
+                    object convertedVal = Convert.ChangeType(val, sig.CIPType);
+                    object convertedPrev = Convert.ChangeType(prev, sig.CIPType);
                     sig.Value = val;
                     // Equals on boxed values compares type as well as value, so a value boxed as a
                     // different numeric type from the stored one counts as a change.
@@ -257,9 +256,8 @@ namespace ZalraRex
                     // A name that was not present in the list at Connect throws
                     // KeyNotFoundException, which is traced and reported and not thrown on.
                     Tag tagItem = _tagMap[newTagValue.Name];
-                    Type type = tagItem.CIPType;
 
-                    if (type == typeof(string))
+                    if (tagItem.CIPType == typeof(string))
                     {
                         string tempStr = (string)newTagValue.Value;
                         // Strings longer than 82 characters are cut to the first 82 before

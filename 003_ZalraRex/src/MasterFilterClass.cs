@@ -130,7 +130,7 @@ namespace ZalraRex
             // Example with delimIn ',' and delimOut ' ': prefixes "B" then "A" on "A1,B2" give "B2
             // A1".
             StringBuilder sb = new StringBuilder();
-            Filter output = Filter.Prefix;  //Default State
+            Filter currentFilter = Filter.Prefix;  //Default State
             List<string> tmpList = new List<string>();
             String[] split = new String[3]; //Should only expect 3 barcodes
             split = message.Split(new char[] { _delimIn });
@@ -149,7 +149,7 @@ namespace ZalraRex
                 {
                     // Records which kind of filter is being checked so the error text below names
                     // it.
-                    output = ListItem.FilterSettings;
+                    currentFilter = ListItem.FilterSettings;
                     switch (ListItem.FilterSettings)
                     {
                         case Filter.Prefix:
@@ -195,7 +195,7 @@ namespace ZalraRex
                 // when they are identical, and the first failing filter ends the whole call.
                 if (cnt > 1)    //Too many barcodes found
                 {
-                    if (output == Filter.Prefix)
+                    if (currentFilter == Filter.Prefix)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Too many barcodes with the same prefix found!");
                         // On any error, message is replaced by a readable explanation followed by
@@ -204,19 +204,19 @@ namespace ZalraRex
                         message = "Too many barcodes with the same prefix found!\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.MaximumLength)
+                    else if (currentFilter == Filter.MaximumLength)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Too many barcodes with the same max length found!");
                         message = "Too many barcodes with the same max length found!\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.Postfix)
+                    else if (currentFilter == Filter.Postfix)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Too many barcodes with the same postfix found!");
                         message = "Too many barcodes with the same postfix found!\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.RegularExpression)
+                    else if (currentFilter == Filter.RegularExpression)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Too many barcodes with the same Regular Expression found!");
                         message = "Too many barcodes with the same Regular Expression found!\nBarcode: " + message;
@@ -227,26 +227,26 @@ namespace ZalraRex
                 // treated as not found, even when a length or pattern filter accepts it.
                 if (String.IsNullOrEmpty(ListItem.OutputString)) //Not found
                 {
-                    if (output == Filter.Prefix)
+                    if (currentFilter == Filter.Prefix)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Prefix not found");
                         message = "Prefix " + ListItem.FilterStr + " Not Found\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.MaximumLength)
+                    else if (currentFilter == Filter.MaximumLength)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Barcode not found that is less than or equal to " + ListItem.FilterInt.ToString());
                         message = "Barcode not found that is less than or equal to " + ListItem.FilterInt.ToString() +
                                     "\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.Postfix)
+                    else if (currentFilter == Filter.Postfix)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Postfix not found");
                         message = "Postfix " + ListItem.FilterStr + " Not Found\nBarcode: " + message;
                         return true;
                     }
-                    else if (output == Filter.RegularExpression)
+                    else if (currentFilter == Filter.RegularExpression)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Regular Expression not found");
                         message = "Regular Expression " + ListItem.FilterStr + " Not Found\nBarcode: " + message;
@@ -260,8 +260,8 @@ namespace ZalraRex
                 // before it.
                 if (tmpList.Count > 1) //More than one barcode found
                 {
-                    List<string> RemoveDups = tmpList.FindAll(tmp => tmp.Equals(ListItem.OutputString));
-                    if (RemoveDups.Count > 1)
+                    List<string> duplicates = tmpList.FindAll(tmp => tmp.Equals(ListItem.OutputString));
+                    if (duplicates.Count > 1)
                     {
                         new TraceEntry(TraceLevel.Info, _name, "Error Filtering Barcode: Same barcode satisfies multiple filters");
                         message = "Same barcode satisfies multiple filters!\nOffending Barcode: " + ListItem.OutputString +

@@ -182,13 +182,13 @@ namespace ZalraRex
 
         private void passField_KeyPress(object sender, KeyPressEventArgs e)
         {
-            // '\r' is Enter and (char)27 is Escape. PerformClick raises the matching button's
+            // '\r' is Enter. PerformClick raises the matching button's
             // Click.
             if (e.KeyChar == '\r')
             {
                 this.btnOk.PerformClick();
             }
-            else if (e.KeyChar == (char)27)
+            else if (e.KeyChar == (char)Keys.Escape)
             {
                 this.btnCancel.PerformClick();
             }
@@ -202,7 +202,7 @@ namespace ZalraRex
             {
                 this.btnOk.PerformClick();
             }
-            else if (e.KeyChar == (char)27)
+            else if (e.KeyChar == (char)Keys.Escape)
             {
                 this.btnCancel.PerformClick();
             }

@@ -313,7 +313,7 @@ namespace ZalraRex
             new TraceEntry("Resetting MRE", System.Diagnostics.TraceLevel.Verbose, _name);
             _mre.Reset();
             _singleStepMRE.Reset();
-            ThreadPool.QueueUserWorkItem(new WaitCallback(method));   //start the machine out
+            ThreadPool.QueueUserWorkItem(method);   //start the machine out
         }
 
         protected void StartSMTask(WaitCallback method, object state)
@@ -321,7 +321,7 @@ namespace ZalraRex
             new TraceEntry("Resetting MRE with new state", System.Diagnostics.TraceLevel.Verbose, _name);
             _mre.Reset();
             _singleStepMRE.Reset();
-            ThreadPool.QueueUserWorkItem(new WaitCallback(method), state);   //start the machine out
+            ThreadPool.QueueUserWorkItem(method, state);   //start the machine out
         }
 
         /// <summary>

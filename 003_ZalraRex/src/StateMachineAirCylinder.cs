@@ -45,7 +45,7 @@ namespace ZalraRex
             _name = Name;
             _extendedInput = ExtendedInput;
             _retractedInput = RetractedInput;
-            // Null means no safety interlock; the four-argument-list constructors override it.
+            // Null means no safety interlock; the constructors taking SafeToMoveInputList set it.
             _safeToMoveInputList = null;
             _extendOutput = ExtendOutput;
             _retractOutput = RetractOutput;

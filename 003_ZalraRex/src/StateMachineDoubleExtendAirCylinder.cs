@@ -262,7 +262,7 @@ namespace ZalraRex
                         if (safetyInput.Off)
                         //if the safety input is off
                         {
-                            RaiseErrorEvent(string.Format("{0} cannot extend because {1} input is not in the safe position", (object)_name, (object)safetyInput.Name));
+                            RaiseErrorEvent(string.Format("{0} cannot extend because {1} input is not in the safe position", _name, safetyInput.Name));
                             return;
                         }
                     }
@@ -296,7 +296,7 @@ namespace ZalraRex
                     if (safetyInput.Off)
                     //if the safety input is off
                     {
-                        RaiseErrorEvent(string.Format("{0} cannot retract because {1} input is not in the safe position", (object)_name, (object)safetyInput.Name));
+                        RaiseErrorEvent(string.Format("{0} cannot retract because {1} input is not in the safe position", _name, safetyInput.Name));
                         return;
                     }
                 }

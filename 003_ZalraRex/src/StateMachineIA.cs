@@ -131,7 +131,7 @@ namespace ZalraRex
         /// </summary>
         public void SetPosition(int Position)
         {
-            int comp = 1;
+            int bitIndex = 1;
             int div = 2;
 
             OutputPoint[] outarr = _outputPositionList.ToArray();
@@ -141,9 +141,9 @@ namespace ZalraRex
 
             while (bitLeft != 0)
             {
-                outarr[comp].State = Convert.ToBoolean(bitLeft % div);
+                outarr[bitIndex].State = Convert.ToBoolean(bitLeft % div);
                 bitLeft = bitLeft / div;
-                comp++;
+                bitIndex++;
             }
             // Recorded so the move can skip a repeat of the same position and check the reached
             // position against it.

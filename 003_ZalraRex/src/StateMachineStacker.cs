@@ -510,7 +510,7 @@ namespace ZalraRex
             try
             {
                 // Waits without a timeout; completion comes only from the door's complete event.
-                _timeoutMS = -1;
+                _timeoutMS = Timeout.Infinite;
                 new TraceEntry(string.Format("Starting {0} to {1}", RetVal, (_door.IntendToLock ? "Lock" : "Unlock")), TraceLevel.Info, this.Name);
                 // The door reports its result through this event, so subscribe before Go() to
                 // avoid missing a fast completion.

@@ -104,7 +104,7 @@ namespace ZalraRex
             {
                 new TraceEntry(string.Format("Starting Tag Read for {0}, Value: {1}", _currentTag.Name, _readTagValue), System.Diagnostics.TraceLevel.Info, this.Name);
                 // A timeout of -1 lets the wait run with no time limit.
-                _timeoutMS = -1;
+                _timeoutMS = System.Threading.Timeout.Infinite;
                 
                 // When the tag already holds the expected value, the step finishes without waiting
                 // for an update.
@@ -134,7 +134,7 @@ namespace ZalraRex
             try
             {
                 new TraceEntry(string.Format("Starting Tag Write for {0}, Value: {1}", _currentTag.Name, _writeTagValue), System.Diagnostics.TraceLevel.Info, this.Name);
-                _timeoutMS = -1;
+                _timeoutMS = System.Threading.Timeout.Infinite;
                 
                 // When the tag already holds the value, nothing is written.
                 if (_currentTag.Value.Equals(_writeTagValue) == true)

@@ -545,18 +545,18 @@ namespace ZalraRex
             {
                 ColorSelected = state ? _ioOnColor : _ioOffColor;
             }
-            String Text = state == true ? _ioOnText : _ioOffText;
+            String buttonText = state == true ? _ioOnText : _ioOffText;
 
             if (_outputPoint != null && _outputPoint.IsForced == true)
             {
-                Text += " " + FORCED_IO_STRING;
+                buttonText += " " + FORCED_IO_STRING;
             }
             else if (_inputPoint != null && _inputPoint.IsForced == true)
             {
-                Text += " " + FORCED_IO_STRING;
+                buttonText += " " + FORCED_IO_STRING;
             }
 
-            ButtonLabelText = Text;
+            ButtonLabelText = buttonText;
             
         }
 

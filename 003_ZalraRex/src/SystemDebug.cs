@@ -52,9 +52,8 @@ namespace ZalraRex
                 {
                     // A null value leaves the current items unchanged instead of clearing them.
                     if (value == null) return;
-                    DebugItem[] items = (DebugItem[])value;
                     listDebug.Clear();
-                    foreach (DebugItem item in items)
+                    foreach (DebugItem item in value)
                         listDebug.Add(item);
                 }
             }

@@ -79,17 +79,17 @@ namespace ZalraRex
                 bool objectFound = false;
                 foreach (Tag tag in _tagManager.TagList)
                 {
-                    string automationDirectTagName = ZalraRex.Tag.GetAutomationDirectTagAddress(tag);
+                    string automationDirectTagAddress = ZalraRex.Tag.GetAutomationDirectTagAddress(tag);
 
-                    string txtTagValue = txtTagName.Text;
+                    string enteredTagName = txtTagName.Text;
                     // GetAutomationDirectTagAddress returns an empty string for tags that are not
                     // Automation Direct.
-                    if (automationDirectTagName != string.Empty) //Automation Direct Specific
+                    if (automationDirectTagAddress != string.Empty) //Automation Direct Specific
                     {
                         //extract tag name from modified 'friendly name'
-                        txtTagValue = txtTagName.Text.Split(" ".ToCharArray())[0];
+                        enteredTagName = txtTagName.Text.Split(" ".ToCharArray())[0];
                         
-                        if (tag.Name.StartsWith(txtTagValue))
+                        if (tag.Name.StartsWith(enteredTagName))
                         {
                             _tagManager.WriteTag(tag, txtTagData.Text);
                             objectFound = true;
@@ -98,7 +98,7 @@ namespace ZalraRex
                     }
                     else //not automation direct - works as normal
                     {
-                        if (tag.Name.Equals(txtTagValue))
+                        if (tag.Name.Equals(enteredTagName))
                         {
                             _tagManager.WriteTag(tag, txtTagData.Text);
                             objectFound = true;
@@ -196,15 +196,15 @@ namespace ZalraRex
         /// </summary>
         private void AddTagToList(Tag tag)
         {
-            string automationDirectTagName = ZalraRex.Tag.GetAutomationDirectTagAddress(tag);
+            string automationDirectTagAddress = ZalraRex.Tag.GetAutomationDirectTagAddress(tag);
 
-            if (automationDirectTagName == string.Empty)
+            if (automationDirectTagAddress == string.Empty)
             {
                 dgvTags.Rows.Add(new object[] { tag.Name, tag.Value });
             }
             else
             {
-                dgvTags.Rows.Add(new object[] { tag.Name.Split(",".ToCharArray())[0] + " (" + automationDirectTagName + ")", tag.Value });
+                dgvTags.Rows.Add(new object[] { tag.Name.Split(",".ToCharArray())[0] + " (" + automationDirectTagAddress + ")", tag.Value });
             }
             // Rows.Add appends, so the last row is the new one. Storing the Tag object here is
             // what FindTagRow relies on.

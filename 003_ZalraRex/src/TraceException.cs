@@ -8,7 +8,7 @@ namespace ZalraRex
     /// Exceptoin class that allows us to trace and log exceptions.
     /// Provides two constructors for ease of use:
     /// TraceException (System.Type caller, string device, string message)  - will constrcut and set the source of the call to be the class in the Type parameter and the device in the string parameter
-    /// TracException (string device, string message) - will atempt to use Reflection to determine the exact assebly image name, type and method from which this exception originated
+    /// TracException (string device, string message) - will trace with TraceEntry itself as the caller
     /// </summary>
     public class TraceException : Exception
     {

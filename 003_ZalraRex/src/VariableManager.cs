@@ -15,8 +15,8 @@ namespace ZalraRex
             _retrieveBackgroundWorker = new BackgroundWorker();
             _setBackgroundWorker = new BackgroundWorker();
 
-            _retrieveBackgroundWorker.DoWork += new DoWorkEventHandler(_retrieveSerialRunWorkerDoWork);
-            _setBackgroundWorker.DoWork += new DoWorkEventHandler(_setSerialRunWorkerDoWork);
+            _retrieveBackgroundWorker.DoWork += new DoWorkEventHandler(_retrieveVariableRunWorkerDoWork);
+            _setBackgroundWorker.DoWork += new DoWorkEventHandler(_setVariableRunWorkerDoWork);
         }
 
         public event VariableRetrievedEventHandler VariableRetrievedEvent;
@@ -51,7 +51,7 @@ namespace ZalraRex
             throw new NotImplementedException("IVariableManager.GetVariable()");
         }
 
-        public virtual void SetVariable(string partNumber,
+        public virtual void SetVariable(string variableName,
            object variableValue)
         {
             throw new NotImplementedException("IVariableManager.SetVariable()");
@@ -92,7 +92,7 @@ namespace ZalraRex
 
         private BackgroundWorker _setBackgroundWorker;
 
-        private void _retrieveSerialRunWorkerDoWork(object sender, DoWorkEventArgs e)
+        private void _retrieveVariableRunWorkerDoWork(object sender, DoWorkEventArgs e)
         {
             GetVariableWorkerArgs args = (GetVariableWorkerArgs)(e.Argument);
             string variableName = args.VariableName;
@@ -112,7 +112,7 @@ namespace ZalraRex
             }
         }
 
-        private void _setSerialRunWorkerDoWork(object sender, DoWorkEventArgs e)
+        private void _setVariableRunWorkerDoWork(object sender, DoWorkEventArgs e)
         {
             SetVariableWorkerArgs args = (SetVariableWorkerArgs)(e.Argument);
             string variableName = args.VariableName;
