@@ -197,8 +197,8 @@ namespace AlbeRia
                 }
                 // Both results are held until the lock is released and then checked, so a failure
                 // in either one throws.
-                result = _coreControl.ShippingMShippingMstr_GetByLoadShipStatusstr_GetByShipGroup ("Completed", ref allShipmastResp);
-                result1= _coreControl.ShippingMShippingMstr_GetByLoadShipStatusstr_GetByShipGroup("Ready", ref readyShipmastResp);
+                result = _coreControl.ShippingMstr_GetByLoadShipStatus("Completed", ref allShipmastResp);
+                result1= _coreControl.ShippingMstr_GetByLoadShipStatus("Ready", ref readyShipmastResp);
             }
 
             if (allShipmastResp == null)

@@ -485,7 +485,7 @@ Public Class CoreClientControl
     ''' This queries by LoadShipStatus through ShippingMstr_GetByLoadShipStatus and does not record
     ''' the last error.
     ''' </summary>
-    Public Function ShippingMShippingMstr_GetByLoadShipStatusstr_GetByShipGroup(LoadShipStatus As String,
+    Public Function ShippingMstr_GetByLoadShipStatus(LoadShipStatus As String,
                                                 ByRef Reply As Shipping.ShippingMstrResp) As Boolean
         Reply = Nothing
         Try

@@ -68,7 +68,7 @@ Public Class CoreClientControlTests
             Assert.Equal(ErrorCode.DatabaseError, asset.ErrCode)
 
             Dim loads As ShippingMstrResp = Nothing
-            Assert.True(ctl.ShippingMShippingMstr_GetByLoadShipStatusstr_GetByShipGroup("Ready", loads))
+            Assert.True(ctl.ShippingMstr_GetByLoadShipStatus("Ready", loads))
             Assert.Equal("SG2001", loads.ShippingMstrList.Single().ShipGroup)
 
             Dim lines As ShippingDtlResp = Nothing
