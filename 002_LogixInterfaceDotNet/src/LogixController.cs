@@ -424,7 +424,7 @@ namespace LogixInterfaceDotNet
                 rc = (CIPErrorCode)LI_OpenDevice_x86(m_plcHandle);
             }
 
-            // Any code other than None is treated as failure, and the device address is carried in
+            // Any code other than Success is treated as failure, and the device address is carried in
             // the message.
             if (rc != CIPErrorCode.Success)
             {
@@ -461,7 +461,7 @@ namespace LogixInterfaceDotNet
         public Type GetTagType(string tagName)
         {
             // Stays 0 unless the native call fills it. It is only used when the return code is
-            // None.
+            // Success.
             int valueOut = 0;
             CIPErrorCode rc = CIPErrorCode.UnknownError;
 

@@ -258,7 +258,7 @@ Public Class Zalrero128
         Set(ByVal value As TagType)
             ' Any value from 1 to 15 is stored, including 5 to 14, which have no TagType
             ' member.
-            SetEPCField("TagType", 127, 124, 1, 15, value)
+            SetEPCField("TagType", 127, 124, MinTagType, MaxTagType, value)
         End Set
     End Property
 
@@ -391,17 +391,17 @@ Public Class Zalrero128
     End Function
 
     ''' <summary>
-    ''' Checks run from the high bits downward and stop at the first failure. The ranges match
-    ''' the Min and Max constants, and Reserved_1 must be zero.
+    ''' Checks run from the high bits downward and stop at the first failure. Reserved_1 must be
+    ''' zero.
     ''' </summary>
     Public Function IsValid() As Boolean
         Dim _IsValid As Boolean = True
-        _IsValid = IsEPCFieldInRange("TagType", 127, 124, 1, 15)
+        _IsValid = IsEPCFieldInRange("TagType", 127, 124, MinTagType, MaxTagType)
         If (_IsValid) Then _IsValid = IsEPCFieldInRange(NameOf(Reserved_1), 123, 59, 0, 0)
         If (_IsValid) Then _IsValid = IsHIN1Valid(GetEPCField("HIN 1", 58, 35, 8, AddressOf DecodeHIN1))
-        If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 2", 34, 18, 1, 99999)
+        If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 2", 34, 18, MinHIN2Value, MaxHIN2Value)
         If (_IsValid) Then _IsValid = IsHIN3Valid(GetEPCField("HIN 3", 17, 10, 8, AddressOf DecodeHIN3))
-        If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 4", 9, 0, 1, 999)
+        If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 4", 9, 0, MinHIN4Value, MaxHIN4Value)
         Return _IsValid
     End Function
 

@@ -75,7 +75,7 @@ Public Class ZalreroTrl128
         End Get
         Set(ByVal value As TagType)
             ' Only values 1 to 15 are allowed, so 0 never names a type.
-            SetEPCField("TagType", 127, 124, 1, 15, CType(value, ULong))
+            SetEPCField("TagType", 127, 124, MinTagType, MaxTagType, CType(value, ULong))
         End Set
     End Property
 
@@ -234,9 +234,7 @@ Public Class ZalreroTrl128
         Dim Gen2PC As UInt16 = Data(0)
 
         Dim EPCData() As UInt16 = ArrayEx.GetSubset(Data, 1, 8)
-        Dim enc As ZalreroTrl128 = TryConvertTagDataToZalreroTrl128(Gen2PC, EPCData)
-
-        Return enc
+        Return TryConvertTagDataToZalreroTrl128(Gen2PC, EPCData)
     End Function
 
     Public Shared Function TryConvertTagDataToZalreroTrl128(ByVal Gen2PC As UInt16, ByVal EPCData As UInt16()) As ZalreroTrl128
@@ -244,16 +242,13 @@ Public Class ZalreroTrl128
         If EPCData.Length <> 8 Then Return Nothing ' Invalid Length
 
         ' TryCast gives Nothing when the data decodes as some other encoding.
-        Dim enc As ZalreroTrl128 = TryCast(TryConvertTagDataToEPCEncoding(Gen2PC, EPCData), ZalreroTrl128)
-
-        Return enc
+        Return TryCast(TryConvertTagDataToEPCEncoding(Gen2PC, EPCData), ZalreroTrl128)
     End Function
 
     Public Shared Function TryConvertTagHexToZalreroTrl128(ByVal HexString As String) As ZalreroTrl128
         If String.IsNullOrEmpty(HexString) Then Return Nothing
 
-        Dim ZalreroTrl__128 As ZalreroTrl128 = TryCast(TryConvertTagHexToEPCEncoding(HexString), ZalreroTrl128)
-        Return ZalreroTrl__128
+        Return TryCast(TryConvertTagHexToEPCEncoding(HexString), ZalreroTrl128)
     End Function
 
     Public Shared Function TryConvertRawURItoZalreroTrl128(ByVal RawURI As String) As ZalreroTrl128
@@ -330,8 +325,7 @@ Public Class ZalreroTrl128
             Dim _VIN As String = uriParts(2) + uriParts(3) + uriParts(4)
 
             Try
-                Dim ZalreroTrl__128 As New ZalreroTrl128(FilterValue, CType(Tag_Type, TagType), _VIN)
-                Return ZalreroTrl__128
+                Return New ZalreroTrl128(FilterValue, CType(Tag_Type, TagType), _VIN)
 
             Catch ex As Exception
                 Throw ex
@@ -402,15 +396,15 @@ Public Class ZalreroTrl128
     Public Function IsValid() As Boolean
         Dim _IsValid As Boolean = True
 
-        _IsValid = IsEPCFieldInRange("TagType", 127, 124, 1, 15)
+        _IsValid = IsEPCFieldInRange("TagType", 127, 124, MinTagType, MaxTagType)
 
         If _IsValid Then _IsValid = IsEPCFieldInRange("Reserved_1", 123, 104, 0, 0)
 
-        If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 1", 103, 100, 1, 9)
+        If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 1", 103, 100, MinVIN1Value, MaxVIN1Value)
 
         If _IsValid Then _IsValid = IsVIN2Valid(GetEPCField("VIN 2", 99, 20, 8, AddressOf DecodeVIN2))
 
-        If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 3", 19, 0, 1, 999999)
+        If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 3", 19, 0, MinVIN3Value, MaxVIN3Value)
 
 
         Return _IsValid
@@ -533,7 +527,7 @@ Public Class ZalreroTrl128
 
         If Not IsVIN2Valid(_Part) Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", Encoded_VIN2, "Decoded VIN 2 is Invalid")
 
-        Return CType(_Part, String)
+        Return _Part
     End Function
 
     Public Const MinVIN3Value As Integer = 1

@@ -32,7 +32,7 @@ Public Class LLRPControl
     ''' This is the idle wait in ThreadMain, and so the interval between liveness checks while
     ''' nothing is queued.
     ''' </summary>
-    Protected mWakeupInterval As Int32 = 250
+    Protected mWakeupInterval As Int32 = DEFAULT_WAKEUP_INTERVAL_MS
     Protected mScanInterval As Int32 = DEFAULT_SCAN_INTERVAL_MS
     Protected mWasConnected As Boolean = False
     Protected Const MAX_ANTENNAS As Integer = 4
@@ -157,7 +157,7 @@ Public Class LLRPControl
         End Get
     End Property
 
-    Public ReadOnly Property ModeName() As String
+    Public ReadOnly Property ModelName() As String
         Get
             Select Case mModelNameCode
                 Case 0 : Return "UNKNOWN"
@@ -797,7 +797,7 @@ Public Class LLRPControl
         Dim ParamList As List(Of Parameter) = Nothing
         If (mLLRPComm.GetReaderConfig(GetReaderConfigRequestedData.Identification, ParamList)) Then
             For Each Param In ParamList
-                Select Case CType(Param.Type, ParameterType)
+                Select Case Param.Type
                     Case ParameterType.Identification
                         Dim Ident As Identification = CType(Param, Identification)
                         Select Case (Ident.IDType)
@@ -905,8 +905,7 @@ Public Class LLRPControl
         antCfg.RFTransmitter.Add(New RFTransmitter(1, 0, txPowerIndex))
 
         Dim c1g2InvCmd As New C1G2InventoryCommand(False)
-        ' Mode index 1000 is the same value as RFIDModeIdentifier.AutoSet.
-        c1g2InvCmd.SubParameters.Add(New C1G2RFControl(1000, 0))
+        c1g2InvCmd.SubParameters.Add(New C1G2RFControl(CType(RFIDMode.RFIDModeIdentifier.AutoSet, UInt16), 0))
         c1g2InvCmd.SubParameters.Add(New C1G2SingulationControl(1, 10, 0))
         c1g2InvCmd.SubParameters.Add(New ImpinjInventorySearchMode(ImpinjInventorySearchType.DualTargetBtoAThenAToB))
 
@@ -1270,7 +1269,7 @@ Public Class LLRPControl
                 RSSI = 0
 
                 For Each P As Parameter In TRD.SubParameters
-                    Select Case CType(P.Type, ParameterType)
+                    Select Case P.Type
                         Case ParameterType.AntennaID
                             AntId = CType(P, AntennaID).AntennaID
                         Case ParameterType.EPC96

@@ -462,8 +462,7 @@ End Class
     Public ReadOnly Property SGTIN96Tag() As SGTIN96
         Get
             ' Nothing when there is no tag or the tag is not an SGTIN96.
-            Dim ta As SGTIN96 = TryCast(Me.TagId, SGTIN96)
-            Return ta
+            Return TryCast(Me.TagId, SGTIN96)
         End Get
     End Property
 
@@ -590,7 +589,7 @@ Public Class RFIDTagReadInfoResponse
     ''' <summary>
     ''' Return the number of RFIDTagReadInfo contained in this response
     ''' </summary>
-    Public Function NumberOfEmployees() As Integer
+    Public Function NumberOfTagReads() As Integer
         ' Counts RFIDTagReadInfo entries; a list left Nothing counts as 0.
         If Me.RFIDTagReadInfoList Is Nothing Then
             Return 0

@@ -97,9 +97,7 @@ Public Class StationInfo
     ''' Times never set print as Date.MinValue.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim Rslt As String = String.Format("{0} - {1}: Online: {2}; LastTx: {3} - {4}; LoggedOn: {5}; LoggedOff: {6}", Name, IPAddress, IsOnLine.ToString, LastTxTime.ToString, LastTransaction, LoggedOn.ToString, LoggedOff.ToString)
-
-        Return Rslt
+        Return String.Format("{0} - {1}: Online: {2}; LastTx: {3} - {4}; LoggedOn: {5}; LoggedOff: {6}", Name, IPAddress, IsOnLine.ToString, LastTxTime.ToString, LastTransaction, LoggedOn.ToString, LoggedOff.ToString)
     End Function
 
 End Class

@@ -15,14 +15,13 @@ namespace LocationControllerDriver
 
         public static DateStampedLocation FromTAIPMessage(TAIPLocationMessage message)
         {
-            DateStampedLocation loc = new DateStampedLocation
+            return new DateStampedLocation
             {
                 GPSTimeStamp = message.GPSTimeOfDay,
                 DateTimeStamp = DateTime.Now,
                 latitude = message.Latitude,
                 longitude = message.Longitude
             };
-            return loc;
         }
     }
 }

@@ -54,15 +54,14 @@ namespace LocationControllerDriver
         public TAIPLocationController(string name, int bufferSize, string portName, int baudRate = SERIAL_PORT_BAUD_RATE, Parity parity = SERIAL_PORT_PARITY, int dataBits = SERIAL_PORT_DATA_BITS, StopBits stopBits = SERIAL_PORT_STOP_BITS)
             : this(name, bufferSize)
         {
-            // "<" is passed as the message terminator, matching TAIP_MESSAGE_EOT.
-            _byteStream = new SerialPortConnection("TAIP Location Controller", "<");
+            _byteStream = new SerialPortConnection("TAIP Location Controller", TAIPLocationMessage.TAIP_MESSAGE_EOT);
             ((SerialPortConnection)_byteStream).Init(portName, baudRate, parity, dataBits, stopBits);
         }
 
         public TAIPLocationController(string name, int bufferSize, string ipAddress, int port)
             : this(name, bufferSize)
         {
-            _byteStream = new SocketConnection("TAIP Location Controller", "<");
+            _byteStream = new SocketConnection("TAIP Location Controller", TAIPLocationMessage.TAIP_MESSAGE_EOT);
             ((SocketConnection)_byteStream).Init(ipAddress, port);
         }
 
