@@ -59,7 +59,7 @@ exec 8>"$RUN_DIR/reader.in"   # held open, so the reader's input stays open whil
 wait_port 80 "HTTP answer"
 wait_port 20051 "Core stand-in"
 
-# The stand-ins' config goes in place once; on later starts the saved settings stay, only the hosts are set.
+# The stand-ins' config goes in place once; on later starts the saved settings stay, only the stand-ins' addresses and the GPS loopback switch are set.
 mkdir -p "$CONFIG_DIR"
 [ -f "$CONFIG_DIR/AlbeRia.config" ] || cp "$ROOT/stubs/AlbeRia.config" "$CONFIG_DIR/AlbeRia.config"
 for key in RFIDReaderIPAddress LocationLoopbackEnabled ExternalIPAddressServer PDFPrefix GoogleMapsIconURL; do

@@ -17,7 +17,6 @@ using CoreServer;
 using GoogleMapsHelper;
 using LocationControllerDriver;
 using MetroFramework.Controls;
-using RenleTro.Threading;
 using RenleTro.Zalrero.Core;
 using RenleTro.ZalreRo.RFID;
 using RfidReader;
@@ -26,7 +25,7 @@ using Xunit;
 namespace AlbeRia.Tests
 {
     /// <summary>
-    /// P1-P4 of the station program: MainForm and the IOContainer it fills, with the reader and Core stand-ins
+    /// The station program: MainForm and the IOContainer it fills, with the reader and Core stand-ins
     /// hosted in this process on free loopback ports and the config that AppConfig reads written for them.
     /// </summary>
     public class StartTests : IDisposable
@@ -220,7 +219,7 @@ namespace AlbeRia.Tests
             io.Init(tags, reader, new StateMachineBoatTracker(tags, gps, core), gps, core, new GoogleDynamicMapAPIController("key"), monitor);
             try
             {
-                ((ThreadManager)reader).Start();
+                reader.Start();
                 gps.Start();
                 monitor.Start();
                 WaitUntil(() => reader.IsIdle && gps.LocationValid);

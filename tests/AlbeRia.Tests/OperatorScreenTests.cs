@@ -1,4 +1,4 @@
-// Operator screen jobs P5-P10 through 001's own classes, joined as MainForm joins them, on the Core and reader
+// The operator screen through 001's own classes, joined as MainForm joins them, on the Core and reader
 // stand-ins (in-process, free ports) and the program's own GPS loopback.
 using System;
 using System.Collections.Generic;
@@ -17,7 +17,6 @@ using System.Windows.Forms;
 using CoreServer;
 using GoogleMapsHelper;
 using LocationControllerDriver;
-using RenleTro.Threading;
 using RenleTro.ZalreRo.RFID;
 using RenleTro.Zalrero.Core;
 using RenleTro.Zalrero.Core.Shipping;
@@ -61,7 +60,7 @@ namespace AlbeRia.Tests
             _http.Start();
             new Thread(() =>
             {
-                try { while (true) { var x = _http.GetContext(); x.Response.OutputStream.Write(Encoding.ASCII.GetBytes("127.0.0.1"), 0, 9); x.Response.Close(); } }
+                try { while (true) { var context = _http.GetContext(); context.Response.OutputStream.Write(Encoding.ASCII.GetBytes("127.0.0.1"), 0, 9); context.Response.Close(); } }
                 catch (Exception) { }
             }) { IsBackground = true }.Start();
             OperatorInterfaceForm.selectedShipList = null;
@@ -98,7 +97,7 @@ namespace AlbeRia.Tests
             };
             _boxCloser.Start();
             Form.Show();
-            ((ThreadManager)_reader).Start();
+            _reader.Start();
             gps.Start();
             Assert.True(WaitFor(() => _reader.IsIdle && gps.LocationValid), "reader or GPS not up");
             db.StartupCore(_reader.ActivationKey);   // as MainForm on the reader's Idle state
@@ -151,10 +150,10 @@ namespace AlbeRia.Tests
 
         static int FreePort()
         {
-            var l = new TcpListener(IPAddress.Loopback, 0);
-            l.Start();
-            int port = ((IPEndPoint)l.LocalEndpoint).Port;
-            l.Stop();
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
             return port;
         }
 
@@ -178,7 +177,7 @@ namespace AlbeRia.Tests
         const string Hin1 = OperatorRig.Hin1;
 
         [Fact]
-        public void P5_BoatCycle_TagAcquiredObservedLostAndRestarted()
+        public void BoatCycle_TagAcquiredObservedLostAndRestarted()
         {
             using (var r = new OperatorRig())
             {
@@ -198,7 +197,7 @@ namespace AlbeRia.Tests
         }
 
         [Fact]
-        public void P6_ManualSearch_AddsRowAndMarker_UnknownHinGivesErrorBox()
+        public void ManualSearch_AddsRowAndMarker_UnknownHinGivesErrorBox()
         {
             using (var r = new OperatorRig())
             {
@@ -214,7 +213,7 @@ namespace AlbeRia.Tests
         }
 
         [Fact]
-        public void P7_Map_CentreShowAllAndReload()
+        public void Map_CentreShowAllAndReload()
         {
             using (var r = new OperatorRig())
             {
@@ -231,7 +230,7 @@ namespace AlbeRia.Tests
         }
 
         [Fact]
-        public void P8_RowActions_SelectLoadMarkerAndHide()
+        public void RowActions_SelectLoadMarkerAndHide()
         {
             using (var r = new OperatorRig())
             {
@@ -245,14 +244,14 @@ namespace AlbeRia.Tests
                 Assert.False(r.Map.Markers.ContainsKey(Hin1));
                 OperatorRig.Click(r.Boats, r.Col("columnRemoveMarker"), r.Row("ZAL10002A626").Index);
                 Assert.Null(r.Row("ZAL10002A626"));
-                // The hide cell's value changing takes the same branch (BoatGridManager returned before it).
+                // Changing the cell's value, not only a click, takes the marker and the row away too.
                 r.Boats[r.Col("columnRemoveMarker"), r.Row(Hin1).Index].Value = "x";
                 Assert.Null(r.Row(Hin1));
             }
         }
 
         [Fact]
-        public void P9_LoadList_ChooseLoadShowsAssetsAndDrawing()
+        public void LoadList_ChooseLoadShowsAssetsAndDrawing()
         {
             using (var r = new OperatorRig())
             {
@@ -264,7 +263,7 @@ namespace AlbeRia.Tests
         }
 
         [Fact]
-        public void P9_AfterALoadErrorAScanIsNotReportedAsOffTheLoad()
+        public void AfterALoadErrorAScanIsNotReportedAsOffTheLoad()
         {
             using (var r = new OperatorRig())
             {
@@ -283,7 +282,7 @@ namespace AlbeRia.Tests
         }
 
         [Fact]
-        public void P10_CorePushedLoadStatusChangesTheRowOnTheUiThread()
+        public void CorePushedLoadStatusChangesTheRowOnTheUiThread()
         {
             using (var r = new OperatorRig())
             {
@@ -303,15 +302,15 @@ namespace AlbeRia.Tests
         [Fact]
         public void Acquire_CountsEachReadOnce_ErrorOnlyForItsOwnResponse()
         {
-            const BindingFlags any = BindingFlags.NonPublic | BindingFlags.Instance;
+            const BindingFlags nonPublic = BindingFlags.NonPublic | BindingFlags.Instance;
             var ctl = new SmokerTagRFIDController(new LLRPControl("127.0.0.1:1", 1000), new TAIPLocationController("GPS", 10, "127.0.0.1", 1));
             var statuses = new List<string>();
             ctl.AcquireTagStatusEvent += (s, a) => statuses.Add(a.status);
             Type argsType = typeof(SmokerTagRFIDController).GetNestedType("AcquireTagEventArgs", BindingFlags.NonPublic);
-            typeof(SmokerTagRFIDController).GetField("_commandArgs", any).SetValue(ctl,
-                Activator.CreateInstance(argsType, any | BindingFlags.Public, null, new object[] { null, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 3 }, null));
-            var acquired = (EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", any).GetValue(ctl);
-            MethodInfo handler = typeof(SmokerTagRFIDController).GetMethod("_rfidReader_RFIDCommandResponseForAcquireTag", any);
+            typeof(SmokerTagRFIDController).GetField("_commandArgs", nonPublic).SetValue(ctl,
+                Activator.CreateInstance(argsType, nonPublic | BindingFlags.Public, null, new object[] { null, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 3 }, null));
+            var acquired = (EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", nonPublic).GetValue(ctl);
+            MethodInfo handler = typeof(SmokerTagRFIDController).GetMethod("_rfidReader_RFIDCommandResponseForAcquireTag", nonPublic);
             var tag = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, Hin1);
             Action<Rsp.ErrorCode[]> batch = codes => handler.Invoke(ctl, new object[] { null, codes.Select(c => new Rsp(c, c.ToString()) { SmokerTag = tag }).ToList() });
 

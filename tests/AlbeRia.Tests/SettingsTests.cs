@@ -14,7 +14,7 @@ using Westwind.Utilities.Configuration;
 using Xunit;
 using ZalraRex;
 
-// P11-P17: the settings and debug screens, theme and application state, on a temporary copy of the
+// The settings and debug screens, theme and application state, on a temporary copy of the
 // stand-ins' config (the installed config is never read or written).
 public class SettingsTests
 {
@@ -44,7 +44,7 @@ public class SettingsTests
         return form;
     }
 
-    [Fact] // P11: the settings page loads every editor, and leaving the page by another tab saves it and says so
+    [Fact] // the settings page loads every editor, and leaving the page by another tab saves it and says so
     public void SettingsPageIsLoadedAndSavedOnTabChange()
     {
         AppConfigManager.Configuration.RFIDReaderAntennaNumber = 2;
@@ -69,7 +69,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P12: every editable config value is listed; an edit is saved to the file and read back
+    [Fact] // every editable config value is listed; an edit is saved to the file and read back
     public void AllSettingsEditIsSavedAndReadBack()
     {
         var manager = new SettingsManager();
@@ -83,7 +83,7 @@ public class SettingsTests
         Assert.Equal("Yard Seven", AppConfigManager.Configuration.RFIDStationName);
     }
 
-    [Fact] // P13: with the loopback (TCP) GPS the location page is set up and its terminal shows the TAIP frames
+    [Fact] // with the loopback (TCP) GPS the location page is set up and its terminal shows the TAIP frames
     public void LocationPageShowsTaipFramesOfTheLoopbackSource()
     {
         var listener = new TcpListener(IPAddress.Loopback, 0);
@@ -116,7 +116,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P14: the debug page traces the items checked in debuglist.xml, each entry once, and not the others
+    [Fact] // the debug page traces the items checked in debuglist.xml, each entry once, and not the others
     public void DebugPageShowsCheckedItemsOnly()
     {
         using (var form = Form())
@@ -131,7 +131,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P14: a "System" entry shows once: SystemDebug's own listener is "System", so debuglist.xml doesn't list it
+    [Fact] // a "System" entry shows once: SystemDebug's own listener is "System", so debuglist.xml doesn't list it
     public void DebugPageShowsSystemEntriesOnce()
     {
         using (var form = Form())
@@ -143,7 +143,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P15: the settings page's keyboard types into the editor that had the focus last
+    [Fact] // the settings page's keyboard types into the editor that had the focus last
     public void KeyboardTargetsTheFocusedSettingsEditor()
     {
         using (var form = Form())
@@ -155,7 +155,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P16: dark mode off on the settings page -> saved as Light and applied to the forms shown next
+    [Fact] // dark mode off on the settings page -> saved as Light and applied to the forms shown next
     public void DarkModeOffGivesTheLightTheme()
     {
         AppConfigManager.Configuration.ApplicationTheme = "Dark";
@@ -172,7 +172,7 @@ public class SettingsTests
         }
     }
 
-    [Fact] // P17: the state saved is the program's state, and the saved state comes back on the next start
+    [Fact] // the state saved is the program's state, and the saved state comes back on the next start
     public void ApplicationStateIsSavedAndComesBack()
     {
         string file = Path.Combine(Path.GetTempPath(), $"alberia-state-{Process.GetCurrentProcess().Id}.xml");

@@ -51,26 +51,26 @@ Public Class TagCodecTests
 
     <Fact>
     Public Sub ReservedBitsWrongPcAndBadUrisAreRefused()
-        Dim hin = New Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ABC12345D678")
+        Dim hinTag = New Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ABC12345D678")
         ' Reserved_1 is bits 123..59 (65 bits): its top bit (word 0) and its bottom bit (word 4).
         For Each bit In {(0, &H800US), (4, &H800US)}
-            Dim words = hin.GetEPCData()
+            Dim words = hinTag.GetEPCData()
             words(bit.Item1) = words(bit.Item1) Or bit.Item2
-            Assert.Null(Zalrero128.TryConvertTagDataToZalrero128(hin.ProtocolControl, words))
-            Assert.IsType(Of EPCMemory)(EPCEncodingFactory.Create(hin.ProtocolControl, words))
+            Assert.Null(Zalrero128.TryConvertTagDataToZalrero128(hinTag.ProtocolControl, words))
+            Assert.IsType(Of EPCMemory)(EPCEncodingFactory.Create(hinTag.ProtocolControl, words))
         Next
         Dim vinWords = New ZalreroTrl128(ZalreroTrl128.FilterValues.SingleItem, ZalreroTrl128.TagType.Trailer, "5ABCDEFGHJK000123").GetEPCData()
         vinWords(1) = vinWords(1) Or &H100US ' Reserved_1 bit 104
         Assert.Null(ZalreroTrl128.TryConvertTagDataToZalreroTrl128(&H4108US, vinWords))
         ' Wrong length in the PC, toggle bit clear, AFI outside 8..A.
         For Each pc In {&H3908US, &H4008US, &H410BUS}
-            Assert.Null(Zalrero128.TryConvertTagDataToZalrero128(pc, hin.GetEPCData()))
+            Assert.Null(Zalrero128.TryConvertTagDataToZalrero128(pc, hinTag.GetEPCData()))
         Next
         Dim parsed As Zalrero128 = Nothing
         Assert.False(Zalrero128.TryParseTagEncodingURI("urn:napex:tag:zalrero-128:4.1.ABC.12345.D.678", parsed))
         Assert.Throws(Of EPCUriInvalidException)(Function() ZalreroTrl128.ParseTagEncodingURI("urn:napex:tag:zalrerotrl-128:1.4.5.ABCDEFGHJK.000000"))
         Assert.Null(Zalrero128.TryConvertRawURItoZalrero128("urn:epc:raw:96.x09.x3000000000000000020A1218"))
-        Assert.Throws(Of EPCFieldOutOfRangeException)(Sub() hin.Tag_Type = 0)
+        Assert.Throws(Of EPCFieldOutOfRangeException)(Sub() hinTag.Tag_Type = 0)
     End Sub
 
 End Class

@@ -11,7 +11,7 @@ using static ZalraRex.Tests.Kit;
 
 namespace ZalraRex.Tests
 {
-    /// <summary>L8 serial device, its debug panel, socket client and connection list; L2 single stepping; L10 keyboard button.</summary>
+    /// <summary>Serial device, its debug panel, socket client and connection list; single stepping; keyboard button.</summary>
     public class DeviceTests
     {
         private class Scale : SerialDevice

@@ -12,7 +12,7 @@ using static ZalraRex.Tests.Kit;
 
 namespace ZalraRex.Tests
 {
-    /// <summary>L6 tag managers over 002's PLC stand-in, L9 tracing, L14 utilities.</summary>
+    /// <summary>Tag managers over 002's PLC stand-in, tracing, utilities.</summary>
     public class LibraryTests
     {
         private static readonly string AppFolder = Path.GetDirectoryName(typeof(Logger).Assembly.Location);
@@ -165,7 +165,7 @@ namespace ZalraRex.Tests
 
         private class Variables : VariableManager
         {
-            public override object GetVariable(string name) => name == "Lot" ? (object)42 : throw new KeyNotFoundException(name);
+            public override object GetVariable(string name) => name == "Lot" ? 42 : throw new KeyNotFoundException(name);
         }
 
         [Fact]

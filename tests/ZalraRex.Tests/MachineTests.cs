@@ -7,7 +7,7 @@ using static ZalraRex.Tests.Kit;
 
 namespace ZalraRex.Tests
 {
-    /// <summary>L3 actuator state machines, L4 IO points, L12 counting and timing, L13 machine parts.</summary>
+    /// <summary>Actuator state machines, IO points, counting and timing, machine parts.</summary>
     public class MachineTests
     {
         private static SafetySystem EnabledSafety(InputPoint enable)

@@ -7,7 +7,7 @@ using static ZalraRex.Tests.Kit;
 
 namespace ZalraRex.Tests
 {
-    /// <summary>L4 IO panels, L7 manual control panels, L11 status indicators: opened under Xvfb, buttons pressed.</summary>
+    /// <summary>IO panels, manual control panels, status indicators: opened under Xvfb, buttons pressed.</summary>
     public class PanelTests
     {
         private static IEnumerable<T> All<T>(Control root) =>
