@@ -651,10 +651,9 @@ public class AppConfig : Westwind.Utilities.Configuration.AppConfiguration
     {
       List<KeyValuePair<string, object>> Properties = new List<KeyValuePair<string, object>>();
 
-      var obj = typeof(AppConfig);
       // Reflects over AppConfig, not this.GetType(), so only members visible on AppConfig are
       // listed. The list includes the public properties inherited from the Westwind base class.
-      PropertyInfo[] properties = obj.GetProperties(BindingFlags.Instance | BindingFlags.Public); // Specify instance and public
+      PropertyInfo[] properties = typeof(AppConfig).GetProperties(BindingFlags.Instance | BindingFlags.Public); // Specify instance and public
 
       foreach (PropertyInfo prop in properties)
       {

@@ -472,7 +472,7 @@ namespace AlbeRia
 
                     // The warning appears only when a load is selected; with no load, any scanned
                     // asset is simply listed.
-                    if (((OperatorInterfaceForm)_parentForm).lblSelectedLoad.Text != "Load: None")
+                    if (_parentForm.lblSelectedLoad.Text != "Load: None")
                     {
                         DialogResult result = MetroFramework.MetroMessageBox.Show(_parentForm, "This asset " + asset.AssetId + " is not assigned to the current load", "Unknown Asset Picked Up", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         new TraceEntry("An asset not on the current load was picked up with HIN/VIN: " + asset.AssetId, System.Diagnostics.TraceLevel.Info, "System");
@@ -1052,7 +1052,6 @@ namespace AlbeRia
             try
             {
                 DataGridViewRow row = _boatGrid.Rows[rowIndex];
-                int draftRow = rowIndex;
                 Asset asset = (Asset)row.Tag;
 
                 if (row != null)
@@ -1066,7 +1065,7 @@ namespace AlbeRia
                         row.Cells[_loadAssetColumnIndex].Value = "LOAD";
                         for (int i = 0; i < _boatGrid.Rows.Count; i++)
                         {
-                            if (i == draftRow)
+                            if (i == rowIndex)
                             {
                                 //do nothing
                             }
@@ -1087,7 +1086,7 @@ namespace AlbeRia
                         row.Cells[_loadAssetColumnIndex].Value = "LOAD";
                         for (int i = 0; i < _boatGrid.Rows.Count; i++)
                         {
-                            if (i == draftRow)
+                            if (i == rowIndex)
                             {
                                 //do nothing
                             }
@@ -1112,7 +1111,7 @@ namespace AlbeRia
                         {
                             for (int i = 0; i < _boatGrid.Rows.Count; i++)
                             {
-                                if (i == draftRow)
+                                if (i == rowIndex)
                                 {
                                     //do nothing
                                 }

@@ -99,10 +99,10 @@ namespace AlbeRia
         /// </summary>
         public AssetLoad GetAssetsForLoad(List<string> shipGroups)
         {
-            List<Asset> assStatus= new List<Asset>();
-            ShippingDtl dr1 = new ShippingDtl();
+            List<Asset> assets= new List<Asset>();
+            ShippingDtl lastShipDtl = new ShippingDtl();
             Shipments shiplist = null;
-            var shipbool = false;
+            var shipmentsFound = false;
             lock (_coreControlLock)
             {
                 if (_coreControl == null)
@@ -111,7 +111,7 @@ namespace AlbeRia
                 }
                 // A null response means the call gave no reply at all, so it is checked before
                 // IsError is read.
-                shipbool = _coreControl.Shipments_GetByShipGroups(shipGroups, ref shiplist);
+                shipmentsFound = _coreControl.Shipments_GetByShipGroups(shipGroups, ref shiplist);
             }
 
             if (shiplist == null)
@@ -119,7 +119,7 @@ namespace AlbeRia
                 throw new Exception("Unknown Error");
             }
 
-            if (!shipbool || shiplist.IsError)
+            if (!shipmentsFound || shiplist.IsError)
             {
                 throw new Exception(String.Format("{0} ({1})", shiplist.ErrCode, shiplist.ErrMsg));
             }
@@ -138,7 +138,7 @@ namespace AlbeRia
                 // lookup takes the lock again.
                 if (shipGroups.Contains(shipDtl.ShipGroup) && !String.IsNullOrEmpty(shipDtl.HIN_VIN))
                 {
-                    dr1 = shipDtl;
+                    lastShipDtl = shipDtl;
                     Asset assetStatus = null;
                     bool result = false;
                     lock (_coreControlLock)
@@ -159,22 +159,21 @@ namespace AlbeRia
                     {
                         throw new Exception(String.Format("{0} ({1})", assetStatus.ErrCode, assetStatus.ErrMsg));
                     }
-                    assStatus.Add(assetStatus);
+                    assets.Add(assetStatus);
                 }
                 else
                 {
                     // Rows without a lookup get a placeholder Asset that carries the row's
                     // description, row pointer and ship status.
                     Asset boatStatus = new Asset(0, "", "", 0, RenroVo.Zalrero.TagStructure.Zalrero128.TagType.Unknown, shipDtl.Description, System.DateTime.Now, "", DateTime.Now, 0, 0, "", "", "", "","",shipDtl.RowPointer, "", "", "", "", "", DateTime.Now, "", shipDtl.AssetShipStatus, DateTime.Now, "", "", "", "");
-                    assStatus.Add(boatStatus);
+                    assets.Add(boatStatus);
                 }
             }
-            // The list is never null at this point, so an AssetLoad is always returned; dr1 holds
+            // The list is never null at this point, so an AssetLoad is always returned; lastShipDtl holds
             // the last row that was looked up, or an empty ShippingDtl if none was.
-            if (assStatus!=null)
+            if (assets!=null)
             {
-                AssetLoad g= new AssetLoad(dr1, assStatus);
-                return g;
+                return new AssetLoad(lastShipDtl, assets);
             }
             return null;
         }
@@ -185,10 +184,10 @@ namespace AlbeRia
         /// </summary>
         public List<ShippingMstr> LoadLoadList()
         {
-            ShippingMstrResp allShipmastResp = null;
+            ShippingMstrResp completedShipmastResp = null;
             ShippingMstrResp readyShipmastResp = null;
             bool result = false;
-            bool result1 = false;
+            bool readyResult = false;
             lock (_coreControlLock)
             {
                 if (_coreControl == null)
@@ -197,35 +196,35 @@ namespace AlbeRia
                 }
                 // Both results are held until the lock is released and then checked, so a failure
                 // in either one throws.
-                result = _coreControl.ShippingMstr_GetByLoadShipStatus("Completed", ref allShipmastResp);
-                result1= _coreControl.ShippingMstr_GetByLoadShipStatus("Ready", ref readyShipmastResp);
+                result = _coreControl.ShippingMstr_GetByLoadShipStatus("Completed", ref completedShipmastResp);
+                readyResult= _coreControl.ShippingMstr_GetByLoadShipStatus("Ready", ref readyShipmastResp);
             }
 
-            if (allShipmastResp == null)
+            if (completedShipmastResp == null)
             {
                 throw new Exception("Unknown Error");
             }
 
-            if (!result || allShipmastResp.IsError)
+            if (!result || completedShipmastResp.IsError)
             {
-                throw new Exception(String.Format("{0} ({1})", allShipmastResp.ErrCode, allShipmastResp.ErrMsg));
+                throw new Exception(String.Format("{0} ({1})", completedShipmastResp.ErrCode, completedShipmastResp.ErrMsg));
             }
             if (readyShipmastResp == null)
             {
                 throw new Exception("Unknown Error");
             }
 
-            if (!result1 || readyShipmastResp.IsError)
+            if (!readyResult || readyShipmastResp.IsError)
             {
                 throw new Exception(String.Format("{0} ({1})", readyShipmastResp.ErrCode, readyShipmastResp.ErrMsg));
             }
             //Update new shipping Mstr to the OperatorInterface form.
             List<ShippingMstr> allShippingMstrs = new List<ShippingMstr>(readyShipmastResp.ShippingMstrList);
-            allShippingMstrs.AddRange(allShipmastResp.ShippingMstrList);
+            allShippingMstrs.AddRange(completedShipmastResp.ShippingMstrList);
             // The form's static list is rebuilt in the same order as the returned list.
             OperatorInterfaceForm.shipMstrList = new List<ShippingMstr>();
             OperatorInterfaceForm.shipMstrList.AddRange(readyShipmastResp.ShippingMstrList);
-            OperatorInterfaceForm.shipMstrList.AddRange(allShipmastResp.ShippingMstrList);
+            OperatorInterfaceForm.shipMstrList.AddRange(completedShipmastResp.ShippingMstrList);
             return allShippingMstrs;
         }
         public Asset GetAssetInformation(string assetID)
@@ -271,8 +270,6 @@ namespace AlbeRia
                 {
                     throw new Exception("Core control has not been started!");
                 }
-                var ass = shipDtl.HIN_VIN;
-                var ship = shipDtl.RowPointer;
                 result = _coreControl.ShippingDtl_Upsert(shipDtl, ref rsp);
             }
 
@@ -296,8 +293,6 @@ namespace AlbeRia
         {
             CoreResponse rsp = null;
             bool result = false;
-            var shipstatus = shipMstr.LoadShipStatus;
-            var shipgrp = shipMstr.ShipGroup;
             shipMstr.TimeStamp = System.DateTime.Now;
             lock (_coreControlLock)
             {

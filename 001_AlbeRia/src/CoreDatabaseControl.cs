@@ -346,7 +346,6 @@ namespace AlbeRia
 			LoadListLoadArgs args = (LoadListLoadArgs)e.Argument;
 			// The requested date is carried into the error result constructor, but the database
 			// call itself takes no date.
-			DateTime loadListDateTime = args.dateTime;
 
 			try
 			{

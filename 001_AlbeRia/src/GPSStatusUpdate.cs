@@ -6,7 +6,7 @@ using Google.Maps;
 namespace AlbeRia
 {
     /// <summary>
-    /// Green with the position on a live fix; turns red only after repeated NOT_AVAILABLE messages.
+    /// Green with the position on a live fix; turns red only after repeated NotAvailable messages.
     /// </summary>
     public class GPSStatusUpdate : IStatusUpdater
     {
@@ -35,7 +35,7 @@ namespace AlbeRia
             }
             else if (message.DataAge == TAIPLocationMessage.GPSDataAge.NotAvailable)
             {
-                // Post-increment: the sixth consecutive NOT_AVAILABLE message (counter 0..5) is
+                // Post-increment: the sixth consecutive NotAvailable message (counter 0..5) is
                 // the first to show red.
                 if (_gpsLostCounter++ >= 5)
                 {

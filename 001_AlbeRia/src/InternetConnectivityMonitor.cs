@@ -193,11 +193,8 @@ namespace AlbeRia
                 string externalIPServerPlus = string.Format("{0}:{1}", prefix, port);
                 HttpClient client = new HttpClient();
                 client.Timeout = TimeSpan.FromMilliseconds(DEFAULT_ADDRESS_TIMEOUT);
-                var t = client.GetStringAsync(externalIPServerPlus);
-                var awaiter = t.GetAwaiter();
                 // Blocks the calling thread until the reply arrives or the request times out.
-                var res = awaiter.GetResult();
-                return res.Replace("\n", "");
+                return client.GetStringAsync(externalIPServerPlus).GetAwaiter().GetResult().Replace("\n", "");
             }
             catch (Exception ex)
             {

@@ -408,7 +408,7 @@ namespace AlbeRia
                             {
                                 // Checked just before each drawing load so the slow link label
                                 // reflects the current link.
-                                IsInternetConnectionStrong();
+                                UpdateSlowInternetLabel();
                                 foundGroup = true;
                                 _parentForm.loadPDF(shippingRow.LoadDrawing, true);
                             }
@@ -453,7 +453,7 @@ namespace AlbeRia
                             shippingRow.LoadDrawing != null)
                         {
                             foundDrawing = true;
-                            IsInternetConnectionStrong();
+                            UpdateSlowInternetLabel();
                             _parentForm.loadPDF(shippingRow.LoadDrawing, false);
                         }
                     }
@@ -478,7 +478,7 @@ namespace AlbeRia
         /// Shows the slow internet label when a ping takes 100 ms or more or fails with a
         /// PingException; any other ping status leaves the label unchanged.
         /// </summary>
-        private void IsInternetConnectionStrong()
+        private void UpdateSlowInternetLabel()
         {
             // The host of the external-address server (ExternalIPAddressServer) is pinged.
             string url = new Uri(AppConfigManager.Configuration.ExternalIPAddressServer).Host;

@@ -25,23 +25,23 @@ namespace AlbeRia
         static private String GenerateTAIPMessage(double latitude, double longitude)
         {
             StringBuilder sb = new StringBuilder();
-            String thousandsSeperator = "";
+            String latitudeSign = "";
             // Non-negative values get an explicit "+"; negative ones keep their own "-" from
             // formatting.
             if (latitude >= 0)
-                thousandsSeperator = "+";
-            String hundredsSeperator = "";
+                latitudeSign = "+";
+            String longitudeSign = "";
             if (longitude >= 0)
-                hundredsSeperator = "+";
+                longitudeSign = "+";
             // Fixed digits with the decimal point removed, for example 12.5 becomes "125000000".
-            String latFractionalPart = string.Format("{0:00.0000000}", latitude).Replace(".", "");
-            String lonFractionalPart = string.Format("{0:000.0000000}", longitude).Replace(".", "");
+            String latitudeDigits = string.Format("{0:00.0000000}", latitude).Replace(".", "");
+            String longitudeDigits = string.Format("{0:000.0000000}", longitude).Replace(".", "");
             // The all-zero position uses a different trailing field block from every other
             // position.
             if (latitude == 0 && longitude == 0)
-                sb.Append(">RLN52583000" + thousandsSeperator + latFractionalPart + hundredsSeperator + lonFractionalPart + "+000916010006+00000000000000000000000000000000000000000000000000000000000090;ID=0001;*4C<");
+                sb.Append(">RLN52583000" + latitudeSign + latitudeDigits + longitudeSign + longitudeDigits + "+000916010006+00000000000000000000000000000000000000000000000000000000000090;ID=0001;*4C<");
             else
-                sb.Append(">RLN52583000" + thousandsSeperator + latFractionalPart + hundredsSeperator + lonFractionalPart + "+000916010006+00000000100000000000000000000000000000000000000000000000000002;ID=0001;*4C<");
+                sb.Append(">RLN52583000" + latitudeSign + latitudeDigits + longitudeSign + longitudeDigits + "+000916010006+00000000100000000000000000000000000000000000000000000000000002;ID=0001;*4C<");
 
             return sb.ToString();
         }

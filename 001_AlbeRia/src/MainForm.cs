@@ -6,7 +6,6 @@ using MetroFramework.Components;
 using MetroFramework.Forms;
 using RenleTro.Zalrero.Core;
 using RenleTro.ZalreRo.RFID;
-using RenleTro.Threading;
 using static LocationControllerDriver.LocationController;
 using AlbeRia.Properties;
 using System;
@@ -139,7 +138,7 @@ namespace AlbeRia
                 //register for reader state changes
                 rfidReader.ReaderStateChange += rfidReader_ReaderStateChange;
                 // The main button is enabled before the reader connects. It is enabled again when
-                // the Connected state arrives.
+                // the Idle state arrives.
                 btnMainInterface.Enabled = true;
 
                 //init forms
@@ -163,7 +162,7 @@ namespace AlbeRia
                 ProgramControlGlobal.IOSystem = _ioContainer;
 
                 // Start everything
-                ((ThreadManager)rfidReader).Start();
+                rfidReader.Start();
                 rgsController.Start();
                 connectivityMonitor.Start();
 
@@ -247,7 +246,7 @@ namespace AlbeRia
                         case LLRPControl.CtrlState.ReadingForDiagnostics:
                             break;
                         case LLRPControl.CtrlState.Idle:
-                            // Unsubscribe before starting the core so only the first Connected
+                            // Unsubscribe before starting the core so only the first Idle
                             // state runs startup. A later reconnect after a lost connection then
                             // does not call StartupCore or StartMoveBoat again.
                             _ioContainer.RFIDReader.ReaderStateChange -= this.rfidReader_ReaderStateChange;

@@ -398,7 +398,6 @@ namespace AlbeRia
                         {
                             TraceEntry trace = new TraceEntry("Asset: " + _currentAsset.AssetId + " picked up for currently selected load", TraceLevel.Info, "System");
                             string oldMarkerName = _currentAsset.AssetId;
-                            string newMarkerName = _currentAsset.AssetId;
                             double latitude = args.location.latitude;
                             double longitude = args.location.longitude;
                             SetMarkerLocation(oldMarkerName, (float)latitude, (float)longitude);
@@ -713,7 +712,7 @@ namespace AlbeRia
                 int indicatorMediumText = AppConfigManager.Configuration.ProcessLabelMediumFontSizeCharacterCount;
                 // Longer text gets a smaller font so it fits the bar. For example, with thresholds
                 // small = 40 and medium = 25, 45 characters give Small, 30 give Medium and 10 give
-                // Tall. Tall is reached only when the small threshold is above the medium one.
+                // Tall. Medium is reached only when the small threshold is above the medium one.
                 if (Indicatortext.Length >= indicatorSmallText)
                 {
                     lblProcessStatus.FontSize = MetroFramework.MetroLabelSize.Small;
@@ -890,7 +889,7 @@ namespace AlbeRia
                     btnRefreshMap.Visible = true;
                     SetRefreshMapButtonVisibility(true);
                     // A map download is started only when internet returns on the tracker tab.
-                    // Other tabs get the map on the next StartDownload.
+                    // Other tabs get the map on the next _downloadMapAction.Start().
                     _downloadMapAction.Start();
                 }
                 else if (tabControlMain.SelectedTab == tabPageLoadList)
@@ -1192,12 +1191,12 @@ namespace AlbeRia
                         {
                             RemoveBoatMarker(dequeued);
                         }
-                        catch (Exception hack) { Console.WriteLine("Marker removal failed: " + hack.Message); }
+                        catch (Exception ex) { Console.WriteLine("Marker removal failed: " + ex.Message); }
                         try
                         {
                             _boatGridManager.RemoveBoatFromGrid(dequeued);
                         }
-                        catch (Exception hack) { Console.WriteLine("Grid removal failed: " + hack.Message); }
+                        catch (Exception ex) { Console.WriteLine("Grid removal failed: " + ex.Message); }
                     }
                 }
                 else
@@ -1331,7 +1330,7 @@ namespace AlbeRia
 
                 foreach (Asset asset in Assets)
                 {
-                    // Assets of tag type Other get a grid row but no map marker.
+                    // Assets of tag type Unknown (items) get a grid row but no map marker.
                     if(asset.TagType != Zalrero128.TagType.Unknown)
                     {
                         PlaceBoatMarker(asset, "");

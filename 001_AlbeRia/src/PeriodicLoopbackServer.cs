@@ -18,7 +18,7 @@ namespace AlbeRia {
 			_server.Events.ClientConnected += this.ClientConnected;
 			_server.Events.ClientDisconnected += this.ClientDisconnected;
 			_server.Events.DataReceived += this.DataReceived;
-			_updateFrequency = DEAULT_UPDATE_FREQUENCY;
+			_updateFrequency = DEFAULT_UPDATE_FREQUENCY;
 			_message = message;
 		}
 
@@ -62,8 +62,8 @@ namespace AlbeRia {
 				if (_server.IsListening) {
 					_server.Stop();
 				}
-				// A period of -1 disables the timer until Start sets it again.
-				_notificationTimer.Change(-1, -1);
+				// An infinite due time and period disable the timer until Start sets it again.
+				_notificationTimer.Change(Timeout.Infinite, Timeout.Infinite);
 			}
 		}
 
@@ -81,7 +81,7 @@ namespace AlbeRia {
 
 		private void OnTimerExpired(object state) {
 			//lock the timer here in case the connections take a while to write to or something
-			_notificationTimer.Change(-1, -1);
+			_notificationTimer.Change(Timeout.Infinite, Timeout.Infinite);
 			lock (_connectionsLock) {
 				foreach (var connection in _connections) {
 					_server.Send(connection, Message);
@@ -120,7 +120,7 @@ namespace AlbeRia {
 			}
 		}
 
-		public const int DEAULT_UPDATE_FREQUENCY = 1000; //ms
+		public const int DEFAULT_UPDATE_FREQUENCY = 1000; //ms
 
 		const string DefaultIpAddress = "127.0.0.1";
 		const int DefaultPort = 8123;

@@ -25,7 +25,7 @@ namespace AlbeRia
         public static ApplicationState GlobalState = new ApplicationState();
 
         /// <summary>
-        /// The IO System module tag reader and cameras. 
+        /// The IO System: the reader, tag control, GPS, Core, map, boat tracker and internet monitor.
         /// </summary>
         public static IOContainer IOSystem;
 
@@ -344,14 +344,14 @@ namespace AlbeRia
         /// Determines if a property exists on a component
         /// </summary>
         /// <param name="objectToCheck">Component to check for property</param>
-        /// <param name="methodName">Property to check for</param>
+        /// <param name="propertyName">Property to check for</param>
         /// <returns>True if it has the property, false otherwise.</returns>
-        public static bool HasProperty(object objectToCheck, string methodName)
+        public static bool HasProperty(object objectToCheck, string propertyName)
         {
             var type = objectToCheck.GetType();
             // Type.GetProperty throws AmbiguousMatchException if more than one public property has
             // this name, for example when a derived class hides it with new.
-            return type.GetProperty(methodName) != null;
+            return type.GetProperty(propertyName) != null;
         }
 
         /// <summary>

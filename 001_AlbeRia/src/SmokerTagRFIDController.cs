@@ -6,7 +6,7 @@ using System.Threading;
 using System.ComponentModel;
 
 using RenroVo.Zalrero.TagStructure;
-using MelleLioTag = RenroVo.Zalrero.TagStructure.NApex.NApexTag;
+using RenroVo.Zalrero.TagStructure.NApex;
 
 using RenleTro.ZalreRo.RFID;
 using RenleTro.RFID.EPCglobal.TDS;
@@ -27,7 +27,7 @@ namespace AlbeRia
 
         EventWaitHandle _tagWaitEvent;
         string _cancelledExceptionString = "Cancelled";
-        MelleLioTag _goodTag;
+        NApexTag _goodTag;
         int _debounceCounter;
 
         LocationControllerDriver.DateStampedLocation _goodTagLocation;
@@ -108,13 +108,13 @@ namespace AlbeRia
         }
 
         // tag acquisition drivers
-        public void AcquireTagAsync(Antenna antenna, Func<MelleLioTag, MelleLioTag, bool> tagComparator, int debounceTime)
+        public void AcquireTagAsync(Antenna antenna, Func<NApexTag, NApexTag, bool> tagComparator, int debounceCount)
         {
-            AcquireTagEventArgs args = new AcquireTagEventArgs(antenna, tagComparator, debounceTime);
+            AcquireTagEventArgs args = new AcquireTagEventArgs(antenna, tagComparator, debounceCount);
             _acquireTagAsyncWrapper.RunWorkerAsync(args);
         }
 
-        public void LoseTagAsync(Antenna antenna, MelleLioTag tag, Func<MelleLioTag, MelleLioTag, bool> tagComparator, int debounceTime)
+        public void LoseTagAsync(Antenna antenna, NApexTag tag, Func<NApexTag, NApexTag, bool> tagComparator, int debounceTime)
         {
             LoseTagEventArgs args = new LoseTagEventArgs(antenna, tag, tagComparator, debounceTime);
             _loseTagAsyncWrapper.RunWorkerAsync(args);
@@ -170,7 +170,7 @@ namespace AlbeRia
             // No antenna is configured for a lost-tag run, so the antenna from the previous
             // acquire stays in use.
             SetupTagRead(_rfidReader_RFIDCommandResponseForLoseTag, e.Argument, false);
-            MelleLioTag tag = ((LoseTagEventArgs)e.Argument).tag;
+            NApexTag tag = ((LoseTagEventArgs)e.Argument).tag;
 
             try
             {
@@ -552,9 +552,9 @@ namespace AlbeRia
         internal class AcquireTagEventArgs
         {
             internal int debounceCount;
-            internal Func<MelleLioTag, MelleLioTag, bool> tagComparator;
+            internal Func<NApexTag, NApexTag, bool> tagComparator;
             internal Antenna antenna;
-            public AcquireTagEventArgs(Antenna inAntenna, Func<MelleLioTag, MelleLioTag, bool> inTagComparator, int inDebounceCount)
+            public AcquireTagEventArgs(Antenna inAntenna, Func<NApexTag, NApexTag, bool> inTagComparator, int inDebounceCount)
             {
                 debounceCount = inDebounceCount;
                 tagComparator = inTagComparator;
@@ -565,11 +565,11 @@ namespace AlbeRia
         internal class LoseTagEventArgs
         {
             internal Antenna antenna;
-            internal MelleLioTag tag;
-            internal Func<MelleLioTag, MelleLioTag, bool> tagComparator;
+            internal NApexTag tag;
+            internal Func<NApexTag, NApexTag, bool> tagComparator;
             internal int debounceTime;
             internal int debounceCount;
-            public LoseTagEventArgs(Antenna inAntenna, MelleLioTag inTag, Func<MelleLioTag, MelleLioTag, bool> inTagComparator, int inDebounceTime)
+            public LoseTagEventArgs(Antenna inAntenna, NApexTag inTag, Func<NApexTag, NApexTag, bool> inTagComparator, int inDebounceTime)
             {
                 antenna = inAntenna;
                 tag = inTag;

@@ -1,7 +1,7 @@
 using ZalraRex;
 using System;
 using System.Collections.Generic;
-using MelleLioTag = RenroVo.Zalrero.TagStructure.NApex.NApexTag;
+using RenroVo.Zalrero.TagStructure.NApex;
 using static RenleTro.Zalrero.Core.Observation;
 
 namespace AlbeRia
@@ -15,8 +15,8 @@ namespace AlbeRia
         private CoreDatabaseControl _databaseControl;
         private BoatInformation _currentBoatInformation;
         private LocationControllerDriver.DateStampedLocation _tagLocation;
-        private MelleLioTag _currentTag;
-        private MelleLioTag _tagToLose;
+        private NApexTag _currentTag;
+        private NApexTag _tagToLose;
 
         private Tasks _currentTask = Tasks.Stop;
 
@@ -166,7 +166,7 @@ namespace AlbeRia
             try
             {
                 // -1 means wait with no time limit.
-                _timeoutMS = -1;  // Forever
+                _timeoutMS = System.Threading.Timeout.Infinite;
                 new TraceEntry("Starting " + thisState, System.Diagnostics.TraceLevel.Info, Name);
 
                 // If a fix already exists, the wait is skipped, because LocationAcquired might
@@ -200,7 +200,7 @@ namespace AlbeRia
         /// Two tags match only when both are Zalrero128 with equal HIN, or both are ZalreroTrl128
         /// with equal VIN. Any other tag type never matches, not even itself.
         /// </summary>
-        private static bool TagComparator(MelleLioTag tag1, MelleLioTag tag2)
+        private static bool TagComparator(NApexTag tag1, NApexTag tag2)
         {
             if (tag1 is RenroVo.Zalrero.TagStructure.Zalrero128 sc_128)
             {
@@ -221,7 +221,7 @@ namespace AlbeRia
             string thisState = "Start Tag Acquire";
             try
             {
-                _timeoutMS = -1;  // Forever
+                _timeoutMS = System.Threading.Timeout.Infinite;
                 new TraceEntry("Starting " + thisState, System.Diagnostics.TraceLevel.Info, Name);
 
                 _rfidControl.TagAcquiredEvent -= _rfidControl_TagAcquiredEvent;
@@ -255,7 +255,7 @@ namespace AlbeRia
                 {
                     _mreSet = false;
                 }
-                _timeoutMS = -1;  // Forever
+                _timeoutMS = System.Threading.Timeout.Infinite;
                 new TraceEntry("Starting " + thisState, System.Diagnostics.TraceLevel.Info, Name);
 
                 _rfidControl.TagLostEvent -= _rfidControl_TagLostEvent;

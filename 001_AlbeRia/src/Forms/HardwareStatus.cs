@@ -272,15 +272,15 @@ namespace AlbeRia.Forms
             else
             {
 
-                // The label shows the raw enum name, e.g. "RFID: STARTED".
+                // The label shows the raw enum name, e.g. "RFID: Running".
                 string strState = readerState.ToString();
                 lblReaderState.Text = "RFID: " + strState;
 
                 switch (readerState)
                 {
-                    // Colour and flash rule: red while connecting or configuring, yellow when not
-                    // fully configured, green flashing during transitions or configured-but-idle,
-                    // solid green once started, orange for any other state.
+                    // Colour and flash rule: red while initializing or faulted, yellow when stopped,
+                    // green flashing while idle or reading, solid green when running, orange for any
+                    // other state.
                     case LLRPControl.CtrlState.Stopped:
                         lblReaderState.BackColor = Color.Yellow;
                         lblReaderState.FlashState = FlashingMetroLabel.LabelFlashState.Solid;
