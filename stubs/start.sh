@@ -20,7 +20,7 @@ fi
 
 if [ -z "${SKIP_BUILD:-}" ]; then
   dotnet build "$ROOT/AlbeRia.sln" -nologo -v q
-  for proj in "$ROOT/001_AlbeRia/AlbeRia.csproj" "$ROOT"/stubs/CoreServer/*.*proj "$ROOT"/stubs/RfidReader/*.*proj; do
+  for proj in "$ROOT/AlbeRia/AlbeRia.csproj" "$ROOT"/stubs/CoreServer/*.*proj "$ROOT"/stubs/RfidReader/*.*proj; do
     grep -q "$(basename "$proj")" "$ROOT/AlbeRia.sln" || dotnet build "$proj" -nologo -v q
   done
 fi
@@ -67,7 +67,7 @@ for key in RFIDReaderIPAddress LocationLoopbackEnabled ExternalIPAddressServer P
   sed -i "s#^.*key=\"$key\".*\$#${line//&/\\&}#" "$CONFIG_DIR/AlbeRia.config"
 done
 
-APP="$ROOT/001_AlbeRia/bin/Debug/net48/AlbeRia.exe"
+APP="$ROOT/AlbeRia/bin/Debug/net48/AlbeRia.exe"
 cd "$(dirname "$APP")"
 status=0
 if [ -n "${DISPLAY:-}" ]; then mono "$APP" "$@" || status=$?; else xvfb-run -a mono "$APP" "$@" || status=$?; fi
