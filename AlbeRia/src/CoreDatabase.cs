@@ -49,7 +49,7 @@ namespace AlbeRia
         }
 
         /// <summary>
-        /// The control is shut down but the field is not cleared, so StartupCore will not build a
+        /// The control is shut down and the field is cleared, so StartupCore can build a
         /// new one afterwards.
         /// </summary>
         public void ShutdownCore()
@@ -65,6 +65,7 @@ namespace AlbeRia
                 CoreCallbackHandler.LoadStatusChangedEvent -= CoreCallbackHandler_LoadStatusChangedEvent;
                 CoreCallbackHandler.RFIDTagReadEvent -= CoreCallbackHandler_RFIDTagReadEvent;
                 _coreControl.Shutdown();
+                _coreControl = null;
             }
         }
 
