@@ -36,7 +36,7 @@ namespace AlbeRia
         public event InternetAccessLostEventHandler InternetAccessLost;
 
         public const int DEFAULT_HTTP_PORT = 80;
-        public const int DEFAULT_HTTPS_PORT = 8080;
+        public const int DEFAULT_HTTPS_PORT = 443;
         public const string HTTPS_IDENTIFIER = "https";  // If the external IP server address starts with this, then use the HTTPS port, otherwise the HTTP port
         public const int DEFAULT_INTERNET_ROVER_INTERVAL = 1000;  // In milliseconds
         public const int DEFAULT_ADDRESS_TIMEOUT = 3000;  // In milliseconds
@@ -55,7 +55,7 @@ namespace AlbeRia
         {
             _externalIPServer = externalIPServer;
             _externalIPPort = externalIPPort;
-            // A port of zero or less is chosen from the scheme: 8080 for "https..." addresses, 80
+            // A port of zero or less is chosen from the scheme: 443 for "https..." addresses, 80
             // otherwise.
             if (externalIPPort <= 0)
             {
@@ -78,7 +78,7 @@ namespace AlbeRia
         {
             // This loop and the network event handlers can both call OnNetworkChange at the same
             // time; the shared fields are not locked.
-            while (!_internetMonitor.CancellationPending)
+            while (!((System.ComponentModel.BackgroundWorker)sender).CancellationPending)
             {
                 bool lastConnectedStatus = _internetConnected;
                 _internetConnected = NetworkListManager.IsConnectedToInternet;
@@ -99,6 +99,12 @@ namespace AlbeRia
                 if (_started)
                     return;
 
+                if (_internetMonitor.IsBusy)
+                {
+                    _internetMonitor = new System.ComponentModel.BackgroundWorker();
+                    _internetMonitor.DoWork += new System.ComponentModel.DoWorkEventHandler(_internetMonitor_DoWork);
+                    _internetMonitor.WorkerSupportsCancellation = true;
+                }
                 _internetMonitor.RunWorkerAsync();
 
                 //Register for network events
