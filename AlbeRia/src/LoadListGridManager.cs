@@ -219,12 +219,11 @@ namespace AlbeRia
                                     continue;
                                 }
 
-                                // Uses Contains on the joined text, so a group that is a substring
-                                // of one already listed is not added; for example "A12" is skipped
-                                // once "A123" is present.
+                                // Compares against each group already listed, so every distinct
+                                // group is added once.
                                 foreach (ShippingMstr otherRow in args.loadList)
                                 {
-                                    if (otherRow.GroupNumber == loadNumber && !shipGroup.Contains(otherRow.ShipGroup))
+                                    if (otherRow.GroupNumber == loadNumber && !shipGroup.Split(new[] { ", " }, StringSplitOptions.None).Contains(otherRow.ShipGroup))
                                     {
                                         shipGroup = shipGroup + ", " + otherRow.ShipGroup;
                                     }

@@ -259,6 +259,12 @@ namespace AlbeRia.Tests
                 Assert.Equal(new[] { "Completed", "Ready" }, r.F<DataGridView>("gridLoadList").Rows.Cast<DataGridViewRow>().Select(x => (string)x.Cells[3].Value).OrderBy(x => x));
                 Assert.Equal("Load : SG2001", r.Form.lblSelectedLoad.Text);
                 Assert.Equal("http://127.0.0.1/GetFile.ashx?file=SG2001.pdf", r.F<CefSharp.WinForms.ChromiumWebBrowser>("webBrowser2").Address);
+                lock (r.Core.Data)
+                {
+                    r.Core.Data.Loads.Add(new ShippingMstr { GroupNumber = "J-12", ShipGroup = "SG123", LoadShipStatus = "Ready" });
+                    r.Core.Data.Loads.Add(new ShippingMstr { GroupNumber = "J-12", ShipGroup = "SG12", LoadShipStatus = "Ready" });
+                }
+                r.ChooseLoad("SG123, SG12", 0); // one group's name holds the other's
             }
         }
 
