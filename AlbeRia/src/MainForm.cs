@@ -57,9 +57,10 @@ namespace AlbeRia
             {
                 MetroMessageBox.Show(this, "Another instance of this program is already running.", "Error",
                     MessageBoxButtons.OK, MessageBoxIcon.Error);
-                // Application.Exit does not stop the code below. Loading goes on, and
-                // DoInitSettingsAndStyle repeats the same check.
+                // Application.Exit does not stop the code below, so loading ends here with a
+                // return.
                 System.Windows.Forms.Application.Exit();
+                return;
             }
 
             try
