@@ -55,6 +55,8 @@ namespace AlbeRia
         {
             // Hides the caller before the target form is shown, so only one screen is visible at a
             // time.
+            MetroForm previousForm = s_navigatedForm;
+            s_navigatedForm = null;
             from.Hide();
 
             // The target form picks up the current application style and theme each time it is
@@ -94,6 +96,8 @@ namespace AlbeRia
                     return;
                 }
             }
+
+            s_navigatedForm = previousForm;
 
             // The style and theme are applied again in case they changed while the other form was
             // open.
