@@ -108,9 +108,12 @@ namespace ZalraRex
 			foreach (IConnectable connection in _connectionList)
 			{
 				// Cancel is checked only between items, so a connect in progress finishes. The
-				// completion event still follows, based only on the items attempted.
+				// completion event still follows and reports the cancel as a failure.
 				if (_cancel)
+				{
+					concatenatedConnectionErrorMessages += "Connect Cancelled" + Environment.NewLine;
 					break;
+				}
 				try
 				{
 					ConnectOne(connection, testIfAlreadyConnected);
@@ -121,7 +124,8 @@ namespace ZalraRex
 					new TraceEntry(TraceLevel.Verbose, _name, "Error Connecting: {0}", errorString);
 					ConnectionStatusEvent?.Invoke(new EventParams(_name, "Error Connecting: {0}", errorString));
 
-					// One line per failed item; an empty string afterwards means no item threw.
+					// One line per failed item or a cancel; an empty string afterwards means every
+					// item was attempted and none threw.
 					concatenatedConnectionErrorMessages += errorString + Environment.NewLine;
 				}
 				System.Threading.Thread.Sleep(_ConnectLoopDelayMS);
@@ -201,7 +205,10 @@ namespace ZalraRex
 			foreach (IConnectable connection in _connectionList)
 			{
 				if (_cancel)
+				{
+					concatenatedConnectionErrorMessages += "Disconnect Cancelled" + Environment.NewLine;
 					break;
+				}
 				try
 				{
 					DisconnectOne(connection, testIfAlreadyDisconnected);
