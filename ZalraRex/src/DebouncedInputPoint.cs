@@ -65,9 +65,8 @@ namespace ZalraRex
         }
 
         /// <summary>
-        /// Uses one sample count for both directions; the raw change event is never subscribed
-        /// here, so even a count of 1 goes through the timer, where counts of 1 or less never
-        /// switch.
+        /// Uses one sample count for both directions; a count of 1 is driven by the raw change
+        /// event, since the timer never switches on counts of 1 or less.
         /// </summary>
         public DebouncedInputPoint(InputPoint input, int SamplesToSwitchState, int SampleFrequencyMS)
         {
@@ -76,6 +75,10 @@ namespace ZalraRex
             _sampleList = new ItemList<bool>();
             _samplesToSwitchToOn = SamplesToSwitchState;
             _samplesToSwitchToOff = SamplesToSwitchState;
+            if (SamplesToSwitchState == 1)
+            {
+                _input.NewState += new UpdateIOPoint(_input_NewState);
+            }
             _sampleTimer = new System.Timers.Timer(SampleFrequencyMS);
             _sampleTimer.Elapsed += new System.Timers.ElapsedEventHandler(_sampleTimer_Elapsed);
             _sampleTimer.Enabled = true;

@@ -204,6 +204,9 @@ namespace ZalraRex.Tests
             var debounced = new DebouncedInputPoint(sensor, 3, 10);
             sensor.UpdateStateFromController(false);
             WaitUntil(() => !debounced.State);
+            var direct = new DebouncedInputPoint(sensor, 1, 10);
+            sensor.UpdateStateFromController(true);
+            WaitUntil(() => direct.State);
 
             var one = new InputPoint(8, "One", "I:8");
             var two = new InputPoint(9, "Two", "I:9");
