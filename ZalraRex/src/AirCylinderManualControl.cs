@@ -100,11 +100,18 @@ namespace ZalraRex
         {
             // The handler unhooks itself on the UI thread, so each Go with the box checked shows
             // at most one dialog.
-            this.BeginInvoke(new MethodInvoker(() => {
-                //unhook to previous changes
+            try
+            {
+                this.BeginInvoke(new MethodInvoker(() => {
+                    //unhook to previous changes
+                    _AirCylinder.StateMachineCompleteEvent -= _AirCylinder_StateMachineCompleteEvent;
+                    MetroMessageBox.Show(this, "Air Cylinder " + e.Description, e.IsError ? "Error" : "Complete");
+                }));
+            }
+            catch (Exception)
+            {
                 _AirCylinder.StateMachineCompleteEvent -= _AirCylinder_StateMachineCompleteEvent;
-                MetroMessageBox.Show(this, "Air Cylinder " + e.Description, e.IsError ? "Error" : "Complete");
-            }));
+            }
         }
 
         #region Windows Generated Controls

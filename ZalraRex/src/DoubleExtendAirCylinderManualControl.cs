@@ -127,11 +127,18 @@ namespace ZalraRex
         /// </summary>
         private void _AirCylinder_StateMachineCompleteEvent(IEventArgs e)
         {
-            this.BeginInvoke((MethodInvoker)(() =>
+            try
+            {
+                this.BeginInvoke((MethodInvoker)(() =>
+                {
+                    _AirCylinder.StateMachineCompleteEvent -= _AirCylinder_StateMachineCompleteEvent;
+                    MetroMessageBox.Show(this, "Air Cylinder " + e.Description, e.IsError ? "Error" : "Complete", MessageBoxButtons.OK, e.IsError ? MessageBoxIcon.Error : MessageBoxIcon.Exclamation);
+                }));
+            }
+            catch (Exception)
             {
                 _AirCylinder.StateMachineCompleteEvent -= _AirCylinder_StateMachineCompleteEvent;
-                MetroMessageBox.Show(this, "Air Cylinder " + e.Description, e.IsError ? "Error" : "Complete", MessageBoxButtons.OK, e.IsError ? MessageBoxIcon.Error : MessageBoxIcon.Exclamation);
-            }));
+            }
         }
 
         private void InitializeComponent()
