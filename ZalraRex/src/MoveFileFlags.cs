@@ -10,15 +10,15 @@ namespace ZalraRex
     internal enum MoveFileFlags
     {
         /// <summary>
-        /// The value 1 is the same as ReplaceExisting in Win32, so None is not a zero flag.
+        /// None is zero, so it sets no flag in Win32.
         /// </summary>
-        None = 0x00000001,
-        ReplaceExisting = 0x00000002,
-        CopyAllowed = 0x00000004,
-        DelayUntilReboot = 0x00000008,
-        WriteThrough = 0x00000010,
-        CreateHardLink = 0x00000020,
-        FailIfNotTrackable = 0x00000040,
+        None = 0x00000000,
+        ReplaceExisting = 0x00000001,
+        CopyAllowed = 0x00000002,
+        DelayUntilReboot = 0x00000004,
+        WriteThrough = 0x00000008,
+        CreateHardLink = 0x00000010,
+        FailIfNotTrackable = 0x00000020,
     }
 
     internal static class NativeMethods
