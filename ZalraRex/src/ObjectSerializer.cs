@@ -161,9 +161,9 @@ namespace ZalraRex
             String text = null;
             while (!sr.EndOfStream)
             {
-                // ReadLine drops line breaks, so lines are joined with nothing between them and
-                // text that spanned lines runs together.
-                text = text + sr.ReadLine();
+                // ReadLine drops line breaks, so a line break is put back between lines to keep
+                // text that spanned lines intact.
+                text = text == null ? sr.ReadLine() : text + Environment.NewLine + sr.ReadLine();
             }
             sr.Close();
             return text;
