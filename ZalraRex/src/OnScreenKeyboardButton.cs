@@ -49,7 +49,10 @@ namespace ZalraRex
         {
             try
             {
-                oskf.Show(_parentForm);
+                if (!oskf.Visible)
+                {
+                    oskf.Show(_parentForm);
+                }
                 if (_parentForm != null)
                 {
                     // This centres the keyboard horizontally over the parent and leaves Top
