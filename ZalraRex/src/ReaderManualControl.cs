@@ -236,6 +236,7 @@ namespace ZalraRex
         {
             try
             {
+                ((IRFIDWriter)_reader).WriteEvent -= new WriterEventHandler(ReaderManualControl_WriteEvent);
                 ((IRFIDWriter)_reader).WriteEvent += new WriterEventHandler(ReaderManualControl_WriteEvent);
 
                 if (bigButtonNumericEditAddress.Visible)
@@ -326,20 +327,27 @@ namespace ZalraRex
         }
 
         /// <summary>
-        /// No try/catch here, unlike the other handlers. An exception from the cast or the write
-        /// goes to the WinForms thread exception handling.
+        /// Like the other handlers, an exception from the cast or the write is shown in a message box.
         /// </summary>
         private void btnWriteBlnk_Click(object sender, EventArgs e)
         {
-            ((IRFIDWriter)_reader).WriteEvent += new WriterEventHandler(ReaderManualControl_WriteEvent);
-
-            if (bigButtonNumericEditAddress.Visible)
+            try
             {
-                // set the selected channel/antenna
-                ((IRFIDReader)_reader).SetAntenna((int)bigButtonNumericEditAddress.NumericUpDownControl.Value);
-            }
+                ((IRFIDWriter)_reader).WriteEvent -= new WriterEventHandler(ReaderManualControl_WriteEvent);
+                ((IRFIDWriter)_reader).WriteEvent += new WriterEventHandler(ReaderManualControl_WriteEvent);
 
-            ((IRFIDWriter)_reader).WriteBlank();
+                if (bigButtonNumericEditAddress.Visible)
+                {
+                    // set the selected channel/antenna
+                    ((IRFIDReader)_reader).SetAntenna((int)bigButtonNumericEditAddress.NumericUpDownControl.Value);
+                }
+
+                ((IRFIDWriter)_reader).WriteBlank();
+            }
+            catch (Exception ex)
+            {
+                MetroMessageBox.Show(this, @"Error: " + ex.Message, @"Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
+            }
         }
 
         #endregion
