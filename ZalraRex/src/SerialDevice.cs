@@ -89,14 +89,19 @@ namespace ZalraRex
                 if (_recievedB.Length == 0)
                     return;
 
-                //find out if end of data has been received
-                int i = _recievedB.ToString().LastIndexOf(_receiveEOT);
-                if (i < 0)
-                    return;
+                int i;
+                string returningdata;
+                lock (_recievedB)
+                {
+                    //find out if end of data has been received
+                    i = _recievedB.ToString().LastIndexOf(_receiveEOT);
+                    if (i < 0)
+                        return;
 
-                string returningdata = _recievedB.ToString();
-                i += _receiveEOT.Length;
-                _recievedB.Remove(0, i);
+                    returningdata = _recievedB.ToString();
+                    i += _receiveEOT.Length;
+                    _recievedB.Remove(0, i);
+                }
 
                 returningdata = returningdata.Substring(0, i);
 
@@ -116,11 +121,14 @@ namespace ZalraRex
                     Command = string.Empty;
                     if (_useCommandQ)
                     {
-                        if (_commandQ.Count > 0)
+                        lock (_commandQ.SyncRoot)
                         {
-                            // With the command queue on, each parsed message is paired with the
-                            // oldest sent command in order; extra replies get an empty command.
-                            Command = _commandQ.Dequeue().ToString();
+                            if (_commandQ.Count > 0)
+                            {
+                                // With the command queue on, each parsed message is paired with the
+                                // oldest sent command in order; extra replies get an empty command.
+                                Command = _commandQ.Dequeue().ToString();
+                            }
                         }
                     }
                     endIndex = returningdata.IndexOf(_receiveEOT, startingindex) + _receiveEOT.Length;
@@ -133,7 +141,7 @@ namespace ZalraRex
                         while (startofitem != endIndex + 1)
                         {
                             nextEndIndex = returningdata.IndexOf(_receiveEOT, endIndex) + _receiveEOT.Length;
-                            if (nextEndIndex < 1)// no more ending codes found
+                            if (nextEndIndex < _receiveEOT.Length)// no more ending codes found
                                 break;
                             endIndex = nextEndIndex;
                         }
@@ -242,7 +250,7 @@ namespace ZalraRex
         protected virtual void Init(int ProcessIntervalMS, int TimeoutMS)
         {
 
-            _commandQ = new Queue();
+            _commandQ = Queue.Synchronized(new Queue());
             _tmrRead = new System.Timers.Timer(ProcessIntervalMS);
             _tmrTimeout = new System.Timers.Timer(TimeoutMS);
 
@@ -332,7 +340,7 @@ namespace ZalraRex
             {
                 // Stops the read timer while data is arriving; the queued restart further down
                 // begins the process delay again after the latest chunk.
-                ThreadPool.QueueUserWorkItem(new WaitCallback(ReadTimerControl), false);
+                ReadTimerControl(false);
 
                 string data = _port.ReadExisting();
                 if (_port.Encoding != System.Text.Encoding.ASCII)
@@ -348,7 +356,8 @@ namespace ZalraRex
                 }
                 else
                 {
-                    _recievedB.Append(data);
+                    lock (_recievedB)
+                        _recievedB.Append(data);
                     ThreadPool.QueueUserWorkItem(new WaitCallback(ReadTimerControl), true);
                 }
 
@@ -368,7 +377,10 @@ namespace ZalraRex
             // The port gate is released here because an OK reply completes the exchange without
             // going through the read timer.
             _mrePortAccess.Set();
-            ProcessData(true, state.ToString(), _commandQ.Count > 0 ? _commandQ.Dequeue().ToString() : string.Empty);
+            string command;
+            lock (_commandQ.SyncRoot)
+                command = _commandQ.Count > 0 ? _commandQ.Dequeue().ToString() : string.Empty;
+            ProcessData(true, state.ToString(), command);
         }
 
 

@@ -17,11 +17,12 @@ namespace ZalraRex.Tests
         private class Scale : SerialDevice
         {
             public readonly List<string> Weights = new List<string>();
-            public Scale(bool init)
+            public Scale(bool init, string sot = "", string eot = "\r")
             {
                 _name = "Scale";
                 _port = new SerialPort("/dev/null-scale");
-                _receiveEOT = "\r";
+                _receiveSOT = sot;
+                _receiveEOT = eot;
                 if (init) Init(10, 1000);
             }
             protected override void ProcessData(bool complete, string data, string command) => Weights.Add(data);
@@ -39,6 +40,11 @@ namespace ZalraRex.Tests
             Assert.Equal(new[] { "12.5", "13.0" }, scale.Weights);
             Assert.Equal(scale.Weights, received);
             Assert.Equal("1", Field<System.Text.StringBuilder>(scale, "_recievedB").ToString());
+            var framed = new Scale(true, "<", "\r\n");
+            Field<System.Text.StringBuilder>(framed, "_recievedB").Append("<14.5\r\n");
+            var read = System.Threading.Tasks.Task.Run(() => Kit.Invoke(framed, "ReadData"));
+            WaitUntil(() => read.IsCompleted);
+            Assert.Equal(new[] { "14.5" }, framed.Weights);
 
             var error = Assert.Throws<TraceException>(() => scale.SendTerminalCommand("W"));
             Assert.Contains("Communication Failure sending data to Scale", error.Message);
