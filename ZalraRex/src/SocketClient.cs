@@ -23,6 +23,8 @@ namespace ZalraRex
         private byte[] _inBuffer;
         private Queue<string> _msgSendQueue;
         private bool _clearToSend;
+        private readonly object _sendLock = new object();
+        private string _partialLine = string.Empty;
         private int _packetSize = 4096;
         private System.Text.ASCIIEncoding _ascii;
         private SocketType _socketType;
@@ -55,8 +57,9 @@ namespace ZalraRex
             IPAddress ipAddress;
             try
             {
-                // Only the first address that DNS returns is tried.
-                ipAddress = Dns.GetHostEntry(hostNameOrAddress).AddressList[0];
+                // The first address of the client's address family is used, else the first address returned.
+                IPAddress[] addresses = Dns.GetHostEntry(hostNameOrAddress).AddressList;
+                ipAddress = addresses.FirstOrDefault(a => a.AddressFamily == _addressFamily) ?? addresses[0];
             }
             catch (Exception e)
             {
@@ -76,6 +79,7 @@ namespace ZalraRex
             try
             {
                 _socket = new Socket(_addressFamily, _socketType, _protocolType);
+                _partialLine = string.Empty;
                 _socket.Connect(endPoint);
 
 
@@ -116,13 +120,17 @@ namespace ZalraRex
                     {
                         //split line on _eolChar
                         char[] split = new char[] {_eolChar};
-                        // Lines are split on the end-of-line character with empty pieces removed,
-                        // and each piece is trimmed before it is queued. A line cut between two
-                        // receives is queued as two separate messages.
-                        string[] lines = result.Split(split, StringSplitOptions.RemoveEmptyEntries);
-                        for (int i = 0; i < lines.Length; i++)
+                        // Lines are split on the end-of-line character with empty pieces skipped,
+                        // and each piece is trimmed before it is queued. Text after the last
+                        // end-of-line character is held until the rest of its line arrives.
+                        string[] lines = (_partialLine + result).Split(split);
+                        _partialLine = lines[lines.Length - 1];
+                        for (int i = 0; i < lines.Length - 1; i++)
                         {
-                            _msgReceiveQueue.Produce(lines[i].Trim());
+                            if (lines[i].Length > 0)
+                            {
+                                _msgReceiveQueue.Produce(lines[i].Trim());
+                            }
                         }
                     }
                     else
@@ -140,9 +148,8 @@ namespace ZalraRex
             }
             catch (Exception e)
             {
-                // If Close has already set _socket to null, building this message throws inside
-                // the catch block.
-                string errorText = string.Format("Error receiving data from server {0}.  Details: {1}", _socket.RemoteEndPoint, e.Message);
+                // The endpoint text is empty when Close has already released the socket.
+                string errorText = string.Format("Error receiving data from server {0}.  Details: {1}", RemoteEndPointText(), e.Message);
 
                 new TraceEntry(errorText, System.Diagnostics.TraceLevel.Error, _name);
                 if (ErrorEvent != null)
@@ -165,7 +172,8 @@ namespace ZalraRex
             }
             catch (Exception e)
             {
-                string errorText = string.Format("Error Sending data: {0} to server {1}.  Details: {2}", data,_socket.RemoteEndPoint, e.Message);
+                _clearToSend = true;
+                string errorText = string.Format("Error Sending data: {0} to server {1}.  Details: {2}", data, RemoteEndPointText(), e.Message);
                 new TraceEntry(errorText, System.Diagnostics.TraceLevel.Error, _name);
                 if (ErrorEvent != null)
                 {
@@ -184,18 +192,25 @@ namespace ZalraRex
             {
                 Socket sock = (Socket)ar.AsyncState;
                 int sentSize = sock.EndSend(ar);
-                if (_msgSendQueue.Count > 0)
+                lock (_sendLock)
                 {
-                    _clearToSend = false;
-                    Send(_msgSendQueue.Dequeue());
-                }
-                else
-                {
-                    _clearToSend = true;
+                    if (_msgSendQueue.Count > 0)
+                    {
+                        _clearToSend = false;
+                        Send(_msgSendQueue.Dequeue());
+                    }
+                    else
+                    {
+                        _clearToSend = true;
+                    }
                 }
             }
             catch (Exception e)
             {
+                lock (_sendLock)
+                {
+                    _clearToSend = true;
+                }
                 string errorText =  string.Format("Error finishing send data to server.  Details: {0}", e.Message);
                 new TraceEntry(errorText, System.Diagnostics.TraceLevel.Error, _name);
                 if (ErrorEvent != null)
@@ -211,16 +226,32 @@ namespace ZalraRex
         /// </summary>
         public void SendMessage(string Message)
         {
-            if (_clearToSend)
+            lock (_sendLock)
             {
-                _clearToSend = false;
-                Send(Message);
+                if (_clearToSend)
+                {
+                    _clearToSend = false;
+                    Send(Message);
+                }
+                else
+                {
+                    // The queue is shared with the send callback thread and is only used under
+                    // _sendLock.
+                    _msgSendQueue.Enqueue(Message);
+                }
             }
-            else
+        }
+
+        private string RemoteEndPointText()
+        {
+            Socket sock = _socket;
+            try
             {
-                // Queue<T> is not thread-safe, and this queue is also read from the send callback
-                // thread without a lock.
-                _msgSendQueue.Enqueue(Message);
+                return sock == null ? string.Empty : Convert.ToString(sock.RemoteEndPoint);
+            }
+            catch (Exception)
+            {
+                return string.Empty;
             }
         }
 
