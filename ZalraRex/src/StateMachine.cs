@@ -396,12 +396,10 @@ namespace ZalraRex
             {
                 if (_inProcess == true)
                 {
-                    _error = "State machine already executing!  Wait until current execution complete.";
-                    new TraceEntry(_error, System.Diagnostics.TraceLevel.Error, _name);
+                    string busyError = "State machine already executing!  Wait until current execution complete.";
+                    new TraceEntry(busyError, System.Diagnostics.TraceLevel.Error, _name);
                     if (StateMachineCompleteEvent != null)
-                        StateMachineCompleteEvent(new TracingErrorEventArgs(_name, _error));
-                    _singleStepping = false;
-                    _inProcess = false;
+                        StateMachineCompleteEvent(new TracingErrorEventArgs(_name, busyError));
                     return false;
                 }
                 _inProcess = true;
