@@ -179,6 +179,12 @@ namespace ZalraRex
                     _retractOutput.On = true;
                 }
                 new TraceEntry("Retracting Cylinder", TraceLevel.Info, this.Name);
+                // With no retracted sensor, extended input already off is taken as retracted
+                // once the outputs are driven.
+                if (_retractedInput == null && _extendedInput.Off)
+                {
+                    _nowRetracted();
+                }
             }
             catch (Exception ex)
             {

@@ -42,6 +42,10 @@ namespace ZalraRex.Tests
             cylinder.RetractCylinder();
             Assert.False(Await(done).IsError);
             Assert.True(retracted.On && cylinder.ExtendOutput.Off);
+            var gate = new StateMachineAirCylinder("Gate", new InputPoint(11, "GateOut", "I:11"), null, Wire(3, "Gate"), 2000, 0, safety);
+            gate.StateMachineCompleteEvent += done.Enqueue;
+            gate.RetractCylinder(); // no retracted sensor, and the extended input already reads off
+            Assert.False(Await(done).IsError);
 
             var timer = new StateMachineTimer("Dwell", safety) { TimerIntervalTimeMS = 50, NextTask = StateMachineTimer.Tasks.WaitOnTimer };
             timer.StateMachineCompleteEvent += done.Enqueue;
