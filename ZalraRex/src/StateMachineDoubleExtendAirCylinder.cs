@@ -181,12 +181,14 @@ namespace ZalraRex
                 
                 // With no retracted sensor, retract finishes when the extended sensor turns off.
                 // In the Either case only sensor one is watched.
+                bool alreadyRetracted = false;
                 if (_retractedInput != null)
                 {
                     _retractedInput.NowOn += new UpdateIOPointState(_nowRetracted);
                 }
                 else
                 {
+                    alreadyRetracted = (_targetExtendInput == TargetExtendInput.Second) ? _extendedInputTwo.Off : _extendedInputOne.Off;
                     switch(_targetExtendInput)
                     {
                         case TargetExtendInput.First:
@@ -211,6 +213,10 @@ namespace ZalraRex
                 }
 
                 new TraceEntry("Retracting Cylinder", System.Diagnostics.TraceLevel.Info, Name);
+                if (alreadyRetracted)
+                {
+                    _nowRetracted();
+                }
             }
             catch (Exception Ex)
             {
