@@ -265,6 +265,12 @@ namespace ZalraRex
                 // The handler stays subscribed until Cleanup removes it.
                 _inputAlarm.NowOn += new UpdateIOPointState(_inputAlarm_NowOn);
 
+                // If the alarm input already reports on, no edge will come, so the wait is skipped.
+                if (_inputAlarm.On)
+                {
+                    QuitBeforeExecute = true;
+                }
+
 
 
             }

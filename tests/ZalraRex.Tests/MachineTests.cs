@@ -87,6 +87,8 @@ namespace ZalraRex.Tests
             WaitUntil(() => { homeEnd.UpdateStateFromController(homeEnd.State); return done.Count > 0; }); // the PLC's scans
             Assert.False(Await(done).IsError);
             Assert.True(servoOn.On);
+            slide.ResetFromAlarm(); // the alarm input already reads cleared
+            Assert.False(Await(done).IsError);
         }
 
         [Fact]
