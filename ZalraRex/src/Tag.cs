@@ -98,7 +98,8 @@ namespace ZalraRex
 
         private void TagUpdateEventBackgroundWorker(object data)
         {
-            if (TagUpdateEvent != null) TagUpdateEvent(this);
+            TagUpdateDelegate handler = TagUpdateEvent;
+            if (handler != null) handler(this);
         }
 
 
