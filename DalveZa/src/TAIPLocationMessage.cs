@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 
 namespace DalveZa {
     /// <summary>
@@ -111,23 +112,22 @@ namespace DalveZa {
             int gpsSource = 0;
             int ageOfData = 0;
 
-            // Parsing uses the current culture, so the inserted "." is read as a decimal point
-            // only where that culture uses it.
-            if (!double.TryParse(gpsTimeOfDayString, out gpsTimeOfDay))
+            // Parsing uses the invariant culture, so the inserted "." is always read as a decimal point.
+            if (!double.TryParse(gpsTimeOfDayString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out gpsTimeOfDay))
                 throw new Exception("TAIP location message GPS time of day is not a valid decimal number (read: " + gpsTimeOfDayString + ")");
 
-            if (!double.TryParse(latitudeString, out latitude))
+            if (!double.TryParse(latitudeString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out latitude))
                 throw new Exception("TAIP location message latitude is not a valid decimal number (read: " + latitudeString + ")");
-            if (!double.TryParse(longitudeString, out longitude))
+            if (!double.TryParse(longitudeString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out longitude))
                 throw new Exception("TAIP location message longitude is not a valid decimal number (read: " + longitudeString + ")");
 
-            if (!double.TryParse(altitudeString, out altitude))
+            if (!double.TryParse(altitudeString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out altitude))
                 throw new Exception("TAIP location message altitude is not a valid decimal number (read: " + altitudeString + ")");
-            if (!double.TryParse(horizontalSpeedString, out horizontalSpeed))
+            if (!double.TryParse(horizontalSpeedString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out horizontalSpeed))
                 throw new Exception("TAIP location message horizontal speed is not a valid decimal number (read: " + horizontalSpeedString + ")");
-            if (!double.TryParse(verticalSpeedString, out verticalSpeed))
+            if (!double.TryParse(verticalSpeedString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out verticalSpeed))
                 throw new Exception("TAIP location message vertical speed is not a valid decimal number (read: " + verticalSpeedString + ")");
-            if (!double.TryParse(headingString, out heading))
+            if (!double.TryParse(headingString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out heading))
                 throw new Exception("TAIP location message heading is not a valid decimal number (read: " + headingString + ")");
 
 
