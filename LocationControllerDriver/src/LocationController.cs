@@ -100,9 +100,10 @@ namespace LocationControllerDriver
             get
             {
                 lock (_getLocationLock)
+                lock (_locationLock)
                 {
-                    // This reads _currentLocation under _locationLock, a different lock than
-                    // _getLocationLock held here.
+                    // _locationLock is held across the check and the return, so writers cannot
+                    // change _currentLocation or the buffer in between.
                     if (LocationValid)
                     {
                         return _currentLocation;
@@ -117,31 +118,41 @@ namespace LocationControllerDriver
         protected void OnLocationAcquired(DateStampedLocation dateStampedLocation)
         {
             bool isFirstLock;
-            // Must be read before _currentLocation is assigned, otherwise it would always be
-            // false.
-            isFirstLock = LocationValid == false;
-            _currentLocation = dateStampedLocation;
-            // Any fresh fix resets the loss debounce.
-            _locationLostCounter = 0;
+            lock (_locationLock)
+            {
+                // Must be read before _currentLocation is assigned, otherwise it would always be
+                // false.
+                isFirstLock = LocationValid == false;
+                _currentLocation = dateStampedLocation;
+                // Any fresh fix resets the loss debounce.
+                _locationLostCounter = 0;
 
-            _locations.PushFront(_currentLocation);
+                _locations.PushFront(_currentLocation);
+            }
 
-            LocationAcquired?.Invoke(this, new LocationAcquiredEventArgs(_currentLocation, isFirstLock));
+            LocationAcquired?.Invoke(this, new LocationAcquiredEventArgs(dateStampedLocation, isFirstLock));
         }
 
         protected void OnLocationLost()
         {
-            // Loss reports while already lost are ignored, so LocationLost fires once per loss.
-            if (LocationValid)
+            DateStampedLocation lastLocation = null;
+            lock (_locationLock)
             {
-                // Post-increment compares the old value, so with count 100 the event fires on the
-                // 101st consecutive loss report.
-                if (_locationLostCounter++ >= LocationLostCount)
+                // Loss reports while already lost are ignored, so LocationLost fires once per loss.
+                if (LocationValid)
                 {
-                    DateStampedLocation lastLocation = _currentLocation;
-                    _currentLocation = null;
-                    LocationLost?.Invoke(this, new LocationLostEventArgs(lastLocation));
+                    // Post-increment compares the old value, so with count 100 the event fires on the
+                    // 101st consecutive loss report.
+                    if (_locationLostCounter++ >= LocationLostCount)
+                    {
+                        lastLocation = _currentLocation;
+                        _currentLocation = null;
+                    }
                 }
+            }
+            if (lastLocation != null)
+            {
+                LocationLost?.Invoke(this, new LocationLostEventArgs(lastLocation));
             }
         }
 
