@@ -36,6 +36,8 @@ namespace LocationControllerDriver
                 GeoCoordinateWatcher locationFetcher = new GeoCoordinateWatcher();
                 locationFetcher.TryStart(false, TimeSpan.FromMilliseconds(_locationCheckInterval));
                 GeoCoordinate location = locationFetcher.Position.Location;
+                locationFetcher.Stop();
+                locationFetcher.Dispose();
 
                 // An unknown position counts as one loss report toward LocationLostCount.
                 if (location.IsUnknown)

@@ -33,7 +33,7 @@ namespace System.Device.Location
         public T Location { get; private set; }
     }
 
-    public class GeoCoordinateWatcher
+    public class GeoCoordinateWatcher : IDisposable
     {
         private bool _started;
 
@@ -46,6 +46,16 @@ namespace System.Device.Location
         {
             _started = true;
             return true;
+        }
+
+        public void Stop()
+        {
+            _started = false;
+        }
+
+        public void Dispose()
+        {
+            Stop();
         }
 
         public GeoPosition<GeoCoordinate> Position
