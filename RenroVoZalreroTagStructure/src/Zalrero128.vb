@@ -21,20 +21,20 @@ Public Class Zalrero128
 
 #Region " Regex Patterns "
 
-    ''' <summary>Filter Value [0 - 3]</summary>
-    Private Const RegexPattern_FilterValue As String = "[0-3]"
+    ''' <summary>Filter Value [0 - 2]</summary>
+    Private Const RegexPattern_FilterValue As String = "[0-2]"
     ''' <summary>Tag Type ([1-9]|1[0-5])</summary>
     Private Const RegexPattern_TagType As String = "([1-9]|1[0-5])"
     ''' <summary>HIN 1 Value [0-9 A-Z a-z]{3}</summary>
-    Private Const RegexPattern_HIN1 As String = "([A-Z,a-z,0-9]{3})"
+    Private Const RegexPattern_HIN1 As String = "([A-Za-z0-9]{3})"
     ''' <summary>HIN 2 Value ([1-9][0-9]{0,4})</summary>
     Private Const RegexPattern_HIN2 As String = "([1-9][0-9]{0,4})"
     ''' <summary>HIN 3 Value [0-9 A-Z a-z]{1}</summary>
-    Private Const RegexPattern_HIN3 As String = "([A-Z,a-z,0-9]{1})"
+    Private Const RegexPattern_HIN3 As String = "([A-Za-z0-9]{1})"
     ''' <summary>HIN 4 Value ([1-9][0-9]{0,2})</summary>
     Private Const RegexPattern_HIN4 As String = "([1-9][0-9]{0,2})"
 
-    ''' <summary>Zalrero-128 URI Tag Body Regular Expression Pattern [0-3].([1-9]|1[0-5]).[A-Z,a-z,0-9]{3}.([1-9][0-9]{0,4}).[A-Z,a-z,0-9]{1}.([1-9][0-9]{0,2})</summary>
+    ''' <summary>Zalrero-128 URI Tag Body Regular Expression Pattern [0-2].([1-9]|1[0-5]).[A-Za-z0-9]{3}.([1-9][0-9]{0,4}).[A-Za-z0-9]{1}.([1-9][0-9]{0,2})</summary>
     Public Const UriRegexPatternTagBody As String = RegexPattern_FilterValue &
         "\." & RegexPattern_TagType &
         "\." & RegexPattern_HIN1 &
@@ -398,9 +398,13 @@ Public Class Zalrero128
         Dim _IsValid As Boolean = True
         _IsValid = IsEPCFieldInRange("TagType", 127, 124, MinTagType, MaxTagType)
         If (_IsValid) Then _IsValid = IsEPCFieldInRange(NameOf(Reserved_1), 123, 59, 0, 0)
-        If (_IsValid) Then _IsValid = IsHIN1Valid(GetEPCField("HIN 1", 58, 35, 8, AddressOf DecodeHIN1))
-        If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 2", 34, 18, MinHIN2Value, MaxHIN2Value)
-        If (_IsValid) Then _IsValid = IsHIN3Valid(GetEPCField("HIN 3", 17, 10, 8, AddressOf DecodeHIN3))
+        Try
+            If (_IsValid) Then _IsValid = IsHIN1Valid(GetEPCField("HIN 1", 58, 35, 8, AddressOf DecodeHIN1))
+            If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 2", 34, 18, MinHIN2Value, MaxHIN2Value)
+            If (_IsValid) Then _IsValid = IsHIN3Valid(GetEPCField("HIN 3", 17, 10, 8, AddressOf DecodeHIN3))
+        Catch ex As Exception
+            _IsValid = False
+        End Try
         If (_IsValid) Then _IsValid = IsEPCFieldInRange("HIN 4", 9, 0, MinHIN4Value, MaxHIN4Value)
         Return _IsValid
     End Function
@@ -586,7 +590,7 @@ Public Class Zalrero128
         If Functions.GetNSIToggleBitFromPC(Gen2PC) <> True Then Return False
         Dim AFI As Byte = Functions.GetAFIFromPC(Gen2PC)
         Try
-            AFIToFilterValue(AFI)
+            ValidateFilterValue(AFIToFilterValue(AFI))
         Catch ex As Exception
             Return False
         End Try

@@ -67,7 +67,7 @@ Public Class ZalreroTrl128
     Public Const EncodingScheme As String = "ZalreroTrl-128"
     Public Const UriTagType As String = "zalrerotrl-128"
 
-    Private Const RegexPattern_FilterValue As String = "[0-3]"
+    Private Const RegexPattern_FilterValue As String = "[0-2]"
 
     Public Property Tag_Type() As TagType
         Get
@@ -140,7 +140,7 @@ Public Class ZalreroTrl128
 
     Private Const RegexPattern_TagType As String = "([1-9]|1[0-5])"
     Private Const RegexPattern_VIN1 As String = "([0-9])"
-    Private Const RegexPattern_VIN2 As String = "([A-Z,a-z,0-9]{10})"
+    Private Const RegexPattern_VIN2 As String = "([A-Za-z0-9]{10})"
     ''' <summary>
     ''' This pattern matches any six digits except 000000, which matches the VIN_3 minimum of 1.
     ''' </summary>
@@ -380,7 +380,7 @@ Public Class ZalreroTrl128
 
         Dim AFI As Byte = Functions.GetAFIFromPC(Gen2PC)
         Try
-            AFIToFilterValue(AFI)
+            ValidateFilterValue(AFIToFilterValue(AFI))
         Catch ex As Exception
             Return False
         End Try
@@ -402,7 +402,13 @@ Public Class ZalreroTrl128
 
         If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 1", 103, 100, MinVIN1Value, MaxVIN1Value)
 
-        If _IsValid Then _IsValid = IsVIN2Valid(GetEPCField("VIN 2", 99, 20, 8, AddressOf DecodeVIN2))
+        If _IsValid Then
+            Try
+                _IsValid = IsVIN2Valid(GetEPCField("VIN 2", 99, 20, 8, AddressOf DecodeVIN2))
+            Catch ex As Exception
+                _IsValid = False
+            End Try
+        End If
 
         If _IsValid Then _IsValid = IsEPCFieldInRange("VIN 3", 19, 0, MinVIN3Value, MaxVIN3Value)
 
@@ -480,7 +486,7 @@ Public Class ZalreroTrl128
 
     Protected Shared Function IsVIN2Valid(ByVal _VIN2 As String) As Boolean
 
-        Return Regex.IsMatch(_VIN2, "^([A-Z,a-z,0-9]{10})$")
+        Return Regex.IsMatch(_VIN2, "^([A-Za-z0-9]{10})$")
 
     End Function
 
@@ -506,7 +512,7 @@ Public Class ZalreroTrl128
         If String.IsNullOrEmpty(_Part) Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", _Part, "is Empty")
         If _Part.Length < 10 Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", _Part, "is Too Short")
         If _Part.Length > 10 Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", _Part, "is Too Long")
-        If Not Regex.IsMatch(_Part, "^([A-Z,a-z,0-9]{10})$") Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", _Part)
+        If Not Regex.IsMatch(_Part, "^([A-Za-z0-9]{10})$") Then Throw New EPCFieldInvalidException(EncodingScheme, "VIN 2", _Part)
 
         ' The pattern allows only single-byte characters, so this always yields 10 bytes for the
         ' 80-bit field.

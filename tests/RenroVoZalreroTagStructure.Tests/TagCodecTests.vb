@@ -68,6 +68,9 @@ Public Class TagCodecTests
         Next
         Dim parsed As Zalrero128 = Nothing
         Assert.False(Zalrero128.TryParseTagEncodingURI("urn:napex:tag:zalrero-128:4.1.ABC.12345.D.678", parsed))
+        ' Filter 3 gives an AFI outside 8..A, which the tag's own PC check refuses.
+        Assert.False(Zalrero128.TryParseTagEncodingURI("urn:napex:tag:zalrero-128:3.1.ABC.12345.D.678", parsed))
+        Assert.Throws(Of EPCUriInvalidException)(Function() ZalreroTrl128.ParseTagEncodingURI("urn:napex:tag:zalrerotrl-128:3.4.5.ABCDEFGHJK.000123"))
         Assert.Throws(Of EPCUriInvalidException)(Function() ZalreroTrl128.ParseTagEncodingURI("urn:napex:tag:zalrerotrl-128:1.4.5.ABCDEFGHJK.000000"))
         Assert.Null(Zalrero128.TryConvertRawURItoZalrero128("urn:epc:raw:96.x09.x3000000000000000020A1218"))
         Assert.Throws(Of EPCFieldOutOfRangeException)(Sub() hinTag.Tag_Type = 0)
