@@ -497,8 +497,8 @@ End Class
     End Property
 
     ''' <summary>
-    ''' Deactivate has no case, so it yields "?", which SetObsType reads back as Unknown. Only
-    ''' the input "DE" maps to Deactivate.
+    ''' Deactivate yields "DE", which SetObsType reads back as Deactivate. Unknown and any
+    ''' undefined value give "?".
     ''' </summary>
     Public Shared Function ObservationTypeToCode(ObsType As ObservationType) As String
         Select Case ObsType
@@ -507,6 +507,7 @@ End Class
             Case ObservationType.Visibility_New : Return "VN"
             Case ObservationType.Visibility_Duplicate : Return "VD"
             Case ObservationType.PortalVisibility : Return "PV"
+            Case ObservationType.Deactivate : Return "DE"
             Case ObservationType.ItemRetrieved : Return "IR"
             Case ObservationType.ItemRemoved : Return "IX"
             Case ObservationType.ItemAdded : Return "IA"
