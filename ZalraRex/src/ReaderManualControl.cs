@@ -228,11 +228,16 @@ namespace ZalraRex
             }
         }
 
+        private void btnWriteTest_Click(object sender, EventArgs e)
+        {
+            StartWrite(writer => writer.TestWrite());
+        }
+
         /// <summary>
-        /// Subscribes before TestWrite, the same way as Scan. The write buttons are never disabled
+        /// Subscribes before the write, the same way as Scan. The write buttons are never disabled
         /// here, so the re-enable in the event handler has nothing to undo.
         /// </summary>
-        private void btnWriteTest_Click(object sender, EventArgs e)
+        private void StartWrite(Action<IRFIDWriter> write)
         {
             try
             {
@@ -245,7 +250,7 @@ namespace ZalraRex
                     ((IRFIDReader)_reader).SetAntenna((int)bigButtonNumericEditAddress.NumericUpDownControl.Value);
                 }
 
-                ((IRFIDWriter)_reader).TestWrite();
+                write((IRFIDWriter)_reader);
             }
             catch (Exception ex)
             {
@@ -326,28 +331,9 @@ namespace ZalraRex
             }
         }
 
-        /// <summary>
-        /// Like the other handlers, an exception from the cast or the write is shown in a message box.
-        /// </summary>
         private void btnWriteBlnk_Click(object sender, EventArgs e)
         {
-            try
-            {
-                ((IRFIDWriter)_reader).WriteEvent -= new WriterEventHandler(ReaderManualControl_WriteEvent);
-                ((IRFIDWriter)_reader).WriteEvent += new WriterEventHandler(ReaderManualControl_WriteEvent);
-
-                if (bigButtonNumericEditAddress.Visible)
-                {
-                    // set the selected channel/antenna
-                    ((IRFIDReader)_reader).SetAntenna((int)bigButtonNumericEditAddress.NumericUpDownControl.Value);
-                }
-
-                ((IRFIDWriter)_reader).WriteBlank();
-            }
-            catch (Exception ex)
-            {
-                MetroMessageBox.Show(this, @"Error: " + ex.Message, @"Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
-            }
+            StartWrite(writer => writer.WriteBlank());
         }
 
         #endregion
