@@ -69,6 +69,11 @@ namespace AlbeRia
             _started = false;
             _internetConnected = false;
 
+            CreateMonitorWorker();
+        }
+
+        private void CreateMonitorWorker()
+        {
             _internetMonitor = new System.ComponentModel.BackgroundWorker();
             _internetMonitor.DoWork += new System.ComponentModel.DoWorkEventHandler(_internetMonitor_DoWork);
             _internetMonitor.WorkerSupportsCancellation = true;
@@ -99,11 +104,10 @@ namespace AlbeRia
                 if (_started)
                     return;
 
+                // A worker still finishing after Stop is left to end, and a new one is started.
                 if (_internetMonitor.IsBusy)
                 {
-                    _internetMonitor = new System.ComponentModel.BackgroundWorker();
-                    _internetMonitor.DoWork += new System.ComponentModel.DoWorkEventHandler(_internetMonitor_DoWork);
-                    _internetMonitor.WorkerSupportsCancellation = true;
+                    CreateMonitorWorker();
                 }
                 _internetMonitor.RunWorkerAsync();
 
