@@ -169,11 +169,11 @@ namespace AlbeRia
         {
             // No antenna is configured for a lost-tag run, so the antenna from the previous
             // acquire stays in use.
-            SetupTagRead(_rfidReader_RFIDCommandResponseForLoseTag, e.Argument, false);
             NApexTag tag = ((LoseTagEventArgs)e.Argument).tag;
 
             try
             {
+                SetupTagRead(_rfidReader_RFIDCommandResponseForLoseTag, e.Argument, false);
                 // wait until the event is set - this will be set when the response is received from the LLRPControl
                 while (!_tagWaitEvent.WaitOne(50))
                 {
@@ -274,8 +274,8 @@ namespace AlbeRia
                         // before, not against the tag passed to LoseTagAsync; if no tag is held
                         // (the previous acquire never set one), no match is possible and the wait
                         // runs until cancelled.
-                        bool isHullLoaded = RFIDRspList.Exists(x => x.SmokerTag != null   && _goodTag is Zalrero128 && x.SmokerTag.HIN == ((Zalrero128)_goodTag).HIN);
-                        bool isTrlLoaded =  RFIDRspList.Exists(x => x.SmokerTrlTag != null && _goodTag is ZalreroTrl128 && x.SmokerTrlTag.VIN == ((ZalreroTrl128)_goodTag).VIN);
+                        bool isHullLoaded = rsp.SmokerTag != null   && _goodTag is Zalrero128 && rsp.SmokerTag.HIN == ((Zalrero128)_goodTag).HIN;
+                        bool isTrlLoaded =  rsp.SmokerTrlTag != null && _goodTag is ZalreroTrl128 && rsp.SmokerTrlTag.VIN == ((ZalreroTrl128)_goodTag).VIN;
                         bool isTagLoaded = isHullLoaded || isTrlLoaded;
 
                         if(isTagLoaded)
@@ -344,10 +344,9 @@ namespace AlbeRia
         //  - Must be the last function setting up hardware because we need to wait for a response - (not the _Completed function)
         private void _tagAcquireWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            SetupTagRead(_rfidReader_RFIDCommandResponseForAcquireTag, e.Argument, true);
-
             try
             {
+                SetupTagRead(_rfidReader_RFIDCommandResponseForAcquireTag, e.Argument, true);
                 // wait until the event is set - this will be set when the response is received from the LLRPControl
                 while (!_tagWaitEvent.WaitOne(50))
                 {
@@ -410,10 +409,9 @@ namespace AlbeRia
                     if (rsp.SmokerTag == null && rsp.SmokerTrlTag == null)
                     {
                         AcquireTagStatusEvent?.Invoke(this, new AcquireTagStatusEventArgs($"ERR: Not a ZalreRo tag"));
-                        // A single non-ZalreRo response drops the rest of the batch, including
-                        // any debounce check at the end, so a stray foreign tag in the field can
-                        // stall acquisition.
-                        return;
+                        // Only this response is skipped; the rest of the batch and the debounce
+                        // check at the end still run.
+                        continue;
                     }
 
                     switch (rsp.ErrCode)

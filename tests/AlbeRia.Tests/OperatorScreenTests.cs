@@ -325,9 +325,33 @@ namespace AlbeRia.Tests
             Assert.Single(statuses, s => s.StartsWith("ERR"));
             for (int i = 1; i <= 3; i++)
             {
-                batch(new[] { Rsp.ErrorCode.TagRead_ReRead });
+                if (i == 3)   // a foreign tag ahead in the batch spoils only its own response
+                    handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagRead_New, "foreign"), new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = tag } } });
+                else
+                    batch(new[] { Rsp.ErrorCode.TagRead_ReRead });
                 Assert.Equal(i == 3, acquired.WaitOne(0));
             }
+        }
+
+        /// <summary>The lost-tag wait ends on the held tag's own loss, not on another tag's loss in its batch.</summary>
+        [Fact]
+        public void Lose_EndsOnTheHeldTagsLossOnly()
+        {
+            const BindingFlags nonPublic = BindingFlags.NonPublic | BindingFlags.Instance;
+            var ctl = new SmokerTagRFIDController(new LLRPControl("127.0.0.1:1", 1000), new TAIPLocationController("GPS", 10, "127.0.0.1", 1));
+            var held = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, Hin1);
+            var other = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ZAL10002A626");
+            Type argsType = typeof(SmokerTagRFIDController).GetNestedType("LoseTagEventArgs", BindingFlags.NonPublic);
+            typeof(SmokerTagRFIDController).GetField("_commandArgs", nonPublic).SetValue(ctl,
+                Activator.CreateInstance(argsType, nonPublic | BindingFlags.Public, null, new object[] { null, held, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 500 }, null));
+            typeof(SmokerTagRFIDController).GetField("_goodTag", nonPublic).SetValue(ctl, held);
+            var lost = (EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", nonPublic).GetValue(ctl);
+            MethodInfo handler = typeof(SmokerTagRFIDController).GetMethod("_rfidReader_RFIDCommandResponseForLoseTag", nonPublic);
+
+            handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = held }, new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = other } } });
+            Assert.False(lost.WaitOne(0));
+            handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = held } } });
+            Assert.True(lost.WaitOne(0));
         }
     }
 }
