@@ -69,8 +69,8 @@ namespace ZalraRex
         }
         /// <summary>
         /// Automation Direct rows show a display name, so only the text before the first space is
-        /// used, and it matches by prefix. Other tags need an exact name match. The first match
-        /// wins, and a miss is reported through the message box.
+        /// used, and it must match the tag's name before its comma. Other tags need an exact name
+        /// match. The first match wins, and a miss is reported through the message box.
         /// </summary>
         private void btnWrite_Click(object sender, EventArgs e)
         {
@@ -89,7 +89,7 @@ namespace ZalraRex
                         //extract tag name from modified 'friendly name'
                         enteredTagName = txtTagName.Text.Split(" ".ToCharArray())[0];
                         
-                        if (tag.Name.StartsWith(enteredTagName))
+                        if (tag.Name.StartsWith(enteredTagName + ","))
                         {
                             _tagManager.WriteTag(tag, txtTagData.Text);
                             objectFound = true;

@@ -67,24 +67,33 @@ namespace ZalraRex.Tests
             plc.OpenDevice();
             plc.WriteTag("Speed", 5);
             plc.WriteTag("Count", 7);
+            plc.WriteTag("X1,V2000", 0);   // Automation Direct names: shown as "X1 (V2000)"
+            plc.WriteTag("X10,V2010", 0);
             var manager = new LogixInterfaceTagManager();
-            manager.Init("PLC", 20, new List<Tag> { new Tag(1, "Speed", 0), new Tag(2, "Count", 0) }, new LogixController("127.0.0.1/tagclick"));
+            manager.Init("PLC", 20, new List<Tag> { new Tag(1, "Speed", 0), new Tag(2, "Count", 0), new Tag(3, "X1,V2000", 0), new Tag(4, "X10,V2010", 0) }, new LogixController("127.0.0.1/tagclick"));
             manager.Connect();
             var ui = new TagDebugUI();
             ui.Init(manager);
             using (var form = Show(ui))
             {
                 var grid = Field<DataGridView>(ui, "dgvTags");
-                foreach (var name in new[] { "Speed", "Count" })
+                foreach (var name in new[] { "Speed", "Count", "X1 (V2000)" })
                 {
                     var cell = grid.GetCellDisplayRectangle(0, grid.Rows.Cast<DataGridViewRow>().First(r => name.Equals(r.Cells[0].Value)).Index, false);
                     Kit.Invoke(grid, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
                     Kit.Invoke(grid, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
+                    if (name == "Count")
+                    {
+                        Field<TextBox>(ui, "txtTagData").Text = "12";
+                        Field<Button>(ui, "btnWrite").PerformClick();
+                        WaitUntil(() => 12.Equals(plc.ReadTag("Count", typeof(int))));
+                        Assert.Equal(5, plc.ReadTag("Speed", typeof(int)));
+                    }
                 }
-                Field<TextBox>(ui, "txtTagData").Text = "12";
+                Field<TextBox>(ui, "txtTagData").Text = "3";
                 Field<Button>(ui, "btnWrite").PerformClick();
-                WaitUntil(() => 12.Equals(plc.ReadTag("Count", typeof(int))));
-                Assert.Equal(5, plc.ReadTag("Speed", typeof(int)));
+                WaitUntil(() => 3.Equals(plc.ReadTag("X1,V2000", typeof(int))));
+                Assert.Equal(0, plc.ReadTag("X10,V2010", typeof(int)));
             }
             manager.IsActive = false;
         }
