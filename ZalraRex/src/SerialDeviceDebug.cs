@@ -103,10 +103,13 @@ namespace ZalraRex
         {
             try
             {
-                // The selected item is cast to Enum. Commands added as strings through
-                // AddCommand(string) or Init will make this cast throw, and the error is then
-                // shown in the message box.
-                _deviceConnection.RunCommand((Enum)cmbCommands.SelectedItem, txtParams.Text);
+                // Commands added as strings through AddCommand(string) or Init are the
+                // connection's own, so they are sent on it with their parameters; any other
+                // item is run as the device's Enum command.
+                if (cmbCommands.SelectedItem is string)
+                    _deviceConnection.Connection.SendTerminalCommand((cmbCommands.SelectedItem + " " + txtParams.Text).Trim());
+                else
+                    _deviceConnection.RunCommand((Enum)cmbCommands.SelectedItem, txtParams.Text);
             }
             catch (Exception ex)
             {

@@ -92,6 +92,12 @@ namespace ZalraRex.Tests
                 Field<Button>(debug, "btnRunProgram").PerformClick();
                 Assert.Equal(new[] { "status>STATUS", ">Home fast done", "" }, terminal.Lines);
                 Assert.Equal(new object[] { "STATUS", Program.Home }, combo.Items.Cast<object>());
+                combo.SelectedItem = "STATUS";   // the connection's own command is sent on it
+                var boxes = new List<string>();
+                using (PanelTests.Dismiss(boxes, form))
+                    Field<Button>(debug, "btnRunProgram").PerformClick();
+                Assert.Equal(new[] { "status>STATUS", ">Home fast done", ">STATUS FAST", "" }, terminal.Lines);
+                Assert.Empty(boxes);
             }
         }
 

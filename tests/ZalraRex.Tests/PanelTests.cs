@@ -17,7 +17,7 @@ namespace ZalraRex.Tests
             All<StatusIndicator>(root).First(i => i.AddressLabelText.Contains(caption));
 
         /// <summary>Closes each message box that the panel opens, keeping its text.</summary>
-        private static Timer Dismiss(List<string> texts, params Form[] keep)
+        internal static Timer Dismiss(List<string> texts, params Form[] keep)
         {
             var timer = new Timer { Interval = 50 };
             timer.Tick += (s, e) =>
