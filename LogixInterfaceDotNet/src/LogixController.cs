@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
 
@@ -1373,10 +1374,9 @@ namespace LogixInterfaceDotNet
             // A null value throws here before any type check, because GetType is called on it.
             if (valueIn.GetType().IsArray)
             {
-                // Only arrays whose elements are references convert to object[]. A primitive array
-                // such as int[] makes this cast throw, so typed arrays should go to the matching
-                // Write*Array method instead.
-                WriteArray(tagName, (object[])valueIn);
+                // A primitive array such as int[] is not an object[], so its elements are boxed
+                // into one first.
+                WriteArray(tagName, valueIn as object[] ?? ((Array)valueIn).Cast<object>().ToArray());
                 return;
             }
 

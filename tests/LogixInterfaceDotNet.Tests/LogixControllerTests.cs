@@ -30,6 +30,8 @@ namespace LogixInterfaceDotNet.Tests
 
             plc.WriteDIntArray("Counts", new[] { 1, 2, 3 });
             Assert.Equal(new[] { 1, 2, 3 }, plc.ReadDIntArray("Counts", 3));
+            plc.WriteTag("Counts", new[] { 4, 5, 6 });   // a typed array through the any-type write
+            Assert.Equal(new[] { 4, 5, 6 }, plc.ReadDIntArray("Counts", 3));
             plc.WriteStringArray("Names", new[] { "a", "bc" });
             Assert.Equal(new[] { "a", "bc" }, plc.ReadStringArray("Names", 2));
             plc.WriteBoolArray("Flags", new[] { true, false, true });
