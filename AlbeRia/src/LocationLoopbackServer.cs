@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 using System.Text;
 using System.Net.Sockets;
@@ -14,7 +15,7 @@ namespace AlbeRia
         private double _latitude;
         private double _longitude;
 
-        public LocationLoopbackServer(int port = 81230)
+        public LocationLoopbackServer(int port = 8123)
             : base("", port)
         {
             // Both coordinates start at zero here, so the first message uses the zero-position
@@ -33,9 +34,10 @@ namespace AlbeRia
             String longitudeSign = "";
             if (longitude >= 0)
                 longitudeSign = "+";
-            // Fixed digits with the decimal point removed, for example 12.5 becomes "125000000".
-            String latitudeDigits = string.Format("{0:00.0000000}", latitude).Replace(".", "");
-            String longitudeDigits = string.Format("{0:000.0000000}", longitude).Replace(".", "");
+            // Fixed digits with the decimal point removed, for example 12.5 becomes "125000000",
+            // whatever the machine's culture.
+            String latitudeDigits = string.Format(CultureInfo.InvariantCulture, "{0:00.0000000}", latitude).Replace(".", "");
+            String longitudeDigits = string.Format(CultureInfo.InvariantCulture, "{0:000.0000000}", longitude).Replace(".", "");
             // The all-zero position uses a different trailing field block from every other
             // position.
             if (latitude == 0 && longitude == 0)

@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -90,6 +91,10 @@ public class SettingsTests
         listener.Start();
         int port = ((IPEndPoint)listener.LocalEndpoint).Port;
         listener.Stop();
+        CultureInfo culture = CultureInfo.CurrentCulture;
+        CultureInfo.CurrentCulture = new CultureInfo("de-DE");   // a comma decimal separator
+        try { Assert.Contains("+415000000-0858000000+", new LocationLoopbackServer { Latitude = 41.5, Longitude = -85.8 }.Message); }
+        finally { CultureInfo.CurrentCulture = culture; }
         var server = new LocationLoopbackServer(port) { Latitude = 41.5, Longitude = -85.8, UpdateFrequency = 100 };
         server.Start();
         var gps = new TAIPLocationController("Location Controller", 10, "127.0.0.1", port);
