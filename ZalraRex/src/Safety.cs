@@ -204,23 +204,24 @@ namespace ZalraRex
         private void SafetyInput_NewState(int address, bool state)
         {
             // An input turning off cancels only when every guard input is off and the system is
-            // disabled. If any input is still on, the method returns early and no safety event is
-            // raised.
+            // disabled. The safety event below is raised in every case, so one opened guard is
+            // still reported as a violation.
             if (state == false)
             {
                 //check if all inputs are false
+                bool allOff = true;
                 if (SafetyInputs != null)
                 {
                     foreach (InputPoint ip in SafetyInputs)
                     {
                         if (ip.State == true)
                         {
-                            return; //one is not in error, no cancel
+                            allOff = false; //one is not in error, no cancel
                         }
                     }
                 }
 
-                if (_systemEnable.State == false)
+                if (allOff && _systemEnable.State == false)
                 {
                     //cancel the warning and send the event
                     Cancel = true;

@@ -129,6 +129,15 @@ namespace ZalraRex.Tests
                 cylinder.ExtendCylinder();
                 Assert.Equal(enabled ? "Clamp Completed" : "Safety System Not Enabled", Await(done).Description);
             }
+
+            var guards = new ItemList<InputPoint>(new InputPoint(true, 2, "Left Guard", "I:2", 0), new InputPoint(true, 3, "Right Guard", "I:3", 0));
+            var guarded = new SafetySystem("Guarded", false, guards, new InputPoint(true, 0, "Enable", "I:0", 0), null);
+            var reports = new ConcurrentQueue<SafetySystemEventArgs>();
+            guarded.SafetySystemEvent += reports.Enqueue;
+            guards[0].UpdateStateFromController(false);   // one guard opens, the other stays closed
+            WaitUntil(() => reports.Count > 0);
+            Assert.True(reports.Single().SystemViolated);
+            Assert.Equal("Left Guard", reports.Single().Violator);
         }
 
         [Fact]
