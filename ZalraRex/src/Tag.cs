@@ -271,9 +271,8 @@ namespace ZalraRex
             }
             set
             {
-                // Off = true stores true, which turns the tag on; this setter does not invert its
-                // value.
-                this.Value = value;
+                // Off = true stores false, which turns the tag off.
+                this.Value = !value;
             }
         }      
 

@@ -60,6 +60,8 @@ namespace ZalraRex.Tests
             Assert.True(waiter.IsBusy);
             tag.Value = 1;
             Assert.False(Await(done).IsError);
+            tag.Off = true;
+            Assert.True(tag.Off && !tag.On);
 
             var closed = new InputPoint(true, 3, "Closed", "I:3", 0);
             var locked = new InputPoint(4, "Locked", "I:4");
