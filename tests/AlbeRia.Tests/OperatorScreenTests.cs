@@ -304,21 +304,34 @@ namespace AlbeRia.Tests
             }
         }
 
+        /// <summary>A controller whose response handler is called directly, with the worker's arguments set as SetupTagRead sets them.</summary>
+        sealed class HandlerRig
+        {
+            const BindingFlags NonPublic = BindingFlags.NonPublic | BindingFlags.Instance;
+            public readonly SmokerTagRFIDController Ctl = new SmokerTagRFIDController(new LLRPControl("127.0.0.1:1", 1000), new TAIPLocationController("GPS", 10, "127.0.0.1", 1));
+            readonly MethodInfo _handler;
+
+            public HandlerRig(string argsType, string handler, params object[] args)
+            {
+                typeof(SmokerTagRFIDController).GetField("_commandArgs", NonPublic).SetValue(Ctl,
+                    Activator.CreateInstance(typeof(SmokerTagRFIDController).GetNestedType(argsType, BindingFlags.NonPublic), NonPublic | BindingFlags.Public, null, args, null));
+                _handler = typeof(SmokerTagRFIDController).GetMethod(handler, NonPublic);
+            }
+
+            public void Hold(NApexTag tag) => typeof(SmokerTagRFIDController).GetField("_goodTag", NonPublic).SetValue(Ctl, tag);
+            public bool Signalled => ((EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", NonPublic).GetValue(Ctl)).WaitOne(0);
+            public void Respond(params Rsp[] batch) => _handler.Invoke(Ctl, new object[] { null, batch.ToList() });
+        }
+
         /// <summary>A re-read counts once towards the debounce, and an error spoils only its own response.</summary>
         [Fact]
         public void Acquire_CountsEachReadOnce_ErrorOnlyForItsOwnResponse()
         {
-            const BindingFlags nonPublic = BindingFlags.NonPublic | BindingFlags.Instance;
-            var ctl = new SmokerTagRFIDController(new LLRPControl("127.0.0.1:1", 1000), new TAIPLocationController("GPS", 10, "127.0.0.1", 1));
+            var rig = new HandlerRig("AcquireTagEventArgs", "_rfidReader_RFIDCommandResponseForAcquireTag", null, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 3);
             var statuses = new List<string>();
-            ctl.AcquireTagStatusEvent += (s, a) => statuses.Add(a.status);
-            Type argsType = typeof(SmokerTagRFIDController).GetNestedType("AcquireTagEventArgs", BindingFlags.NonPublic);
-            typeof(SmokerTagRFIDController).GetField("_commandArgs", nonPublic).SetValue(ctl,
-                Activator.CreateInstance(argsType, nonPublic | BindingFlags.Public, null, new object[] { null, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 3 }, null));
-            var acquired = (EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", nonPublic).GetValue(ctl);
-            MethodInfo handler = typeof(SmokerTagRFIDController).GetMethod("_rfidReader_RFIDCommandResponseForAcquireTag", nonPublic);
+            rig.Ctl.AcquireTagStatusEvent += (s, a) => statuses.Add(a.status);
             var tag = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, Hin1);
-            Action<Rsp.ErrorCode[]> batch = codes => handler.Invoke(ctl, new object[] { null, codes.Select(c => new Rsp(c, c.ToString()) { SmokerTag = tag }).ToList() });
+            Action<Rsp.ErrorCode[]> batch = codes => rig.Respond(codes.Select(c => new Rsp(c, c.ToString()) { SmokerTag = tag }).ToArray());
 
             batch(new[] { Rsp.ErrorCode.TagRead_New });
             batch(new[] { Rsp.ErrorCode.WeakTag, Rsp.ErrorCode.TagRead_ReRead });
@@ -326,10 +339,10 @@ namespace AlbeRia.Tests
             for (int i = 1; i <= 3; i++)
             {
                 if (i == 3)   // a foreign tag ahead in the batch spoils only its own response
-                    handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagRead_New, "foreign"), new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = tag } } });
+                    rig.Respond(new Rsp(Rsp.ErrorCode.TagRead_New, "foreign"), new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = tag });
                 else
                     batch(new[] { Rsp.ErrorCode.TagRead_ReRead });
-                Assert.Equal(i == 3, acquired.WaitOne(0));
+                Assert.Equal(i == 3, rig.Signalled);
             }
         }
 
@@ -337,21 +350,15 @@ namespace AlbeRia.Tests
         [Fact]
         public void Lose_EndsOnTheHeldTagsLossOnly()
         {
-            const BindingFlags nonPublic = BindingFlags.NonPublic | BindingFlags.Instance;
-            var ctl = new SmokerTagRFIDController(new LLRPControl("127.0.0.1:1", 1000), new TAIPLocationController("GPS", 10, "127.0.0.1", 1));
             var held = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, Hin1);
             var other = new Zalrero128(Zalrero128.FilterValues.SingleItem, Zalrero128.TagType.Pontoon, "ZAL10002A626");
-            Type argsType = typeof(SmokerTagRFIDController).GetNestedType("LoseTagEventArgs", BindingFlags.NonPublic);
-            typeof(SmokerTagRFIDController).GetField("_commandArgs", nonPublic).SetValue(ctl,
-                Activator.CreateInstance(argsType, nonPublic | BindingFlags.Public, null, new object[] { null, held, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 500 }, null));
-            typeof(SmokerTagRFIDController).GetField("_goodTag", nonPublic).SetValue(ctl, held);
-            var lost = (EventWaitHandle)typeof(SmokerTagRFIDController).GetField("_tagWaitEvent", nonPublic).GetValue(ctl);
-            MethodInfo handler = typeof(SmokerTagRFIDController).GetMethod("_rfidReader_RFIDCommandResponseForLoseTag", nonPublic);
+            var rig = new HandlerRig("LoseTagEventArgs", "_rfidReader_RFIDCommandResponseForLoseTag", null, held, (Func<NApexTag, NApexTag, bool>)((a, b) => false), 500);
+            rig.Hold(held);
 
-            handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = held }, new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = other } } });
-            Assert.False(lost.WaitOne(0));
-            handler.Invoke(ctl, new object[] { null, new List<Rsp> { new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = held } } });
-            Assert.True(lost.WaitOne(0));
+            rig.Respond(new Rsp(Rsp.ErrorCode.TagRead_ReRead, "") { SmokerTag = held }, new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = other });
+            Assert.False(rig.Signalled);
+            rig.Respond(new Rsp(Rsp.ErrorCode.TagReadLost, "") { SmokerTag = held });
+            Assert.True(rig.Signalled);
         }
     }
 }

@@ -77,19 +77,20 @@ namespace ZalraRex.Tests
             using (var form = Show(ui))
             {
                 var grid = Field<DataGridView>(ui, "dgvTags");
-                foreach (var name in new[] { "Speed", "Count", "X1 (V2000)" })
+                Action<string> click = name =>
                 {
                     var cell = grid.GetCellDisplayRectangle(0, grid.Rows.Cast<DataGridViewRow>().First(r => name.Equals(r.Cells[0].Value)).Index, false);
                     Kit.Invoke(grid, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
                     Kit.Invoke(grid, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0));
-                    if (name == "Count")
-                    {
-                        Field<TextBox>(ui, "txtTagData").Text = "12";
-                        Field<Button>(ui, "btnWrite").PerformClick();
-                        WaitUntil(() => 12.Equals(plc.ReadTag("Count", typeof(int))));
-                        Assert.Equal(5, plc.ReadTag("Speed", typeof(int)));
-                    }
-                }
+                };
+                click("Speed");
+                click("Count");
+                Field<TextBox>(ui, "txtTagData").Text = "12";
+                Field<Button>(ui, "btnWrite").PerformClick();
+                WaitUntil(() => 12.Equals(plc.ReadTag("Count", typeof(int))));
+                Assert.Equal(5, plc.ReadTag("Speed", typeof(int)));
+
+                click("X1 (V2000)");
                 Field<TextBox>(ui, "txtTagData").Text = "3";
                 Field<Button>(ui, "btnWrite").PerformClick();
                 WaitUntil(() => 3.Equals(plc.ReadTag("X1,V2000", typeof(int))));
